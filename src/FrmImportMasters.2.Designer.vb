@@ -1,0 +1,57 @@
+Partial Class FrmImportMasters
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents CmdSave As System.Windows.Forms.Button
+    Friend WithEvents CmdQuit As System.Windows.Forms.Button
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents lblTitle As System.Windows.Forms.Label
+    Friend WithEvents TopPicture As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox3 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox4 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox5 As System.Windows.Forms.CheckBox
+    Friend WithEvents ListAGrp As System.Windows.Forms.ComboBox
+    Friend WithEvents ListACC As System.Windows.Forms.ComboBox
+    Friend WithEvents ListIGrp As System.Windows.Forms.ComboBox
+    Friend WithEvents ListItem As System.Windows.Forms.ComboBox
+    Friend WithEvents ListItemUnit As System.Windows.Forms.ComboBox
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents Button4 As System.Windows.Forms.Button
+    Friend WithEvents Button5 As System.Windows.Forms.Button
+    Friend WithEvents ListBox1 As System.Windows.Forms.ListBox
+    Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents lblStatus As System.Windows.Forms.Label
+    Friend WithEvents Button6 As System.Windows.Forms.Button
+    Friend WithEvents ListMCGroup As System.Windows.Forms.ComboBox
+    Friend WithEvents CheckBox6 As System.Windows.Forms.CheckBox
+    Friend WithEvents Button7 As System.Windows.Forms.Button
+    Friend WithEvents ListMC As System.Windows.Forms.ComboBox
+    Friend WithEvents CheckBox7 As System.Windows.Forms.CheckBox
+    Friend WithEvents Button8 As System.Windows.Forms.Button
+    Friend WithEvents ListTaxCat As System.Windows.Forms.ComboBox
+    Friend WithEvents CheckBox8 As System.Windows.Forms.CheckBox
+    Friend WithEvents Button9 As System.Windows.Forms.Button
+    Friend WithEvents ListST As System.Windows.Forms.ComboBox
+    Friend WithEvents CheckBox9 As System.Windows.Forms.CheckBox
+    Friend WithEvents Button10 As System.Windows.Forms.Button
+    Friend WithEvents ListPT As System.Windows.Forms.ComboBox
+    Friend WithEvents CheckBox10 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxModify As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxSelectAll As System.Windows.Forms.CheckBox
+    Friend WithEvents lblCompName As System.Windows.Forms.Label
+    Friend WithEvents CheckBox11 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox12 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox13 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxNew As System.Windows.Forms.CheckBox
+    Friend WithEvents CmdMismatch As System.Windows.Forms.Button
+    Friend WithEvents SkipACAlias As System.Windows.Forms.CheckBox
+    Friend WithEvents SkipItemAlias As System.Windows.Forms.CheckBox
+    Friend WithEvents txtDataDirectory As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents MasterBrows As System.Windows.Forms.Button
+    Friend WithEvents FolderBrowserDialog2 As System.Windows.Forms.FolderBrowserDialog
+End Class

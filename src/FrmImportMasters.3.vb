@@ -1,0 +1,232 @@
+Imports ADODB
+Imports DEN21
+Imports System.IO
+Partial Public Class FrmImportMasters
+    Inherits System.Windows.Forms.Form
+
+    Private Sub CmdSave_Click(sender As Object, e As EventArgs) Handles CmdSave.Click
+
+        ' With Resume Next, any failing statement is skipped and the next one runs. For example,
+        ' Kill on a missing file does not stop the import.
+        On Error Resume Next
+        Me.Enabled = False
+        Me.Enabled = True
+        ' At least one master box must be ticked, otherwise nothing is touched.
+        If CheckBox1.Checked = False And CheckBox2.Checked = False And CheckBox3.Checked = False And CheckBox4.Checked = False And CheckBox5.Checked = False And CheckBox6.Checked = False And CheckBox7.Checked = False And CheckBox8.Checked = False And CheckBox9.Checked = False And CheckBox10.Checked = False And CheckBox11.Checked = False And CheckBox12.Checked = False And CheckBox13.Checked = False Then
+            MsgBox("Please Select Any Master To Import !", vbCritical, "")
+            Exit Sub
+        End If
+
+        ' Clears the previous run's log so this run starts fresh.
+        Kill(My.Application.Info.DirectoryPath + "\MasterSavingLog.txt")
+        M_Quit = False
+        M_DirectQuit = False
+
+        CmdSave.Enabled = False
+        lblStatus.Visible = True
+        lblStatus.Text = "Please Wait While Checking Masters"
+        Application.DoEvents()
+
+        Dim ErrRecOpt As Recordset
+        Dim ConfigInfo As ConfigurationInfo
+        Dim Provider As String
+        Dim IsProperComp As Boolean
+        Dim XmlMasterFile As StreamWriter
+
+        ErrRecOpt = New Recordset
+        C_MC = New MasterConfig
+        ' DbType 1 selects "Acc_Model". Any other value selects "SQL_Model".
+        If Dollar_Comp_Dets.DbType = 1 Then
+            Provider = "Acc_Model"
+        Else : Provider = "SQL_Model"
+        End If
+
+        g_Provider = Busy_Comp_Dets.DbType
+        InValMSG = C_MC.ActivateAddOn(DollarConn_ConnectionString, DollarDBConn_ConnectionString, Provider)
+        ' ActivateAddOn reports success with the exact text "Sucess". Any other text is shown as
+        ' the error, and the import stops with the button re-enabled.
+        If InValMSG <> "Sucess" Then
+            CmdSave.Enabled = True
+            lblStatus.Visible = False
+            MsgBox(InValMSG, vbCritical, "Can't Open Dollar Company")
+            Exit Sub
+        End If
+
+        ConfigInfo = New DEN21.ConfigurationInfo
+        UdtActConfig = ConfigInfo.LoadConfigAccount()
+        UdtInvConfig = ConfigInfo.LoadConfigInventory()
+        IsProperComp = True
+        If DierectTranssfer And Hex(CreateObject("scripting.filesystemobject").GetDrive("c").SerialNumber) = "E28F0A05" Then
+            IsProperComp = False
+        End If
+        ' Reset before CheckConfig so the count reflects only this check.
+        C_MC.UDT_COunt = 0
+        C_MC.CheckConfig(Path.GetDirectoryName(Application.ExecutablePath) + "\Comfig XML\BusyConfig.xml")
+        ' More than one mismatch opens the mismatch dialog and closes this form without importing,
+        ' but only when IsProperComp is True.
+        If C_MC.UDT_COunt > 1 And IsProperComp = True Then
+            FrmConfigNotMatch.P_UDTCount = C_MC.UDT_COunt
+            FrmConfigNotMatch.Udt_MistMatch = C_MC.UDT_MismatchConfig
+            FrmConfigNotMatch.ShowDialog()
+            Me.Dispose()
+            Exit Sub
+        End If
+        ProgressBar1.Visible = True
+        Application.DoEvents()
+        ' ModifyExistingMaster and ImportNewMasterOnly are always opposite.
+        ModifyExistingMaster = CheckBoxModify.Checked
+        If ModifyExistingMaster = True Then
+            ImportNewMasterOnly = False
+        Else : ImportNewMasterOnly = True
+        End If
+
+        ' Log rows are read back from index 1 up to UDT_Row, so the array holds indices 0 to 9999.
+        ReDim UDT_LogArray(9999)
+        UDT_Row = 1
+        ' Opening balances are imported when both companies share the same financial year start
+        ' date.
+        If Dollar_Comp_Dets.FinYrStartDate = Busy_Comp_Dets.FinYrStartDate Then
+            ImportMasterOpening = True
+
+        Else
+            ImportMasterOpening = False
+        End If
+
+        ' Opening balances are also imported when the source year started more than 10000 days
+        ' ago, which is about 27.4 years.
+        If DateDiff("d", Dollar_Comp_Dets.FinYrStartDate, Now) > 10000 Then
+            ImportMasterOpening = True
+
+        End If
+
+        ListBox1.Items.Clear()
+        SaveLog("Master", "Name", "Status")
+        SaveStrInArray("--------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------")
+        SaveMasterLogFile("Start Import Masters")
+
+        Dim StrMasterIST As String 'Master File Pointer
+        Dim SourceMasterIST As String 'Master File Pointer
+
+        ' The directory text must end with a separator, since "Master.xml" is appended directly.
+        ' For example, "C:\Data\" gives "C:\Data\Master.xml". Both variables name the same file.
+        StrMasterIST = txtDataDirectory.Text + "Master.xml"
+        SourceMasterIST = txtDataDirectory.Text + "Master.xml"
+
+        ' Removed first so XML_Master2 rebuilds the file rather than adding to an old one.
+        Kill(SourceMasterIST)
+        XML_Master2(SourceMasterIST)
+
+        Dim strOpening As String
+        strOpening = ""
+        ' If no file was produced, an empty one is created. An existing file is opened for append
+        ' and closed unchanged.
+        If File.Exists(StrMasterIST) = False Then
+            XmlMasterFile = File.CreateText(StrMasterIST)
+            XmlMasterFile.WriteLine(strOpening)
+        Else
+            XmlMasterFile = System.IO.File.AppendText(StrMasterIST)
+        End If
+
+        XmlMasterFile.Close()
+        CompactDataBase(C_MC)
+
+        SaveStrInArray("--------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------")
+
+        Dim Ri As Long
+        For Ri = 1 To UDT_Row
+            ListBox1.Items.Add(UDT_LogArray(Ri))
+        Next
+
+        ' Connections are closed and the add-on deactivated before the form is disposed.
+        BusyConn.Close()
+        DollarConn.Close()
+        C_MC.DeActivateAddOn()
+        FrmErrorList.P_Type = 1
+        Me.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Writes a TALLYREQUEST import envelope with one LEDGER entry per selected row.
+    ''' </summary>
+    Private Function XML_Master(ByVal V_Path As String)
+        On Error Resume Next
+        Dim XMLItemWriter As New System.Xml.XmlTextWriter(V_Path, System.Text.Encoding.UTF8)
+        XMLItemWriter.WriteStartDocument(True)        'Write Start document tag (<?xml version="1.0" encoding="utf-8" standalone="yes"?>)
+        XMLItemWriter.Formatting = System.Xml.Formatting.Indented     'Define formatting style (Indentation used here)
+        XMLItemWriter.Indentation = 2        'Set indentation level
+        XMLItemWriter.WriteStartElement("ENVELOPE")     'Write start element <ENVELOPE>
+
+        XMLItemWriter.WriteStartElement("HEADER")     'Write start element <HEADER>
+        XMLItemWriter.WriteStartElement("TALLYREQUEST")      'Write start element <TALLYREQUEST>
+        XMLItemWriter.WriteString("Import Data")      'Write contents of the element (<TALLYREQUEST>Import Data</TALLYREQUEST>)
+        XMLItemWriter.WriteEndElement()      'Write end element </TALLYREQUEST>
+        XMLItemWriter.WriteEndElement()      'Write end element </HEADER>
+
+        XMLItemWriter.WriteStartElement("BODY")      'Write start element <BODY>
+        XMLItemWriter.WriteStartElement("IMPORTDATA")      'Write start element <IMPORTDATA>
+        XMLItemWriter.WriteStartElement("REQUESTDESC")      'Write start element <REQUESTDESC>
+        XMLItemWriter.WriteStartElement("REPORTNAME")      'Write start element <REPORTNAME>
+        XMLItemWriter.WriteString("All Masters")      'Write contents of the element (<REPORTNAME>All Masters</REPORTNAME>)
+        XMLItemWriter.WriteEndElement()      'Write end element </REPORTNAME>
+
+        XMLItemWriter.WriteStartElement("STATICVARIABLES")      'Write start element <STATICVARIABLES>
+        XMLItemWriter.WriteStartElement("SVCURRENTCOMPANY")      'Write start element <SVCURRENTCOMPANY>
+        XMLItemWriter.WriteString("Demo Test")      'Write contents of the element (<SVCURRENTCOMPANY>Demo Test</SVCURRENTCOMPANY>)
+        XMLItemWriter.WriteEndElement()      'Write end element </SVCURRENTCOMPANY>
+        XMLItemWriter.WriteEndElement()      'Write end element </STATICVARIABLES>
+        XMLItemWriter.WriteEndElement()      'Write end element </REQUESTDESC>
+
+        XMLItemWriter.WriteStartElement("REQUESTDATA")      'Write start element <REQUESTDATA>
+
+        Dim Iterator As Integer
+
+        Dim ErrRecOpt As Recordset
+        ErrRecOpt = New Recordset
+
+        Iterator = 1
+        Dim strMasterName As String
+        strMasterName = ""
+
+        ErrRecOpt.CursorLocation = CursorLocationEnum.adUseClient
+        ' A client-side cursor gives a usable RecordCount. Top 1 with Order By Name limits this to
+        ' at most the first MasterType 13 row by name.
+        ErrRecOpt.Open("Select Top 1 * From Master1  Where   MasterType = 13  Order By Name ", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+
+        If ErrRecOpt.RecordCount > 0 Then
+            Do While ErrRecOpt.EOF = False
+                ' Reset per record so status from the previous master does not carry over.
+                LastMasterStatus = ""
+                LastMasterCreated = 0
+                Application.DoEvents()
+
+                SaveErrorToErrorLogFile(ErrRecOpt.Fields("Name").Value, LastMasterStatus, "", "", "")
+
+                XMLItemWriter.WriteStartElement("TALLYMESSAGE xmlns:UDF=TallyUDF")
+                ' Ampersands in names are replaced with spaces.
+                XMLItemWriter.WriteStartElement("LEDGER NAME=" + """" + Replace(ErrRecOpt.Fields("Name").Value, "&", " "))
+                XMLItemWriter.WriteStartElement("OLDAUDITENTRYIDS.LIST TYPE=" + """" + "Number" + """")
+                XMLItemWriter.WriteStartElement("OLDAUDITENTRYIDS")
+                XMLItemWriter.WriteString("-1")
+                ' These four calls close OLDAUDITENTRYIDS, its list, LEDGER and TALLYMESSAGE, in
+                ' that order.
+                XMLItemWriter.WriteEndElement()
+                XMLItemWriter.WriteEndElement()
+                XMLItemWriter.WriteEndElement()
+                XMLItemWriter.WriteEndElement()
+
+                Iterator = Iterator + 1
+                ErrRecOpt.MoveNext()
+            Loop
+        End If
+
+
+        ' Closed in reverse order of opening.
+        XMLItemWriter.WriteEndElement()      'Write end element </REQUESTDATA>
+
+        XMLItemWriter.WriteEndElement()      'Write end element </IMPORTDATA>
+        XMLItemWriter.WriteEndElement()      'Write end element </BODY>
+        XMLItemWriter.WriteEndElement()      'Write end element </ENVELOPE>
+
+        XMLItemWriter.Close()
+    End Function
+
+End Class

@@ -1,0 +1,231 @@
+Imports System.Data.SqlClient
+
+Partial Public Class FrmImportVouchers
+    Inherits System.Windows.Forms.Form
+
+    Dim CompInfo As DEN21.CompanyInfo.udtCompanyInfo
+    Dim M_Quit As Boolean
+
+    Private Function getOrderChallanRefCode(ByVal P_ItemCode, ByVal P_refNo, ByVal P_RecType, ByVal P_AdjRecType) As Long
+
+        On Error Resume Next
+        Dim RsGrid As New ADODB.Recordset
+
+        getOrderChallanRefCode = 0
+        RsGrid.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+
+        ' Any failure, or no matching row, leaves the result at 0. The stored RefNo is
+        ' left-trimmed before matching, and quotes in the reference are doubled. ItemCode and
+        ' AdjRecType are placed in the SQL unquoted, so they must be numeric.
+        RsGrid = C_EQ.RunSqlQueryReturn("Select RefCode From VchItemRef Where Ltrim(RefNo)='" & Replace(P_refNo & "", "'", "''") & "' and ItemCode=" & P_ItemCode & " and   AdjRecType=" & P_AdjRecType, 1)
+        If RsGrid.RecordCount > 0 Then
+            getOrderChallanRefCode = RsGrid.Fields("RefCode").Value.ToString
+        Else
+            getOrderChallanRefCode = 0
+        End If
+
+    End Function
+
+
+    ''' <summary>
+    ''' Returns 0 when no row matches or any step fails, because reading Fields then raises an error
+    ''' that Resume Next skips past.
+    ''' </summary>
+    Private Function getRefCode(ByVal P_MasterCode, ByVal P_refNo) As Long
+
+        Dim rs1 As New ADODB.Recordset
+
+        On Error Resume Next
+
+        rs1.Open("Select RefCode From MasterOpening Where    Ltrim(RefNo)='" & Replace(P_refNo & "", "'", "''") & "' and MasterCode=" & P_MasterCode & "", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+
+        getRefCode = rs1.Fields("RefCode").Value.ToString
+    End Function
+    ''' <summary>
+    ''' Converts the B1 text to Boolean. A missing master or any error returns False.
+    ''' </summary>
+    Private Function IsBillByBillEnable(ByVal P_MasterCode) As Boolean
+        Dim rs1 As New ADODB.Recordset
+        On Error Resume Next
+        rs1.Open("Select B1 From Master1 Where Code=" & P_MasterCode & "", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+
+        IsBillByBillEnable = rs1.Fields("B1").Value.ToString
+    End Function
+    ''' <summary>
+    ''' Only the on-screen row pads or truncates each field to 20 characters so the columns line up.
+    ''' The table gets trimmed values and the date as dd-MM-yyyy. Because of Resume Next, the list
+    ''' row is still added if the insert fails.
+    ''' </summary>
+    Private Sub SaveLog(ByVal VchType, ByVal StrDate, ByVal VoucherNo, ByVal Status)
+
+        On Error Resume Next
+
+        Dim mVchType, mStrDate, mVoucherNo As String
+
+        mVchType = LSet(Trim(VchType), 20)
+        mStrDate = LSet(Trim(StrDate), 20)
+        mVoucherNo = LSet(Trim(VoucherNo), 20)
+
+        MyAtConn.Execute("Insert Into DollarTBSummary  (FormID,RecType,C1,C2,C3,CStatus) Values  ('" & FormID & "',2,'" & Replace(VchType & "", "'", "''") & "','" & Format(StrDate, "dd-MM-yyyy") & "','" & VoucherNo.ToString.Trim.Replace("'", "''") & "','" & Status.ToString.Replace("'", "''") & "')")
+
+        ListBox1.Items.Add(mVchType & " ! " & mStrDate & " ! " & mVoucherNo & " ! " & Status)
+
+    End Sub
+
+    ''' <summary>
+    ''' While an import is running, clicking Quit only raises M_Quit so the import can stop itself.
+    ''' Otherwise the form is disposed only when the dialog sets YesNoID to 1.
+    ''' </summary>
+    Private Sub CmdQuit_Click(sender As System.Object, e As System.EventArgs) Handles CmdQuit.Click
+        If ProgressBar1.Visible = True Then
+            M_Quit = True
+        Else
+            FrmAskYesNo.Caption = "Quit"
+            FrmAskYesNo.MSG = "Do you want to quit ?"
+            FrmAskYesNo.ShowDialog()
+
+            If YesNoID = 1 Then
+                Dispose()
+            End If
+        End If
+
+    End Sub
+    ''' <summary>
+    ''' Returns an empty string on any error or when DateString is longer than 10 characters.
+    ''' Non-Nepali companies get DefDateFormat. A date missing from Nepalidate comes back as
+    ''' yyyy-MM-dd.
+    ''' </summary>
+    Function SetRomanDate_2_NepaliDate(ByVal RomanDate As Date) As String
+        Dim RsDate As ADODB.Recordset
+        On Error Resume Next
+        RsDate = New ADODB.Recordset
+        Dim strSql As String
+        SetRomanDate_2_NepaliDate = ""
+        If Len(Trim(DateString)) > 10 Then Exit Function
+
+        If CompInfo.NepaliCompany = False Then
+            SetRomanDate_2_NepaliDate = Format$(RomanDate, DefDateFormat)
+            Exit Function
+        End If
+
+        ' The # delimiters form a Jet/Access date literal built from the date's default string
+        ' form.
+        RsDate = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = #" & RomanDate & "#  ", 1)
+
+        If RsDate.RecordCount > 0 Then
+            SetRomanDate_2_NepaliDate = RsDate.Fields("NepaliDate").Value
+        Else
+            SetRomanDate_2_NepaliDate = Format$(RomanDate, "yyyy-MM-dd")
+        End If
+
+    End Function
+    ''' <summary>
+    ''' Only an exact uppercase "D" gives 1. Anything else, including "C", "d" or an empty string,
+    ''' gives 2.
+    ''' </summary>
+    Public Function MasterDrCr2Code(ByVal DRCR As String) As Long
+        MasterDrCr2Code = 0
+        If DRCR = "D" Then
+            MasterDrCr2Code = 1
+        Else
+            MasterDrCr2Code = 2
+        End If
+    End Function
+    Private Sub CmdSelectAll_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CmdSelectAll.CheckedChanged
+        On Error Resume Next
+        ' Setting the group boxes fires their own handlers, which also set their item boxes.
+        CmdSelectInv.Checked = CmdSelectAll.Checked
+        CmdSelectAcc.Checked = CmdSelectAll.Checked
+        CmdSelectFeature.Checked = CmdSelectAll.Checked
+        CheckBoxInv1.Checked = CmdSelectAll.Checked
+        CheckBoxInv2.Checked = CmdSelectAll.Checked
+        CheckBoxInv3.Checked = CmdSelectAll.Checked
+        CheckBoxInv4.Checked = CmdSelectAll.Checked
+        CheckBoxInv5.Checked = CmdSelectAll.Checked
+        CheckBoxInv6.Checked = CmdSelectAll.Checked
+        CheckBoxInv7.Checked = CmdSelectAll.Checked
+        CheckBoxInv8.Checked = CmdSelectAll.Checked
+        CheckBoxInv9.Checked = CmdSelectInv.Checked
+        CheckBoxAcc1.Checked = CmdSelectAll.Checked
+        CheckBoxAcc2.Checked = CmdSelectAll.Checked
+        CheckBoxAcc3.Checked = CmdSelectAll.Checked
+        CheckBoxAcc4.Checked = CmdSelectAll.Checked
+        CheckBoxAcc5.Checked = CmdSelectAll.Checked
+        CheckBoxAcc6.Checked = CmdSelectAll.Checked
+        CheckBoxOrd1.Checked = CmdSelectAll.Checked
+        CheckBoxOrd2.Checked = CmdSelectAll.Checked
+        CheckBoxOrd3.Checked = CmdSelectAll.Checked
+        CheckBoxOrd4.Checked = CmdSelectAll.Checked
+    End Sub
+
+    Private Sub lblStatus_Click(sender As System.Object, e As System.EventArgs) Handles lblStatus.Click
+
+    End Sub
+    ''' <summary>
+    ''' Maps the integer to a different order. For example, 7 gives 4, 4 gives 7 and 5 gives 6. Any
+    ''' value not listed gives 0.
+    ''' </summary>
+    Private Function GetInstNo(ByVal P_InstStr As Integer) As Long
+
+        GetInstNo = 0
+        Select Case P_InstStr
+            Case "1"
+                GetInstNo = 1
+            Case "2"
+                GetInstNo = 2
+            Case "3"
+                GetInstNo = 3
+            Case "7"
+                GetInstNo = 4
+            Case "8"
+                GetInstNo = 5
+            Case "5"
+                GetInstNo = 6
+            Case "4"
+                GetInstNo = 7
+            Case "6"
+                GetInstNo = 8
+            Case Else
+                GetInstNo = 0
+
+        End Select
+
+
+    End Function
+
+    Private Sub CmdSelectInv_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CmdSelectInv.CheckedChanged
+        On Error Resume Next
+        CheckBoxInv1.Checked = CmdSelectInv.Checked
+        CheckBoxInv2.Checked = CmdSelectInv.Checked
+        CheckBoxInv3.Checked = CmdSelectInv.Checked
+        CheckBoxInv4.Checked = CmdSelectInv.Checked
+        CheckBoxInv5.Checked = CmdSelectInv.Checked
+        CheckBoxInv6.Checked = CmdSelectInv.Checked
+        CheckBoxInv7.Checked = CmdSelectInv.Checked
+        CheckBoxInv8.Checked = CmdSelectInv.Checked
+        CheckBoxInv9.Checked = CmdSelectInv.Checked
+    End Sub
+
+    Private Sub CmdSelectAcc_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CmdSelectAcc.CheckedChanged
+        On Error Resume Next
+        CheckBoxAcc1.Checked = CmdSelectAcc.Checked
+        CheckBoxAcc2.Checked = CmdSelectAcc.Checked
+        CheckBoxAcc3.Checked = CmdSelectAcc.Checked
+        CheckBoxAcc4.Checked = CmdSelectAcc.Checked
+        CheckBoxAcc5.Checked = CmdSelectAcc.Checked
+        CheckBoxAcc6.Checked = CmdSelectAcc.Checked
+    End Sub
+
+    Private Sub CmdSelectFeature_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CmdSelectFeature.CheckedChanged
+        On Error Resume Next
+        CheckBoxOrd1.Checked = CmdSelectFeature.Checked
+        CheckBoxOrd2.Checked = CmdSelectFeature.Checked
+        CheckBoxOrd3.Checked = CmdSelectFeature.Checked
+        CheckBoxOrd4.Checked = CmdSelectFeature.Checked
+    End Sub
+
+    Private Sub GroupBox3_Enter(sender As System.Object, e As System.EventArgs) Handles GroupBox3.Enter
+
+    End Sub
+
+End Class
