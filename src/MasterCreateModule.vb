@@ -7,11 +7,11 @@ Imports System.IO
 
 Module MasterCreateModule
     Dim C_MC As New MasterConfig
-    Dim C_EQ As New ExecuteQuery
+    Public C_EQ As New ExecuteQuery
     Dim InValMSG As String
-    Dim C_MS As New MasterService
-    Dim C_NMS As New NewMasterService
-    Dim C_Addon As New ExternalVoucherUDT
+    Public C_MS As New MasterService
+    Public C_NMS As New NewMasterService
+    Public C_Addon As New ExternalVoucherUDT
     Public Last_Master_Created As Long
 
     Public ModifyExistingMaster As Boolean
@@ -1576,10 +1576,10 @@ EditExistingBS:
         udtMasterAcc.MaxCrLmt = P_RS.Fields("D1").Value
         udtMasterAcc.MaintainCr = P_RS.Fields("B6").Value
 
-        udtMasterAcc.DateofBirth = Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
+        udtMasterAcc.DateofBirth = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
 
-        udtMasterAcc.DateOfAnniversary = Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
-        udtMasterAcc.PurchaseDate = Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
+        udtMasterAcc.DateOfAnniversary = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
+        udtMasterAcc.PurchaseDate = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
 
         udtMasterAcc.DefaultSaleType = CreateMasterAuto(P_RS.Fields("CM6").Value, 13)
         udtMasterAcc.DefaultPurcType = CreateMasterAuto(P_RS.Fields("CM7").Value, 14)
