@@ -1,0 +1,70 @@
+Public Class MasterCreateModuleTests
+    Public Sub New()
+        SampleCompanies.OpenFreshSamples()
+        Assert.Equal("Sucess", New DEN21.MasterConfig().ActivateAddOn(DollarConn_ConnectionString, DollarDBConn_ConnectionString, "Acc_Model"))
+        ModifyExistingMaster = False
+    End Sub
+
+    Private Function Target(ByVal Sql As String) As Object
+        Dim RS As New ADODB.Recordset
+        RS.Open(Sql, DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        If RS.EOF Then Return Nothing
+        Return RS.Fields(0).Value
+    End Function
+
+    Private Function Source(ByVal Code As Long) As ADODB.Recordset
+        Source = New ADODB.Recordset
+        Source.Open("Select * From Master1 Where Code=" & Code, BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+    End Function
+
+    Private Function LogCount(ByVal Name As String) As Long
+        Dim RS = MyAtConn.Execute("Select Count(*) From DollarTBSummary Where RecType=1 and FormID='" & FormID & "' and C2='" & Name.Replace("'", "''") & "'")
+        Return CLng(RS.Fields(0).Value)
+    End Function
+
+    <Fact>
+    Public Sub CreateMasterAutoBringsTheAccountsGroupOnce()
+        Dim Code = CreateMasterAuto(1205, 2)
+        Dim GroupCode = Target("Select Code From Master1 Where MasterType=1 and Name='Delhi Debtors'")
+        Assert.True(Code > 5000)
+        Assert.True(GroupCode > 5000)
+        Assert.Equal(GroupCode, Target("Select ParentGrp From Master1 Where Code=" & Code))
+        Assert.Equal(117L, CLng(Target("Select ParentGrp From Master1 Where Code=" & GroupCode)))
+        Assert.Equal(Code, CreateMasterAuto(1205, 2))
+        Assert.Equal(1L, CLng(Target("Select Count(*) From Master1 Where Name='Ram''s Traders'")))
+        Assert.Equal(1L, LogCount("Ram's Traders"))
+    End Sub
+
+    <Fact>
+    Public Sub AnItemBringsItsGroupUnitAndTaxCategory()
+        Dim Code = CreateMasterAuto(1401, 6)
+        Assert.True(Code > 5000)
+        For Each Kind In {"5 and Name='Hardware'", "8 and Name='Pcs'", "25 and Name='GST 18%'"}
+            Assert.True(CLng(Target("Select Code From Master1 Where MasterType=" & Kind)) > 5000, Kind)
+        Next
+        Assert.Equal(Target("Select Code From Master1 Where MasterType=5 and Name='Hardware'"), Target("Select ParentGrp From Master1 Where Code=" & Code))
+    End Sub
+
+    <Fact>
+    Public Sub MastersOfTheTargetProgramAreLeftAlone()
+        ModifyExistingMaster = True
+        InitMasterUdt(1, Source(1117))
+        Assert.Equal(102L, CLng(Target("Select ParentGrp From Master1 Where Code=117")))
+        Assert.Equal(0L, LogCount("Sundry Debtors"))
+    End Sub
+
+    <Fact>
+    Public Sub ImportedMastersAreUpdatedOnlyWhenModifying()
+        Dim Code = CreateMasterAuto(1205, 2)
+        BusyConn.Execute("Update Master1 Set Alias='RT-2' Where Code=1205")
+        InitMasterUdt(2, Source(1205))
+        Assert.Equal("RT", Target("Select Alias From Master1 Where Code=" & Code))
+        Assert.Equal(2L, LogCount("Ram's Traders"))
+        Assert.Equal("Master Name Already Exist", LastMasterStatus)
+
+        ModifyExistingMaster = True
+        InitMasterUdt(2, Source(1205))
+        Assert.Equal("RT-2", Target("Select Alias From Master1 Where Code=" & Code))
+        Assert.Equal(1L, CLng(Target("Select Count(*) From Master1 Where Name='Ram''s Traders'")))
+    End Sub
+End Class
