@@ -229,4 +229,96 @@ Partial Public Class FrmImportMasters
         XMLItemWriter.Close()
     End Function
 
+    ''' <summary>
+    ''' Writes Master.xml in the envelope of XML_Master: one entry for each source master of each
+    ''' ticked type (account groups, accounts, item groups, items after the units they use), only the
+    ''' codes picked on the type's button when there are any, each with its parent, its alias unless
+    ''' the type's Skip Alias box is ticked and its opening balance unless the Skip Opening box is.
+    ''' </summary>
+    Private Function XML_Master2(ByVal V_Path As String)
+        On Error Resume Next
+        Dim XMLItemWriter As New System.Xml.XmlTextWriter(V_Path, System.Text.Encoding.UTF8)
+        XMLItemWriter.WriteStartDocument(True)
+        XMLItemWriter.Formatting = System.Xml.Formatting.Indented
+        XMLItemWriter.Indentation = 2
+        XMLItemWriter.WriteStartElement("ENVELOPE")
+        XMLItemWriter.WriteStartElement("HEADER")
+        XMLItemWriter.WriteElementString("TALLYREQUEST", "Import Data")
+        XMLItemWriter.WriteEndElement()
+        XMLItemWriter.WriteStartElement("BODY")
+        XMLItemWriter.WriteStartElement("IMPORTDATA")
+        XMLItemWriter.WriteStartElement("REQUESTDESC")
+        XMLItemWriter.WriteElementString("REPORTNAME", "All Masters")
+        XMLItemWriter.WriteStartElement("STATICVARIABLES")
+        XMLItemWriter.WriteElementString("SVCURRENTCOMPANY", "Demo Test")
+        XMLItemWriter.WriteEndElement()
+        XMLItemWriter.WriteEndElement()
+        XMLItemWriter.WriteStartElement("REQUESTDATA")
+
+        Dim V_Boxes = {CheckBox1, CheckBox2, CheckBox3, CheckBox4}
+        Dim V_Picks = {Button1, Button2, Button3, Button4}
+        Dim V_Types = {1, 2, 5, 6}
+        Dim V_Tags = {"GROUP", "LEDGER", "STOCKGROUP", "STOCKITEM"}
+        Dim V_Units As New List(Of String)
+        Dim V_Params As List(Of Object)
+        Dim Rs, RsOpening As ADODB.Recordset
+        Dim V_Sql, V_Name, V_Unit As String
+        Dim i As Integer
+        For i = 0 To 3
+            If V_Boxes(i).Checked = True Then
+                V_Params = New List(Of Object) From {V_Types(i)}
+                V_Sql = "Select * From Master1 Where MasterType = ?"
+                If V_Picks(i).Tag & "" <> "" And V_Picks(i).Tag & "" <> "-1" Then
+                    V_Sql = V_Sql & " and Code In (" & String.Join(",", Split(V_Picks(i).Tag, ",").Select(Function(s) "?")) & ")"
+                    V_Params.AddRange(Split(V_Picks(i).Tag, ",").Select(Function(s) CObj(Val(s))))
+                End If
+                Rs = V_Query(V_Sql & " Order By Code", V_Params.ToArray)
+                Do Until Rs.EOF
+                    V_Name = V_CleanName(Rs("Name").Value)
+                    V_Unit = V_CleanName(V_MSCode_Name(Rs("CM1").Value))
+                    XMLItemWriter.WriteStartElement("TALLYMESSAGE")
+                    XMLItemWriter.WriteAttributeString("xmlns", "UDF", Nothing, "TallyUDF")
+                    If i = 3 And V_Units.Contains(V_Unit) = False Then
+                        V_Units.Add(V_Unit)
+                        XMLItemWriter.WriteStartElement("UNIT")
+                        XMLItemWriter.WriteAttributeString("NAME", V_Unit)
+                        XMLItemWriter.WriteElementString("NAME", V_Unit)
+                        XMLItemWriter.WriteElementString("ISSIMPLEUNIT", "Yes")
+                        XMLItemWriter.WriteEndElement()
+                    End If
+                    XMLItemWriter.WriteStartElement(V_Tags(i))
+                    XMLItemWriter.WriteAttributeString("NAME", V_Name)
+                    XMLItemWriter.WriteAttributeString("ACTION", "Create")
+                    XMLItemWriter.WriteStartElement("NAME.LIST")
+                    XMLItemWriter.WriteElementString("NAME", V_Name)
+                    If If(i < 2, SkipACAlias, SkipItemAlias).Checked = False And V_MSCode_Alias(Rs("Code").Value, V_Types(i)) <> "" Then
+                        XMLItemWriter.WriteElementString("NAME", V_CleanName(V_MSCode_Alias(Rs("Code").Value, V_Types(i))))
+                    End If
+                    XMLItemWriter.WriteEndElement()
+                    XMLItemWriter.WriteElementString("PARENT", V_CleanName(V_MSCode_Name(V_MSCode_parentgrp(Rs("Code").Value))))
+                    If i = 3 Then XMLItemWriter.WriteElementString("BASEUNITS", V_Unit)
+                    ' Folio1 holds the opening: D1 the balance of an account (debit negative), or the
+                    ' value of an item's stock with D3 its quantity.
+                    RsOpening = V_Query("Select * From Folio1 Where MasterCode = ?", Rs("Code").Value)
+                    If RsOpening.RecordCount > 0 And i = 1 And SkipACOPBal.Checked = False Then
+                        XMLItemWriter.WriteElementString("OPENINGBALANCE", RsOpening("D1").Value)
+                    End If
+                    If RsOpening.RecordCount > 0 And i = 3 And SkipItemOPBal.Checked = False Then
+                        XMLItemWriter.WriteElementString("OPENINGBALANCE", RsOpening("D3").Value & " " & V_Unit)
+                        XMLItemWriter.WriteElementString("OPENINGVALUE", RsOpening("D1").Value * -1)
+                    End If
+                    XMLItemWriter.WriteEndElement()
+                    XMLItemWriter.WriteEndElement()
+                    Rs.MoveNext()
+                Loop
+            End If
+        Next
+
+        XMLItemWriter.WriteEndElement()      'Write end element </REQUESTDATA>
+        XMLItemWriter.WriteEndElement()      'Write end element </IMPORTDATA>
+        XMLItemWriter.WriteEndElement()      'Write end element </BODY>
+        XMLItemWriter.WriteEndElement()      'Write end element </ENVELOPE>
+        XMLItemWriter.Close()
+    End Function
+
 End Class

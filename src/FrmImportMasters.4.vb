@@ -29,6 +29,24 @@ Partial Public Class FrmImportMasters
     End Function
 
     ''' <summary>
+    ''' Runs a query on BusyConn with its ? placeholders filled from P_Values in order.
+    ''' </summary>
+    Private Function V_Query(ByVal P_Sql As String, ByVal ParamArray P_Values() As Object) As ADODB.Recordset
+        Dim Cmd As New ADODB.Command
+        Cmd.ActiveConnection = BusyConn
+        Cmd.CommandText = P_Sql
+        V_Query = Cmd.Execute(Nothing, P_Values, -1)
+    End Function
+
+    ''' <summary>
+    ''' A name cleaned as the voucher writers clean it: ampersands, quotes, angle brackets, Ø and ±
+    ''' become spaces and colons are dropped.
+    ''' </summary>
+    Private Function V_CleanName(ByVal P_Name As Object) As String
+        V_CleanName = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(P_Name & "", "&", " "), Chr(34), " "), "'", " "), "<", " "), ">", " "), ":", ""), "Ø", " "), "±", " ")
+    End Function
+
+    ''' <summary>
     ''' Returns the name for a code across every master type; if several types share the code,
     ''' whichever row comes first is used. "" when none is found.
     ''' </summary>

@@ -5,6 +5,14 @@ Partial Public Class FrmImportMasters
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
+    ''' The Imports of ADODB.CursorTypeEnum here and in the sale return part bring Enum.Format into
+    ''' scope; a member of the form comes first, so their Format calls reach the VB Format.
+    ''' </summary>
+    Private Shared Function Format(ByVal Expression As Object, Optional ByVal Style As String = "") As String
+        Return Strings.Format(Expression, Style)
+    End Function
+
+    ''' <summary>
     ''' Writes one purchase voucher per header row in the chosen date range to fileNumber2 as XML.
     ''' Each voucher carries party details, address, bill allocations, tax ledgers, expense ledgers
     ''' and stock entries, and progress is shown on lblStatus and ProgressBar1.

@@ -1292,4 +1292,15 @@ ExitLine:
 
 #End Region
 
+    ''' <summary>
+    ''' 3 lets the stock journal and production imports create a missing material centre or bill
+    ''' of material in the target, as the other voucher imports create their masters.
+    ''' </summary>
+    Dim P_ImportType As Integer = 3
+
+    ''' <summary>Shows the save's progress, in percent, in ProgressBar2.</summary>
+    Private Sub DisplayProgress(ByVal P_Percent As Integer)
+        ProgressBar2.Value = P_Percent
+    End Sub
+
 End Class

@@ -1253,4 +1253,9 @@ FormatError:
         SaveLog(P_VchName, udtSaleVchHdr.VchDate, udtSaleVchHdr.Vchno, ErrorMsg)
     End Sub
 
+    ''' <summary>Shows the save's progress, in percent, in ProgressBar2.</summary>
+    Private Sub ReportProgress(ByVal P_Percent As Integer)
+        DisplayProgress(P_Percent)
+    End Sub
+
 End Class

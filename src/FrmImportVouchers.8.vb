@@ -5,6 +5,7 @@ Partial Public Class FrmImportVouchers
 
     Dim CompInfo As DEN21.CompanyInfo.udtCompanyInfo
     Dim M_Quit As Boolean
+    Dim DefDateFormat As String = "dd-MM-yyyy"
 
     Private Function getOrderChallanRefCode(ByVal P_ItemCode, ByVal P_refNo, ByVal P_RecType, ByVal P_AdjRecType) As Long
 
@@ -70,6 +71,73 @@ Partial Public Class FrmImportVouchers
 
         ListBox1.Items.Add(mVchType & " ! " & mStrDate & " ! " & mVoucherNo & " ! " & Status)
 
+    End Sub
+
+    ''' <summary>
+    ''' Imports the ticked voucher types into the target company, day by day from the start date to
+    ''' the end date, each day's types in the order of the boxes. A confirmed quit stops it; the
+    ''' connections are then closed and the form closes, leaving FrmErrorList to show the run's log.
+    ''' </summary>
+    Private Sub CmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdSave.Click
+        On Error Resume Next
+        Dim Boxes() As CheckBox = {CheckBoxInv1, CheckBoxInv2, CheckBoxInv3, CheckBoxInv4, CheckBoxInv5, CheckBoxInv6, CheckBoxInv7, CheckBoxInv8, CheckBoxInv9, _
+                                   CheckBoxAcc1, CheckBoxAcc2, CheckBoxAcc3, CheckBoxAcc4, CheckBoxAcc5, CheckBoxAcc6, CheckBoxOrd1, CheckBoxOrd2, CheckBoxOrd3, CheckBoxOrd4}
+        If Boxes.Any(Function(Box) Box.Checked) = False Then
+            MsgBox("Please Select Any Voucher To Import !", MsgBoxStyle.Critical, "")
+            Exit Sub
+        End If
+
+        M_Quit = False
+        M_DirectQuit = False
+        CmdSave.Enabled = False
+        lblStatus.Visible = True
+        lblStatus.Text = "Please Wait While Checking Vouchers"
+        System.Windows.Forms.Application.DoEvents()
+
+        Dim C_MC As New DEN21.MasterConfig
+        Dim ModelName As String = "SQL_Model"
+        ' A DbType of 1 selects Acc_Model; any other value selects SQL_Model.
+        If Dollar_Comp_Dets.DbType = 1 Then ModelName = "Acc_Model"
+        Dim InValMSG As String = C_MC.ActivateAddOn(DollarConn_ConnectionString, DollarDBConn_ConnectionString, ModelName)
+        If InValMSG <> "Sucess" Then
+            CmdSave.Enabled = True
+            lblStatus.Visible = False
+            MsgBox(InValMSG, MsgBoxStyle.Critical, "Can't Open Dollar Company")
+            Exit Sub
+        End If
+        Dim ConfigInfo As New DEN21.ConfigurationInfo
+        UdtActConfig = ConfigInfo.LoadConfigAccount()
+        UdtInvConfig = ConfigInfo.LoadConfigInventory()
+
+        ' Every voucher series of the source company (master type 23), as the comma-separated list
+        ' LoadVouchersFromBusy puts in its In list; -1 keeps the list from being empty.
+        Dim CmdSeries As New ADODB.Command
+        Dim RsSeries As ADODB.Recordset
+        CmdSeries.ActiveConnection = BusyConn
+        CmdSeries.CommandText = "Select Code From Master1 Where MasterType=?"
+        RsSeries = CmdSeries.Execute(Nothing, 23)
+        SeriesCodeAllowed = "-1"
+        Do While RsSeries.EOF = False
+            SeriesCodeAllowed = SeriesCodeAllowed & "," & RsSeries.Fields("Code").Value
+            RsSeries.MoveNext()
+        Loop
+
+        ProgressBar1.Visible = True
+        ListBox1.Items.Clear()
+        Dim DayNo As Long
+        For DayNo = 0 To DateDiff(DateInterval.Day, CDate(txtStartDate.Text), CDate(txtEndDate.Text))
+            For Each Box As CheckBox In Boxes
+                If Box.Checked = True Then LoadVouchersFromBusy(Box.Tag, Box.Text, "-1", Format(DateAdd(DateInterval.Day, DayNo, CDate(txtStartDate.Text)), "dd-MM-yyyy"))
+                If QuitProcess() = True Then GoTo EndImport
+            Next
+        Next
+
+EndImport:
+        BusyConn.Close()
+        DollarConn.Close()
+        C_MC.DeActivateAddOn()
+        FrmErrorList.P_Type = 2
+        Me.Close()
     End Sub
 
     ''' <summary>

@@ -57,7 +57,7 @@ Partial Public Class FrmImportVouchers
     Friend WithEvents CheckReGen As System.Windows.Forms.CheckBox
     Friend WithEvents ChBoxFifoJob As System.Windows.Forms.CheckBox
 
-    Private Sub FrmImportVouchers_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub FrmImportVouchers_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If (e.KeyCode = Keys.Escape) Then
             ' While the progress bar is visible, Escape only raises M_Quit and shows no dialog;
             ' the prompt comes from QuitProcess.
@@ -79,6 +79,8 @@ Partial Public Class FrmImportVouchers
             CmdSelectAll_CheckedChanged(sender, e)
         End If
     End Sub
+
+    Dim M_DirectQuit As Boolean
 
     ''' <summary>
     ''' Returns False unless a quit was requested. Once confirmed, M_DirectQuit makes later calls
@@ -103,7 +105,7 @@ Partial Public Class FrmImportVouchers
         End If
     End Function
 
-    Private Sub FrmImportVouchers_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FrmImportVouchers_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Any failing step here is skipped, so the form still opens with whatever was set.
         On Error Resume Next
         TopPicture.Width = Me.Width
@@ -126,6 +128,21 @@ Partial Public Class FrmImportVouchers
         txtStartDate.Focus()
         txtStartDate.SelectionLength = 0
 
+    End Sub
+
+    ''' <summary>
+    ''' Enter completes the typed date from the financial year's start date and moves to the next
+    ''' control.
+    ''' </summary>
+    Private Sub txtKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        If e.KeyCode = Keys.Enter Then
+            sender.Text = getDefDate(VB.Format(Publicvariables.Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy"), sender.Text)
+            Me.SelectNextControl(sender, True, True, True, True)
+        End If
+    End Sub
+
+    Private Sub txt_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+        sender.SelectAll()
     End Sub
 
     ''' <summary>

@@ -4,12 +4,19 @@ Imports System.IO
 
 Module StartModule
     ''' <summary>
-    ''' Opens the source, target and tool-log companies named in App.config and runs the screen.
+    ''' Opens the source, target and tool-log companies named in App.config, runs the screen (the
+    ''' voucher import when given the argument vouchers, else the masters screen), then
+    ''' shows the run log when the screen set FrmErrorList.P_Type.
     ''' </summary>
     Public Sub Main()
         LoadSettings(ConfigurationManager.AppSettings)
         OpenConnections()
-        Console.WriteLine("Connections opened; the screens are not in the build yet.")
+        If Command() = "vouchers" Then
+            Application.Run(New FrmImportVouchers)
+        Else
+            Application.Run(New FrmImportMasters)
+        End If
+        If FrmErrorList.P_Type <> 0 Then FrmErrorList.ShowDialog()
     End Sub
 
     Public Sub LoadSettings(ByVal S As NameValueCollection)

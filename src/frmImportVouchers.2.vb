@@ -97,8 +97,8 @@ Partial Public Class FrmImportVouchers
         BusStartDate = ""
         BusEndDate = ""
         ' Start and end both come from the same Datefilter, so the range covers one day.
-        BusStartDate = GetDateString(Datefilter)
-        BusEndDate = GetDateString(Datefilter)
+        BusStartDate = GetDateQrySTrDollar(Datefilter)
+        BusEndDate = GetDateQrySTrDollar(Datefilter)
 
         If RadioButton2.Checked = True Then
             datequery = ""

@@ -54,6 +54,7 @@ Public Class InventryVoucherUDT
         Public GridInfoWorkOrder() As TranInvBodyDetails
         Public GridBSInfo() As TranBSDetails
         Public GridAccInfo() As Object
+        Public udtMasterOpnDetails() As BillRefDetails
     End Structure
 
     Public Structure TransportDetails
@@ -144,6 +145,18 @@ Public Class InventryVoucherUDT
         Public Desc9 As String
         Public Desc10 As String
         Public udtVchItemMCBinRef() As udtVchItemMCBin
+        Public udtVchItemRef() As ItemRefDetails
+    End Structure
+
+    ''' <summary>An order or challan an item row is made against.</summary>
+    Public Structure ItemRefDetails
+        Public SrNo As Integer
+        Public RefCode As Long
+        Public RefNo As String
+        Public RecType As Integer
+        Public AdjRecType As Integer
+        Public MainQty As Double
+        Public AltQty As Double
     End Structure
 
     ''' <summary>The part of an item row in one material centre and bin, with its detail rows.</summary>

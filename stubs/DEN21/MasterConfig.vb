@@ -4,7 +4,7 @@
 ' Masters the program creates get codes above 5000 (codes under 5000 are the target's own). Besides
 ' Code, MasterType, Name, Alias, PrintName and ParentGrp (the group, or the material centre's group),
 ' each kind keeps these fields in these Master1 columns:
-'   account (2)        B1 MultiCurrency, B2 BillByBill, B4 EnableBudget, B6 MaintainCr, I1 CreditDayPur,
+'   account (2)        B1 BillByBill, B2 MultiCurrency, B4 EnableBudget, B6 MaintainCr, I1 CreditDayPur,
 '                      I2 CreditDaySale, D1 MaxCrLmt, CM3 salesman, CM6/CM7 default sale/purchase type,
 '                      C2 ChequeName
 '   item group (5)     C2 HSNCode, CM5 TaxCate
@@ -114,7 +114,7 @@ Partial Public Class MasterConfig
 
     Public Function SetAccountMaster(ByVal M As udtMasterAcc, ByVal UserName As String) As String
         Return SaveMaster(2, M.MasterCode, M.Name, M.AliasName, M.PrintName, M.UnderGrp,
-                          "B1", M.MultiCurrency, "B2", M.BillByBill, "B4", M.EnableBudget, "B6", M.MaintainCr,
+                          "B1", M.BillByBill, "B2", M.MultiCurrency, "B4", M.EnableBudget, "B6", M.MaintainCr,
                           "I1", M.CreditDayPur, "I2", M.CreditDaySale, "D1", M.MaxCrLmt, "CM3", M.udtSalemanDetails.SalesmanName1,
                           "CM6", M.DefaultSaleType, "CM7", M.DefaultPurcType, "C2", M.ChequeName)
     End Function
@@ -261,8 +261,8 @@ Partial Public Class MasterConfig
         M.AliasName = Value(Rs, "Alias")
         M.PrintName = Value(Rs, "PrintName")
         M.UnderGrp = Value(Rs, "ParentGrp")
-        M.MultiCurrency = Value(Rs, "B1")
-        M.BillByBill = Value(Rs, "B2")
+        M.MultiCurrency = Value(Rs, "B2")
+        M.BillByBill = Value(Rs, "B1")
         M.EnableBudget = Value(Rs, "B4")
         M.MaintainCr = Value(Rs, "B6")
         M.CreditDayPur = Value(Rs, "I1")

@@ -97,6 +97,7 @@ INSERT INTO Master1 (Code, MasterType, Name, ParentGrp, I1, PrintName) VALUES (2
 INSERT INTO Master1 (Code, MasterType, Name, ParentGrp, I1, PrintName) VALUES (2317, 23, 'S-Debit Note', 0, 17, 'S-Debit Note');
 INSERT INTO Master1 (Code, MasterType, Name, ParentGrp, I1, PrintName) VALUES (2318, 23, 'S-Credit Note', 0, 18, 'S-Credit Note');
 INSERT INTO Master1 (Code, MasterType, Name, ParentGrp, I1, PrintName) VALUES (2319, 23, 'S-Payment', 0, 19, 'S-Payment');
+INSERT INTO Master1 (Code, MasterType, Name, ParentGrp, I1, PrintName) VALUES (2312, 23, 'S-Sales Order', 0, 12, 'S-Sales Order');
 INSERT INTO Config (RecType, Type, PricingMode, PricingModeForPurc) VALUES (5, 0, 0, 0);
 INSERT INTO Tran1 (VchCode, VchType, Date, Dated, VchNo, AutoVchNo, VchSeriesCode, SeriesCode, Stamp, MasterCode1, MasterCode2, CM1, CM2, CM6, VchAmtBaseCur, Amount, V1, V2, V3, Narration1, StockUpdationDate) VALUES (101, 9, '2024-04-03', '2024-04-03', '1', 1, 2309, 2309, 101, 1205, 1202, 1711, 1801, 1202, 926, 926, 1205, 'L/GST-ItemWise', 1801, 'Goods sold to Ram''s Traders', '2024-04-03');
 INSERT INTO Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value1, ShortNar) VALUES (101, 9, '2024-04-03', '2024-04-03', '1', 1, 1, 0, 1205, -926, 'Goods sold to Ram''s Traders');
@@ -301,3 +302,4 @@ INSERT INTO Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType
 INSERT INTO Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, MasterCode2, CM3, Value1, Value2, Value3, D2, D3, D4, D5, V1, V2, V3, V137, V149) VALUES (222, 6, '2024-04-17', '2024-04-17', '2', 1002, 2, 1, 1402, 1711, 1501, -10, -0.1, 50, 5, 500, 5, 50, 10, 5, 50, 1501, 1501);
 INSERT INTO Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, MasterCode2, CM3, Value1, Value2, Value3, D2, D3, D4, D5, V1, V2, V3, V137, V149) VALUES (222, 6, '2024-04-17', '2024-04-17', '2', 1003, 2, 1, 1403, 1711, 1503, -2.5, -2.5, 150, 60, 60, 60, 150, 2.5, 60, 150, 1503, 1503);
 INSERT INTO VchOtherInfo (VchCode, Narration1) VALUES (222, 'Widget production run 2');
+INSERT INTO Tran1 (VchCode, VchType, Date, Dated, VchNo, AutoVchNo, VchSeriesCode, SeriesCode, Stamp, MasterCode1, MasterCode2, CM1, CM2, VchAmtBaseCur, Amount, Narration1, StockUpdationDate) VALUES (231, 12, '2024-04-14', '2024-04-14', '1', 1, 2312, 2312, 231, 1205, 1202, 1711, 1801, 500, 500, 'Order in a series the target lacks', '2024-04-14');

@@ -1,0 +1,124 @@
+Imports System.Windows.Forms
+Imports System.Xml.Linq
+
+''' <summary>
+''' Drives FrmImportMasters as the start builds and shows it, on fresh sample companies.
+''' </summary>
+Public Class FrmImportMastersTests
+    Implements IDisposable
+    Private ReadOnly Folder As String
+    Private ReadOnly Form As New FrmImportMasters
+
+    Public Sub New()
+        Folder = SampleCompanies.OpenFreshSamples() & Path.DirectorySeparatorChar
+        Form.Show()
+    End Sub
+
+    ''' <summary>The screen's buttons set MasterCreateModule's import flags; other tests expect the default.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.Dispose()
+        ImportNewMasterOnly = False
+    End Sub
+
+    ''' <summary>The AMOUNT of each VOUCHER's first ledger entry, by voucher type.</summary>
+    Private Shared Function FirstAmounts(ByVal DayBook As XDocument, ByVal VchType As String) As Double()
+        Return (From V In DayBook.Descendants("VOUCHER") Where V.@VCHTYPE = VchType
+                Select CDbl(V.Element("LEDGERENTRIES.LIST").Element("AMOUNT").Value)).ToArray
+    End Function
+
+    <Fact>
+    Public Sub CmdSaveWritesTheTickedMastersWithParentsLessWhatTheSkipBoxesDrop()
+        Form.txtDataDirectory.Text = Folder
+        For Each Box In {Form.CheckBox1, Form.CheckBox2, Form.CheckBox3, Form.CheckBox4, Form.SkipACAlias, Form.SkipACOPBal}
+            Box.Checked = True
+        Next
+        Form.Button2.Tag = "1205,1207"
+        Form.CmdSave.PerformClick()
+
+        Dim Xml = XDocument.Load(Folder & "Master.xml")
+        Dim Entry = Function(Tag As String, Name As String) Xml.Descendants(Tag).Single(Function(E) E.@NAME = Name)
+        Dim Names = Function(E As XElement) E.Element("NAME.LIST").Elements("NAME").Select(Function(N) N.Value).ToArray
+        Assert.Equal("Sundry Debtors", Entry("GROUP", "Delhi Debtors").Element("PARENT").Value)
+        Assert.Equal({"Delhi Debtors"}, Names(Entry("GROUP", "Delhi Debtors")))
+        Assert.Equal({"Ram s Traders", "Sharma Suppliers"}, Xml.Descendants("LEDGER").Select(Function(E) E.@NAME))
+        Assert.Equal("Delhi Debtors", Entry("LEDGER", "Ram s Traders").Element("PARENT").Value)
+        Assert.Equal({"Ram s Traders"}, Names(Entry("LEDGER", "Ram s Traders")))
+        Assert.Empty(Xml.Descendants("OPENINGBALANCE").Where(Function(E) E.Parent.Name = "LEDGER"))
+        Assert.Equal("Hardware", Entry("STOCKGROUP", "Hardware").@NAME)
+        Dim Bolt = Entry("STOCKITEM", "Steel Bolt")
+        Assert.Equal({"Steel Bolt", "SB-01"}, Names(Bolt))
+        Assert.Equal({"Hardware", "Pcs", "200 Pcs", "-8000"}, {"PARENT", "BASEUNITS", "OPENINGBALANCE", "OPENINGVALUE"}.Select(Function(T) Bolt.Element(T).Value))
+        Assert.Equal("Pcs", Bolt.ElementsBeforeSelf("UNIT").Single.@NAME)
+    End Sub
+
+    <Fact>
+    Public Sub CmdSaveInvVoucherWritesTheSalesPurchasesAndReturnsWithTheirAmounts()
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = "01-04-2024"
+        Form.txtEndDateInv.Text = "30-04-2024"
+        For Each Box In {Form.CheckSaleInv, Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv}
+            Box.Checked = True
+        Next
+        Form.CmdSaveInvVoucher.PerformClick()
+
+        Dim DayBook = XDocument.Load(Folder & "DayBook.xml")
+        Assert.Equal({-926.0, -2360.0}, FirstAmounts(DayBook, "Sales"))
+        Assert.Equal({8080.0, 3150.0}, FirstAmounts(DayBook, "Purchase"))
+        Assert.Equal({118.0, 472.0}, FirstAmounts(DayBook, "Credit Note"))
+        Assert.Equal({-472.0, -295.0}, FirstAmounts(DayBook, "Debit Note"))
+        Dim Sale = DayBook.Descendants("VOUCHER").First(Function(V) V.@VCHTYPE = "Sales")
+        Assert.Equal(0.0, Sale.Descendants("AMOUNT").Where(Function(A) A.Parent.Name = "LEDGERENTRIES.LIST" Or A.Parent.Name = "ACCOUNTINGALLOCATIONS.LIST").Sum(Function(A) CDbl(A.Value)))
+        Assert.Equal({"Steel Bolt", "Steel Nut"}, Sale.Descendants("STOCKITEMNAME").Select(Function(N) N.Value))
+        Assert.Equal("-926", Sale.Element("LEDGERENTRIES.LIST").Element("BILLALLOCATIONS.LIST").Element("AMOUNT").Value)
+    End Sub
+
+    <Fact>
+    Public Sub CmdSaveAccVoucherWritesTheTickedTypesWithBalancedEntries()
+        Form.txtDataACCVCH.Text = Folder
+        Form.txtStartDate.Text = "01-04-2024"
+        Form.txtEndDate.Text = "30-04-2024"
+        For Each Box In {Form.VPayment, Form.VJournal, Form.CheckSaleAcc}
+            Box.Checked = True
+        Next
+        Form.CmdSaveAccVoucher.PerformClick()
+
+        Dim Vouchers = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").ToArray
+        Assert.Equal({"Payment", "Payment", "Journal", "Journal", "Sales", "Sales"}, Vouchers.Select(Function(V) V.@VCHTYPE))
+        For Each V In Vouchers
+            Assert.Equal(0.0, V.Descendants("AMOUNT").Sum(Function(A) CDbl(A.Value)), 6)
+            Assert.All(V.Elements("LEDGERENTRIES.LIST"), Sub(L) Assert.Equal(CDbl(L.Element("AMOUNT").Value) < 0, L.Element("ISDEEMEDPOSITIVE").Value = "Yes"))
+        Next
+        Assert.Equal({"Ram s Traders", "Sales", "Freight Charges", "CGST Output", "SGST Output"}, Vouchers(4).Descendants("LEDGERNAME").Select(Function(N) N.Value))
+    End Sub
+
+    <Fact>
+    Public Sub CmdMismatchLogsHowTheBusyAndDollarSampleMastersDiffer()
+        DollarConn.Execute("Insert Into Master1 (Code, MasterType, Name, ParentGrp, PrintName) Values (6001, 1, 'Busy', 102, 'Busy')")
+        DollarConn.Execute("Insert Into Master1 (Code, MasterType, Name, ParentGrp, PrintName) Values (6002, 1, 'Dollar', 103, 'Dollar')")
+        Dim Log = Path.Combine(Path.GetDirectoryName(GetType(FrmImportMasters).Assembly.Location), "Compare_Master_Log.txt")
+        File.Delete(Log)
+        For Press = 1 To 11
+            GetType(Form).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, {New KeyEventArgs(Keys.F7)})
+        Next
+        Form.CheckBox1.Checked = True
+        Form.CmdMismatch.PerformClick()
+
+        Dim Lines = File.ReadAllLines(Log)
+        Assert.Contains(Lines, Function(L) L.StartsWith("Account Group") And L.Contains("ParentGrp   |    102   |     103"))
+        Assert.Contains(Lines, Function(L) L.StartsWith("Account Group") And L.Contains("PrintName   |    Busy   |     Dollar"))
+    End Sub
+
+    <Fact>
+    Public Sub LoadMastersFromBusyPutsATypesMastersIntoTheTarget()
+        Assert.Equal("Sucess", New DEN21.MasterConfig().ActivateAddOn(DollarConn_ConnectionString, DollarDBConn_ConnectionString, "Acc_Model"))
+        Form.LoadMastersFromBusy(BusyMasterTypeEnum.Items, "Item")
+
+        Dim Items = DollarConn.Execute("Select Item.Name, Grp.Name, Unit.Name From Master1 Item, Master1 Grp, Master1 Unit Where Item.MasterType = 6 and Grp.Code = Item.ParentGrp and Unit.Code = Item.CM1 Order By Item.Name")
+        Dim Found As New List(Of String)
+        Do Until Items.EOF
+            Found.Add(Items.Fields(0).Value & "/" & Items.Fields(1).Value & "/" & Items.Fields(2).Value)
+            Items.MoveNext()
+        Loop
+        Assert.Equal({"Iron Sheet/Hardware/Kgs", "Steel Bolt/Hardware/Pcs", "Steel Nut/Hardware/Pcs", "Widget/Finished Goods/Pcs"}, Found)
+    End Sub
+End Class
