@@ -545,7 +545,7 @@ EndCompare:
         ' The loop runs over the 'Dollar' records; RsTemp is moved in step with it.
         Do Until RsBusy.EOF
             FoundMismatch = False
-            For iNumber = 1 To RsTemp.Fields.Count
+            For iNumber = 1 To RsTemp.Fields.Count - 1
                 If RsTemp.Fields(iNumber).Value <> RsBusy.Fields(iNumber).Value Then
                     BusyValue = ""
                     DollarValue = ""
