@@ -166,14 +166,18 @@ Partial Public Class FrmImportMasters
     End Sub
 
     ''' <summary>
-    ''' Unchecking or checking always hides the list and its button first. Here nothing shows them
-    ''' again.
+    ''' Unchecking or checking always hides the list and its button first; checking shows the list
+    ''' again, and the button when the list still reads "Selected Master".
     ''' </summary>
     Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         On Error Resume Next
         Button1.Visible = False
         ListAGrp.Visible = False
         If CheckBox1.Checked = True Then
+            ListAGrp.Visible = True
+            If ListAGrp.Text.ToString = "Selected Master" Then
+                Button1.Visible = True
+            End If
         End If
     End Sub
 
@@ -182,6 +186,10 @@ Partial Public Class FrmImportMasters
         Button2.Visible = False
         ListACC.Visible = False
         If CheckBox2.Checked = True Then
+            ListACC.Visible = True
+            If ListACC.Text.ToString = "Selected Master" Then
+                Button2.Visible = True
+            End If
         End If
     End Sub
 
@@ -190,6 +198,10 @@ Partial Public Class FrmImportMasters
         Button3.Visible = False
         ListIGrp.Visible = False
         If CheckBox3.Checked = True Then
+            ListIGrp.Visible = True
+            If ListIGrp.Text.ToString = "Selected Master" Then
+                Button3.Visible = True
+            End If
         End If
     End Sub
 
@@ -198,6 +210,10 @@ Partial Public Class FrmImportMasters
         Button4.Visible = False
         ListItem.Visible = False
         If CheckBox4.Checked = True Then
+            ListItem.Visible = True
+            If ListItem.Text.ToString = "Selected Master" Then
+                Button4.Visible = True
+            End If
         End If
     End Sub
 
@@ -205,8 +221,7 @@ Partial Public Class FrmImportMasters
         On Error Resume Next
         Button5.Visible = False
         ListItemUnit.Visible = False
-        ' Only this handler re-shows its list when checked. The button comes back only if the list
-        ' still reads "Selected Master".
+        ' The button comes back only if the list still reads "Selected Master".
         If CheckBox5.Checked = True Then
             ListItemUnit.Visible = True
             If ListItemUnit.Text.ToString = "Selected Master" Then

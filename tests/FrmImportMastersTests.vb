@@ -109,6 +109,19 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
+    Public Sub PickedMastersAreKeptInTheButtonsTag()
+        Form.Button2.Tag = "1205"
+        Form.CheckBox2.Checked = True
+        Form.ListACC.SelectedItem = "Selected Master"
+        WhenShown(Of FrmSelectedMaster)(Sub(Dialog)
+                                            Dialog.ListMasters.Items.Cast(Of ListViewItem).First(Function(Row) Row.Tag = "1207").Checked = True
+                                            Dialog.CmdOK.PerformClick()
+                                        End Sub)
+        Form.Button2.PerformClick()
+        Assert.Equal("1205,1207", Form.Button2.Tag)
+    End Sub
+
+    <Fact>
     Public Sub LoadMastersFromBusyPutsATypesMastersIntoTheTarget()
         Assert.Equal("Sucess", New DEN21.MasterConfig().ActivateAddOn(DollarConn_ConnectionString, DollarDBConn_ConnectionString, "Acc_Model"))
         Form.LoadMastersFromBusy(BusyMasterTypeEnum.Items, "Item")

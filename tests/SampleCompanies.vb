@@ -28,6 +28,16 @@ Module SampleCompanies
         Return Folder
     End Function
 
+    ''' <summary>Once a modal dialog of type T shows, hands it to Answer.</summary>
+    Public Sub WhenShown(Of T As Form)(ByVal Answer As Action(Of T))
+        Dim Tick As New Timer With {.Interval = 50}
+        AddHandler Tick.Tick, Sub()
+                                  Dim Dialog = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(F) F.Modal And F.Visible)
+                                  If Dialog IsNot Nothing Then Tick.Stop() : Answer(Dialog)
+                              End Sub
+        Tick.Start()
+    End Sub
+
     Private Function SamplePath(ByVal Name As String) As String
         Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples", Name)
     End Function
