@@ -852,7 +852,7 @@ Partial Public Class FrmImportMasters
                                     Print(fileNumber2, "<LEDGERNAME>purchase</LEDGERNAME>")
                                 End If
                                 Print(fileNumber2, "<GSTCLASS/>")
-                                If CTN_Name = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Series, 1)) = "L" Then
+                                If CTN_Name = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Name, 1)) = "L" Then
                                     Print(fileNumber2, "<GSTOVRDNNATURE>Sales Taxable</GSTOVRDNNATURE>")
                                 Else
                                     Print(fileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
@@ -930,9 +930,9 @@ Partial Public Class FrmImportMasters
                         If RST15.State = 1 Then RST15.Close()
                         RST15.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_vchcode & "", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
-                        ' When CM6 is zero or less, this allocation carries no LEDGERNAME. The two
-                        ' layouts above write the same name either way.
                         If RST15.Fields("CM6").Value > 0 Then
+                            Print(fileNumber2, "<LEDGERNAME>purchase</LEDGERNAME>")
+                        Else
                             Print(fileNumber2, "<LEDGERNAME>purchase</LEDGERNAME>")
                         End If
                         Print(fileNumber2, "<GSTCLASS/>")

@@ -440,10 +440,10 @@ Partial Public Class FrmImportMasters
                         Else
 
                             ' This branch is taken when sgstTotal is zero or negative, or the type
-                            ' is I/GST-TaxIncl. The IGST entry takes its amount from the CgstTotal
+                            ' is I/GST-TaxIncl. The IGST entry takes its amount from the IGSTTotal
                             ' column. Cess and surcharge are written only inside this check, so a
-                            ' zero CgstTotal suppresses them as well.
-                            If CDbl(Rst_GST.Fields!CgstTotal.Value) > 0 Then
+                            ' zero IGSTTotal suppresses them as well.
+                            If CDbl(Rst_GST.Fields!IGSTTotal.Value) > 0 Then
                                 ''************************************************IGST default
                                 Print(FileNumber2, "<LEDGERENTRIES.LIST>")
                                 Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
@@ -458,8 +458,8 @@ Partial Public Class FrmImportMasters
                                 Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                                 Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                                Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!CgstTotal.Value) * 1 & "</AMOUNT>")
-                                Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!CgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
+                                Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!IGSTTotal.Value) * 1 & "</AMOUNT>")
+                                Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!IGSTTotal.Value) * 1 & "</VATEXPAMOUNT>")
 
                                 Print(FileNumber2, "</LEDGERENTRIES.LIST>")
 
@@ -532,8 +532,8 @@ Partial Public Class FrmImportMasters
                         Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                         Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                        Print(FileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!Value1.Value, 2) & "</AMOUNT>")
-                        Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!Value1.Value, 2) & "</VATEXPAMOUNT>")
+                        Print(FileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</AMOUNT>")
+                        Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
                         Print(FileNumber2, "</LEDGERENTRIES.LIST>")
                     Else
@@ -549,8 +549,8 @@ Partial Public Class FrmImportMasters
                         Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                         Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                         Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                        Print(FileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!Value1.Value, 2) & "</AMOUNT>")
-                        Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!Value1.Value, 2) & "</VATEXPAMOUNT>")
+                        Print(FileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</AMOUNT>")
+                        Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
                         Print(FileNumber2, "</LEDGERENTRIES.LIST>")
                     End If
@@ -679,10 +679,9 @@ gkm:
 
                             End If
                             Print(FileNumber2, "<GSTCLASS/>")
-                            ' This test looks at the first letter of the item name in CTN_Name,
-                            ' not the series. Any item whose name starts with L or l gets Purchase
-                            ' Taxable, even on the I/GST-TaxIncl. series.
-                            If CTN_Series = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Name, 1)) = "L" Then
+                            ' A tax-type name starting with L is written as Purchase Taxable; any
+                            ' other name is written as interstate.
+                            If CTN_Series = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Series, 1)) = "L" Then
                                 Print(FileNumber2, "<GSTOVRDNNATURE>Purchase Taxable</GSTOVRDNNATURE>")
                             Else
                                 Print(FileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
@@ -775,7 +774,9 @@ gkm:
                             End If
                             Print(FileNumber2, "<GSTCLASS/>")
                             If CTN_Series = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Series, 1)) = "L" Then
+                                Print(FileNumber2, "<GSTOVRDNNATURE>Purchase Taxable</GSTOVRDNNATURE>")
                             Else
+                                Print(FileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
                             End If
                             Print(FileNumber2, "<ISDEEMEDPOSITIVE>NO</ISDEEMEDPOSITIVE>")
                             Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")

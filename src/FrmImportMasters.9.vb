@@ -216,7 +216,6 @@ Partial Public Class FrmImportMasters
 
                 Print(fileNumber2, "<ISPARTYLEDGER>YES</ISPARTYLEDGER>")
                 Print(fileNumber2, "<ISCAPVATTAXALTERED>NO</ISCAPVATTAXALTERED>")
-                Print(fileNumber2, "<ISPARTYLEDGER>NO</ISPARTYLEDGER>")
                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>YES</ISLASTDEEMEDPOSITIVE>")
                 Print(fileNumber2, "<ISCAPVATNOTCLAIMED>NO</ISCAPVATNOTCLAIMED>")
 
@@ -364,7 +363,7 @@ Partial Public Class FrmImportMasters
 
                             ' Inside this block, Central-ItemWise writes an IGST line from
                             ' IGSTTotal and every other type writes an SGST line. The Else branch
-                            ' handles I/GST-ItemWise, which writes IGST from sgstTotal.
+                            ' handles I/GST-ItemWise, which writes IGST from IGSTTotal as well.
                             If V_ItemName <> "I/GST-ItemWise" Then
                                 If V_ItemName <> "Central-ItemWise" Then
                                     Print(fileNumber2, "<LEDGERENTRIES.LIST>")
@@ -416,9 +415,9 @@ Partial Public Class FrmImportMasters
                                     Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                     Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                                     Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                                    Print(fileNumber2, "<AMOUNT>" & Rst2.Fields("sgstTotal").Value * -1 & "</AMOUNT>")
+                                    Print(fileNumber2, "<AMOUNT>" & Rst2.Fields("IGSTTotal").Value * -1 & "</AMOUNT>")
 
-                                    Print(fileNumber2, "<VATEXPAMOUNT>" & Rst2.Fields("sgstTotal").Value & "</VATEXPAMOUNT>")
+                                    Print(fileNumber2, "<VATEXPAMOUNT>" & Rst2.Fields("IGSTTotal").Value & "</VATEXPAMOUNT>")
                                     Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                                 End If
                             End If
@@ -466,9 +465,6 @@ Partial Public Class FrmImportMasters
                         End If
 
                     Else
-                        ' The inner test at the next CgstTotal check repeats this one. So whenever
-                        ' an IGST line is written here, a Cess line carrying the same CgstTotal
-                        ' follows it.
                         If Rst2.Fields("CgstTotal").Value > 0 Then
                             Print(fileNumber2, "<LEDGERENTRIES.LIST>")
                             Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
@@ -487,7 +483,7 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<VATEXPAMOUNT>" & Rst2.Fields("CgstTotal").Value & "</VATEXPAMOUNT>")
 
                             Print(fileNumber2, "</LEDGERENTRIES.LIST>")
-                            If Rst2.Fields("CgstTotal").Value > 0 Then
+                            If Rst2.Fields("CessTotal").Value > 0 Then
                                 Print(fileNumber2, "<LEDGERENTRIES.LIST>")
                                 Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
                                 Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
@@ -500,9 +496,9 @@ Partial Public Class FrmImportMasters
                                 Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                                 Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                                Print(fileNumber2, "<AMOUNT>" & Rst2.Fields("CgstTotal").Value * -1 & "</AMOUNT>")
+                                Print(fileNumber2, "<AMOUNT>" & Rst2.Fields("CessTotal").Value * -1 & "</AMOUNT>")
 
-                                Print(fileNumber2, "<VATEXPAMOUNT>" & Rst2.Fields("CgstTotal").Value & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & Rst2.Fields("CessTotal").Value & "</VATEXPAMOUNT>")
                                 Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
                             If CDbl(Rst2.Fields("VSurchamt").Value) > 0 Then
@@ -539,7 +535,7 @@ Partial Public Class FrmImportMasters
                 If Rst12.RecordCount = 0 Then
                 Else
                     While Rst12.EOF = False
-                        If Rst12.Fields("Value1").Value < 0 Then
+                        If Rst12.Fields("V3").Value < 0 Then
 
                             Print(fileNumber2, "<LEDGERENTRIES.LIST>")
                             Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
@@ -773,7 +769,7 @@ Partial Public Class FrmImportMasters
                     ' rate J * -1 and amount K * -1. The 18% and 5% names use rate J and the raw
                     ' V3. All other names use rate V2 and amount K, with the Sales allocation
                     ' written as K * -1.
-                    If CTN_Name = "L/GST-TaxIncl." Or CTN_Name = "I/GST-TaxIncl." Or CTN_Name = "I/GST-18%" Or CTN_Name = "I/GST-5%" Then
+                    If CTN_Name = "L/GST-TaxIncl." Or CTN_Name = "I/GST-TaxIncl." Or CTN_Name = "I/GST-18%" Or CTN_Name = "L/GST-18%" Or CTN_Name = "I/GST-5%" Then
 
                         If CTN_Name = "L/GST-TaxIncl." Or CTN_Name = "I/GST-TaxIncl." Then
                             Print(fileNumber2, "<ALLINVENTORYENTRIES.LIST>")
@@ -903,12 +899,10 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<LEDGERNAME>" & "Sales" & "</LEDGERNAME>")
 
                             Print(fileNumber2, "<GSTCLASS/>")
-                            ' Both arms write "Sales Taxable", so every line in this branch gets
-                            ' that nature.
                             If CTN_Name = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Name, 1)) = "L" Then
                                 Print(fileNumber2, "<GSTOVRDNNATURE>Sales Taxable</GSTOVRDNNATURE>")
                             Else
-                                Print(fileNumber2, "<GSTOVRDNNATURE>Sales Taxable</GSTOVRDNNATURE>")
+                                Print(fileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
                             End If
                             Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
                             Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")

@@ -99,7 +99,7 @@ Partial Public Class FrmImportMasters
     Dim CTN_Name4 As String
     Dim CTN_Series As String
     Dim CTN_Name99 As String
-    Dim V_TXTDecimal As Long
+    Dim V_TXTDecimal As Long = 2
 
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents RadioButton1 As System.Windows.Forms.RadioButton

@@ -76,10 +76,13 @@ Partial Public Class FrmImportVouchers
         rstJobVch.CursorLocation = CursorLocationEnum.adUseClient
         ' Open balances are grouped per RefCode, JobID and MasterCode1, and groups that sum to
         ' zero are dropped. Ordering by RefCode is what makes the allocation first in, first out.
-        rstJobVch.Open(" Select RefCode,MasterCode1,JobID ,Sum(V1) as mQ,Sum(V2) as AQ  " & _
-                " From VchJobDetails " & _
+        Dim CmdJob As New ADODB.Command
+        CmdJob.ActiveConnection = MyAtConn
+        CmdJob.CommandText = " Select RefCode,MasterCode1,JobID ,Sum(V1) as mQ,Sum(V2) as AQ  " & _
+                " From VchJobDetails Where MasterCode1=? " & _
                 " Group BY RefCode,JobID,MasterCode1 Having  Sum(V1) <>0   " & _
-                " Order By RefCode", MyAtConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                " Order By RefCode"
+        rstJobVch = CmdJob.Execute(Nothing, Itemdata.ItemCode)
 
         ' With no open balances the array is left untouched and nothing is inserted.
         If rstJobVch.RecordCount = 0 Then Exit Sub

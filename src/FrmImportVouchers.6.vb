@@ -74,7 +74,7 @@ Partial Public Class FrmImportVouchers
                 If VchType = 8 Then
                     udtSource.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, 11)
                 Else
-                    udtSource.MatCent = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, 11)
+                    udtSource.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 11)
                 End If
             End If
             ' Party is set again after the auto-create so that it follows the created material
@@ -857,7 +857,7 @@ Partial Public Class FrmImportVouchers
                 If RSGST.State = 1 Then RSGST.Close()
                 RSGST.CursorLocation = CursorLocationEnum.adUseClient
                 RSGST.Open("Select   * From VchGStSumItemWise " & _
-                          "Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & Icount + 1, BusyConn, _
+                          "Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & udtSource.GridInfoConsumed(Icount).SrNo, BusyConn, _
                           CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 If RSGST.RecordCount > 0 Then
                     udtSource.GridInfoConsumed(Icount).AmtBeforeTax = RSTran2.Fields("Value3").Value.ToString
@@ -895,7 +895,7 @@ Partial Public Class FrmImportVouchers
                 If RSItemDesc.State = 1 Then RSItemDesc.Close()
                 RSItemDesc.CursorLocation = CursorLocationEnum.adUseClient
                 RSItemDesc.Open("Select * From ItemDesc " & _
-                                " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & Icount + 1, BusyConn, _
+                                " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & udtSource.GridInfoConsumed(Icount).SrNo, BusyConn, _
                                       CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 If RSItemDesc.RecordCount > 0 Then
 
@@ -1241,9 +1241,8 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridBSInfo(Icount).BSType = UdtBSundry.Type
                 udtSource.GridBSInfo(Icount).BSPerRs = UdtBSundry.BSFedAs
 
-                ' The posting heads come from the sale side of the master for every voucher type.
-                udtSource.GridBSInfo(Icount).AccountPost = UdtBSundry.SaleAccHeadPost
-                udtSource.GridBSInfo(Icount).AccountPartyPost = UdtBSundry.SalePartyHeadPost
+                udtSource.GridBSInfo(Icount).AccountPost = AccountCode
+                udtSource.GridBSInfo(Icount).AccountPartyPost = AccountPartyCode
                 udtSource.GridBSInfo(Icount).BS_NonAffectiveNature = 1
 
                 Icount = Icount + 1

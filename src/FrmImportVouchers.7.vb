@@ -75,7 +75,7 @@ Partial Public Class FrmImportVouchers
                 If VchType = 8 Then
                     udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, 11)
                 Else
-                    udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, 11)
+                    udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 11)
                 End If
 
             End If
@@ -813,9 +813,7 @@ Partial Public Class FrmImportVouchers
 
                 If RsTaxSumm.State = ObjectStateEnum.adStateOpen Then RsTaxSumm.Close()
 
-                ' The GST and description lookups use the position counted from 1, while the
-                ' parameter, serial and batch lookups use SrNo from 1001.
-                RsTaxSumm.Open("Select   * From VchGStSumItemWise Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & iCnt1 + 1, BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                RsTaxSumm.Open("Select   * From VchGStSumItemWise Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & udtSaleVchHdr.GridInfoConsumed(iCnt1).SrNo, BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
 
                 If RsTaxSumm.RecordCount > 0 Then
 
@@ -855,7 +853,7 @@ Partial Public Class FrmImportVouchers
                 Dim RsItmDesc As New Recordset
                 RsItmDesc.CursorLocation = CursorLocationEnum.adUseClient
                 If RsItmDesc.State = ObjectStateEnum.adStateOpen Then RsItmDesc.Close()
-                RsItmDesc.Open("Select * From ItemDesc  Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & iCnt1 + 1, BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, -1)
+                RsItmDesc.Open("Select * From ItemDesc  Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & udtSaleVchHdr.GridInfoConsumed(iCnt1).SrNo, BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, -1)
                 If RsItmDesc.RecordCount > 0 Then
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).Desc1 = RsItmDesc.Fields("Desc1").Value
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).Desc2 = RsItmDesc.Fields("Desc2").Value
@@ -1199,10 +1197,8 @@ Partial Public Class FrmImportVouchers
                 udtSaleVchHdr.GridBSInfo(iCnt1).BSPerRs = udtBSM.BSFedAs
 
 
-                ' AccountPost and AccountPartyPost take the sale-side heads for every voucher
-                ' type.
-                udtSaleVchHdr.GridBSInfo(iCnt1).AccountPost = udtBSM.SaleAccHeadPost
-                udtSaleVchHdr.GridBSInfo(iCnt1).AccountPartyPost = udtBSM.SalePartyHeadPost
+                udtSaleVchHdr.GridBSInfo(iCnt1).AccountPost = BSStockAccPost
+                udtSaleVchHdr.GridBSInfo(iCnt1).AccountPartyPost = BSPartyAccPost
                 udtSaleVchHdr.GridBSInfo(iCnt1).BS_NonAffectiveNature = TranModule.EnumBSNonAffectiveNature.Normal
 
                 iCnt1 = iCnt1 + 1

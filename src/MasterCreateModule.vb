@@ -79,6 +79,7 @@ Module MasterCreateModule
     End Function
     Public Sub InitMasterUdt(ByVal P_MasterType As String, ByVal RS As ADODB.Recordset)
         Last_Master_Created = 0
+        C_MC.AfterSaveMasterCode = 0
         Select Case P_MasterType
             Case 1
                 AddAccountGroup(RS)
@@ -111,6 +112,7 @@ Module MasterCreateModule
 
     Public Sub InitMasterGeneralUdt(ByVal P_MastName As String, ByVal P_MasterType As String)
         Last_Master_Created = 0
+        C_MC.AfterSaveMasterCode = 0
 
         Select Case P_MasterType
             Case 108
@@ -625,8 +627,8 @@ SaveCompoundRaw:
 
         udtMasterItem.SaleCompMarkup = GetStr(P_RS.Fields("C5").Value)
         udtMasterItem.PurCompMarkup = GetStr(P_RS.Fields("C6").Value)
-        If udtMasterItem.SaleCompDis = "" Then udtMasterItem.SaleCompDis = P_RS.Fields("D11").Value
-        If udtMasterItem.PurCompDis = "" Then udtMasterItem.PurCompDis = P_RS.Fields("D17").Value
+        If udtMasterItem.SaleCompMarkup = "" Then udtMasterItem.SaleCompMarkup = P_RS.Fields("D11").Value
+        If udtMasterItem.PurCompMarkup = "" Then udtMasterItem.PurCompMarkup = P_RS.Fields("D17").Value
 
 
         If RSPL.State = 1 Then RSPL.Close()
@@ -707,6 +709,7 @@ SaveCompoundRaw:
        , BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSC.RecordCount > 0 Then
             ReDim udtMasterItem.udtMasterItemMultiPriceList(0 To RSC.RecordCount)
+            i = 0
             Do Until RSC.EOF
                 If RSC.Fields("I2").Value < 125 Then
                     udtMasterItem.udtMasterItemMultiPriceList(i).MasterCode = RSC.Fields("Mastercode").Value

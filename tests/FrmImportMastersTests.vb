@@ -73,6 +73,26 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
+    Public Sub CmdSaveInvVoucherWritesInterstateReturnsWithTheirIgstAndBalanced()
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = "01-04-2024"
+        Form.txtEndDateInv.Text = "31-05-2024"
+        Form.CheckSaIeRtnnv.Checked = True
+        Form.CheckPurcRtnInv.Checked = True
+        Form.CmdSaveInvVoucher.PerformClick()
+
+        Dim DayBook = XDocument.Load(Folder & "DayBook.xml")
+        For Each Return_ In {("Credit Note", "2", -72.0), ("Credit Note", "3", -38.25), ("Debit Note", "2", 45.0), ("Debit Note", "3", 36.09)}
+            Dim V = DayBook.Descendants("VOUCHER").Single(Function(E) E.@VCHTYPE = Return_.Item1 And E.Element("VOUCHERNUMBER").Value = Return_.Item2)
+            Dim Amounts = V.Descendants.Where(Function(E) E.Name = "LEDGERENTRIES.LIST" Or E.Name = "ACCOUNTINGALLOCATIONS.LIST").ToLookup(Function(E) E.Element("LEDGERNAME").Value, Function(E) CDbl(E.Element("AMOUNT").Value))
+            Assert.Equal({Return_.Item3}, Amounts("IGST"))
+            Assert.Equal(0.0, Amounts.SelectMany(Function(A) A).Sum, 6)
+            Assert.Single(V.Element("LEDGERENTRIES.LIST").Elements("ISPARTYLEDGER"))
+            Assert.All(V.Descendants("ACCOUNTINGALLOCATIONS.LIST"), Sub(A) Assert.Equal("Interstate Sales Taxable", A.Element("GSTOVRDNNATURE")?.Value))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CmdSaveAccVoucherWritesTheTickedTypesWithBalancedEntries()
         Form.txtDataACCVCH.Text = Folder
         Form.txtStartDate.Text = "01-04-2024"

@@ -43,6 +43,19 @@ Public Class FrmImportVouchersTests
     End Sub
 
     <Fact>
+    Public Sub MissingMaterialCentresAreCreatedFromTheRightColumn()
+        ' Production in Second Godown, then a transfer from a new centre to it; the target has neither.
+        Value("source.db", "Insert Into Master1 (Code, MasterType, Name, ParentGrp, B1, PrintName) Values (1713, 11, 'Packing Floor', 0, 1, 'Packing Floor')")
+        Value("source.db", "Update Tran1 Set MasterCode1=1712 Where VchCode=221")
+        Value("source.db", "Update Tran1 Set MasterCode1=1713 Where VchCode=201")
+        Import("06-04-2024", "07-04-2024", False, "CheckBoxInv4", "CheckBoxInv5")
+        Const Centre As String = "Select Code From Master1 Where MasterType=11 and Name="
+        Assert.Equal(Value("target.db", Centre & "'Second Godown'"), Value("target.db", "Select MasterCode2 From Tran1 Where ExternalVchId='SRC/6/1/221'"))
+        Assert.Equal(Value("target.db", Centre & "'Packing Floor'"), Value("target.db", "Select MasterCode2 From Tran1 Where ExternalVchId='SRC/5/1/201'"))
+        Assert.Equal(Value("target.db", Centre & "'Second Godown'"), Value("target.db", "Select MasterCode1 From Tran1 Where ExternalVchId='SRC/5/1/201'"))
+    End Sub
+
+    <Fact>
     Public Sub SecondRunSkipsOrOverwrites()
         Const Amount As String = "Select VchAmtBaseCur From Tran1 Where ExternalVchId='SRC/2/1/111'"
         Import("02-04-2024", "02-04-2024", False, "CheckBoxInv1")

@@ -46,6 +46,20 @@ Public Class MasterCreateModuleTests
     End Sub
 
     <Fact>
+    Public Sub CreateMasterAutoGivesTheCodeOfTheMasterItSaved()
+        ' Critical levels at two material centres; the item's support rows also fill its price list.
+        BusyConn.Execute("Insert Into MasterSupport (MasterCode, MasterType, SrNo, I1, CM1, D1) Values (1402, 6, 1, 901, 1711, 5)")
+        BusyConn.Execute("Insert Into MasterSupport (MasterCode, MasterType, SrNo, I1, CM1, D1) Values (1402, 6, 2, 902, 1711, 6)")
+        Dim Code = CreateMasterAuto(1402, 6)
+        Assert.True(Code > 5000)
+        Assert.Equal(Code, CLng(Target("Select Code From Master1 Where MasterType=6 and Name='Steel Nut'")))
+
+        ' States are not imported: a missing one gives 0, not the code of the master saved last.
+        DollarConn.Execute("Delete From Master1 Where MasterType=56 and Name='Delhi'")
+        Assert.Equal(0L, CreateMasterAuto(2211, 56))
+    End Sub
+
+    <Fact>
     Public Sub MastersOfTheTargetProgramAreLeftAlone()
         ModifyExistingMaster = True
         InitMasterUdt(1, Source(1117))
