@@ -52,6 +52,32 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
+    Public Sub CmdSaveStopsWithFrmConfigNotMatchOnlyWhenMoreThanOneSettingDiffers()
+        DollarConn.Execute("Update Config Set Value = '1' Where Name In ('EnableItemLevelMC', 'MaintainBarcode')")
+        Form.txtDataDirectory.Text = Folder
+        Form.CheckBox1.Checked = True
+        Dim Listed As String() = Nothing
+        WhenShown(Of FrmConfigNotMatch)(Sub(Dialog)
+                                            Listed = (From Row As ListViewItem In Dialog.ListConfig.Items Select Row.Text & "=" & Row.SubItems(1).Text & "/" & Row.SubItems(2).Text).ToArray
+                                            Dialog.CmdClose.PerformClick()
+                                        End Sub)
+        Form.CmdSave.PerformClick()
+        Assert.Equal({"EnableItemLevelMC=0/1", "MaintainBarcode=0/1"}, Listed)
+        Assert.True(Form.IsDisposed)
+        Assert.False(File.Exists(Folder & "Master.xml"))
+
+        DollarConn.Execute("Update Config Set Value = '0' Where Name = 'MaintainBarcode'")
+        WhenShown(Of FrmConfigNotMatch)(Sub(Dialog) Dialog.CmdClose.PerformClick())
+        Using Again As New FrmImportMasters
+            Again.Show()
+            Again.txtDataDirectory.Text = Folder
+            Again.CheckBox1.Checked = True
+            Again.CmdSave.PerformClick()
+        End Using
+        Assert.True(File.Exists(Folder & "Master.xml"))
+    End Sub
+
+    <Fact>
     Public Sub CmdSaveInvVoucherWritesTheSalesPurchasesAndReturnsWithTheirAmounts()
         Form.txtDataInvVCH.Text = Folder
         Form.txtStartDateInv.Text = "01-04-2024"
