@@ -200,10 +200,13 @@ Partial Public Class FrmImportMasters
 
                 SaveErrorToErrorLogFile(ErrRecOpt.Fields("Name").Value, LastMasterStatus, "", "", "")
 
-                XMLItemWriter.WriteStartElement("TALLYMESSAGE xmlns:UDF=TallyUDF")
+                XMLItemWriter.WriteStartElement("TALLYMESSAGE")
+                XMLItemWriter.WriteAttributeString("xmlns", "UDF", Nothing, "TallyUDF")
                 ' Ampersands in names are replaced with spaces.
-                XMLItemWriter.WriteStartElement("LEDGER NAME=" + """" + Replace(ErrRecOpt.Fields("Name").Value, "&", " "))
-                XMLItemWriter.WriteStartElement("OLDAUDITENTRYIDS.LIST TYPE=" + """" + "Number" + """")
+                XMLItemWriter.WriteStartElement("LEDGER")
+                XMLItemWriter.WriteAttributeString("NAME", Replace(ErrRecOpt.Fields("Name").Value, "&", " "))
+                XMLItemWriter.WriteStartElement("OLDAUDITENTRYIDS.LIST")
+                XMLItemWriter.WriteAttributeString("TYPE", "Number")
                 XMLItemWriter.WriteStartElement("OLDAUDITENTRYIDS")
                 XMLItemWriter.WriteString("-1")
                 ' These four calls close OLDAUDITENTRYIDS, its list, LEDGER and TALLYMESSAGE, in
@@ -226,6 +229,7 @@ Partial Public Class FrmImportMasters
         XMLItemWriter.WriteEndElement()      'Write end element </BODY>
         XMLItemWriter.WriteEndElement()      'Write end element </ENVELOPE>
 
+        ErrRecOpt.Close()
         XMLItemWriter.Close()
     End Function
 

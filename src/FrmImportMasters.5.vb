@@ -14,7 +14,7 @@ Partial Public Class FrmImportMasters
         On Error Resume Next
         Dim State2 As String
 
-        FolderBrowserDialog2.ShowDialog(Me)
+        If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
         State2 = FolderBrowserDialog2.SelectedPath
         If Len(State2) > 0 Then
@@ -201,11 +201,9 @@ Partial Public Class FrmImportMasters
 
         ' One dialog serves all three browse buttons, so it opens at the folder last chosen by any
         ' of them.
-        FolderBrowserDialog2.ShowDialog(Me)
+        If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
         State2 = FolderBrowserDialog2.SelectedPath
-        ' A cancelled dialog keeps its earlier SelectedPath, so Cancel can put the previous folder
-        ' back into the box.
         If Len(State2) > 0 Then
             ' The trailing backslash is needed because the file path is built by appending
             ' "DayBook.xml" directly.
@@ -380,7 +378,7 @@ Partial Public Class FrmImportMasters
         On Error Resume Next
         Dim State2 As String
 
-        FolderBrowserDialog2.ShowDialog(Me)
+        If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
         State2 = FolderBrowserDialog2.SelectedPath
         If Len(State2) > 0 Then

@@ -44,7 +44,7 @@ Partial Public Class FrmImportMasters
                 V_StateName = "Dadra and Nagar Haveli And Daman and Diu"
 
             Case "Daman and Diu"
-                V_StateName = "Dadra & Nagar Haveli And Daman & Diu"
+                V_StateName = "Dadra and Nagar Haveli And Daman and Diu"
 
             Case "Delhi"
                 V_StateName = "Delhi"
@@ -97,8 +97,8 @@ Partial Public Class FrmImportMasters
             Case "Nagaland"
                 V_StateName = "Nagaland"
 
-            Case "Nagaland"
-                V_StateName = "Nagaland"
+            Case "Odisha"
+                V_StateName = "Odisha"
 
             Case "Puducherry"
                 V_StateName = "Puducherry"
@@ -139,8 +139,8 @@ Partial Public Class FrmImportMasters
     ''' </summary>
     Private Function GetfldVal(ByVal rs, ByVal FLdName) As Object
         On Error Resume Next
-        If IsDBNull(rs.Fields(FLdName)) Then Exit Function
-        GetfldVal = rs.Fields(FLdName)
+        If IsDBNull(rs.Fields(FLdName).Value) Then Exit Function
+        GetfldVal = rs.Fields(FLdName).Value
     End Function
     Private Function GetMasterCode2Name(ByVal P_Code) As Object
         On Error Resume Next
@@ -154,6 +154,7 @@ Partial Public Class FrmImportMasters
         ' If no row matches, this read fails and On Error Resume Next leaves the result as
         ' Nothing.
         GetMasterCode2Name = rsMaster.Fields("Name").Value
+        rsMaster.Close()
 
     End Function
     ''' <summary>

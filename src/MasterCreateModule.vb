@@ -55,6 +55,9 @@ Module MasterCreateModule
 
         InitMasterUdt(RS.Fields("MasterType").Value, RS)
         CreateMasterAuto = Last_Master_Created
+        ' Cleared so that a master this one is built for takes neither code as its own.
+        Last_Master_Created = 0 : C_MC.AfterSaveMasterCode = 0
+        RS.Close()
     End Function
     Public Function CreateMasterGeneralAuto(ByVal P_MastName As String, ByVal P_MasterType As Integer) As Long
         On Error Resume Next
@@ -75,6 +78,7 @@ Module MasterCreateModule
 
         InitMasterGeneralUdt(P_MastName, P_MasterType)
         CreateMasterGeneralAuto = Last_Master_Created
+        Last_Master_Created = 0 : C_MC.AfterSaveMasterCode = 0
 
     End Function
     Public Sub InitMasterUdt(ByVal P_MasterType As String, ByVal RS As ADODB.Recordset)
@@ -603,6 +607,7 @@ SaveCompoundRaw:
             udtMasterItem.MaintainStk = True
         End If
 
+        If RSPL.State = 1 Then RSPL.Close()
         RSPL = New ADODB.Recordset
         RSPL.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 501 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)

@@ -155,6 +155,26 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
+    Public Sub StateNamesAreGivenInTheTargetsSpelling()
+        BusyConn.Execute("Update Master1 Set Name = 'Odisha' Where Code = 2211")
+        BusyConn.Execute("Update Master1 Set Name = 'Daman and Diu' Where Code = 2213")
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = "01-04-2024"
+        Form.txtEndDateInv.Text = "30-04-2024"
+        Form.CheckPurcInv.Checked = True
+        Form.CmdSaveInvVoucher.PerformClick()
+        Assert.Equal({"Odisha", "Dadra and Nagar Haveli And Daman and Diu"}, XDocument.Load(Folder & "DayBook.xml").Descendants("STATENAME").Select(Function(N) N.Value))
+    End Sub
+
+    <Fact>
+    Public Sub XmlMasterWritesEachLedgerWithItsNameAsAnAttribute()
+        GetType(FrmImportMasters).GetMethod("XML_Master", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, {Folder & "Master.xml"})
+        Dim Ledger = XDocument.Load(Folder & "Master.xml").Descendants("TALLYMESSAGE").Single.Element("LEDGER")
+        Assert.Equal("I/GST-ItemWise", Ledger.@NAME)
+        Assert.Equal({"Number", "-1"}, {Ledger.Element("OLDAUDITENTRYIDS.LIST").@TYPE, Ledger.Element("OLDAUDITENTRYIDS.LIST").Element("OLDAUDITENTRYIDS").Value})
+    End Sub
+
+    <Fact>
     Public Sub PickedMastersAreKeptInTheButtonsTag()
         Form.Button2.Tag = "1205"
         Form.CheckBox2.Checked = True

@@ -60,6 +60,20 @@ Public Class MasterCreateModuleTests
     End Sub
 
     <Fact>
+    Public Sub AnItemNotSavedGivesNoCodeThoughItsUnitsWereCreated()
+        ' No group: the units and tax category are created, the item is not.
+        BusyConn.Execute("Update Master1 Set ParentGrp = 0 Where Code = 1402")
+        Assert.Equal(0L, CreateMasterAuto(1402, 6))
+        Assert.Equal("Item Group Not Found", LastMasterStatus)
+        Assert.True(CLng(Target("Select Code From Master1 Where MasterType=8 and Name='Pcs'")) > 5000)
+
+        ' A null field read after the units were created stops the item.
+        BusyConn.Execute("Update Master1 Set B31 = Null Where Code = 1401")
+        Assert.Equal(0L, CreateMasterAuto(1401, 6))
+        Assert.Null(Target("Select Code From Master1 Where MasterType=6 and Name='Steel Bolt'"))
+    End Sub
+
+    <Fact>
     Public Sub MastersOfTheTargetProgramAreLeftAlone()
         ModifyExistingMaster = True
         InitMasterUdt(1, Source(1117))
