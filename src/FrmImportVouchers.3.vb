@@ -335,6 +335,7 @@ Partial Public Class FrmImportVouchers
                         If busyrefrs.RecordCount > 0 Then
                             BusyAccVchDetails.udtMasterOpnDetails(L).AccountRow = busyrefrs.Fields("SrNo").Value.ToString
                         End If
+                        busyrefrs.Close()
                     End If
 
                     ' Method 1 gives "New Ref." and 2 gives "Adj. Ref.". Every other value,
@@ -626,7 +627,7 @@ Partial Public Class FrmImportVouchers
                     AssbleVal = 0
                     RCMFlg = 0
                     GstElg = 0
-                    GstLoc = 0
+                    GstLoc = RS7.Fields("LocType").Value
                     ' I3 = 102 marks the row as reverse charge.
                     If RS7.Fields("I3").Value = 102 Then
                         'Rev. Charge

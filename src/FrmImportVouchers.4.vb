@@ -95,9 +95,8 @@ Partial Public Class FrmImportVouchers
             mOrginalMqty = FormatNumber(rstJobVch.Fields("mQ").Value.ToString, 2)
 
             If mOrginalMqty > 0 Then
-                ' Allocation stops as soon as either the main or the alternate remainder reaches
-                ' zero.
-                If mItmMQty = 0 Or mItmAQty = 0 Then Exit Do
+                ' Allocation stops as soon as the main remainder reaches zero.
+                If mItmMQty = 0 Then Exit Do
                 ' The array grows by one per allocated balance and keeps earlier entries. Its
                 ' upper bound is always one past the last filled entry, so the final element stays
                 ' at defaults.
@@ -123,12 +122,12 @@ Partial Public Class FrmImportVouchers
                 OpnItmInfo.udtItmJobIdRef(mCntr).TagUnit = Itemdata.GrdTag_Unit
 
                 OpnItmInfo.udtItmJobIdRef(mCntr).MainUnit = Itemdata.MainUnit
-                OpnItmInfo.udtItmJobIdRef(mCntr).ListPriceMU = rstJobVch.Fields("Price").Value
+                OpnItmInfo.udtItmJobIdRef(mCntr).ListPriceMU = Itemdata.ListPriceMU
                 OpnItmInfo.udtItmJobIdRef(mCntr).ConFAU = Itemdata.ConFAU
                 OpnItmInfo.udtItmJobIdRef(mCntr).ConFTypeAU = Itemdata.ConFTypeAU
 
                 OpnItmInfo.udtItmJobIdRef(mCntr).AltUnit = Itemdata.AltUnit
-                OpnItmInfo.udtItmJobIdRef(mCntr).ListPriceAU = rstJobVch.Fields("Price").Value
+                OpnItmInfo.udtItmJobIdRef(mCntr).ListPriceAU = Itemdata.ListPriceMU
                 OpnItmInfo.udtItmJobIdRef(mCntr).ConFSU = Itemdata.ConFSU
                 OpnItmInfo.udtItmJobIdRef(mCntr).ConFTypeSU = Itemdata.ConFTypeSU
                 OpnItmInfo.udtItmJobIdRef(mCntr).SubUnit = Itemdata.SubUnit
@@ -137,7 +136,7 @@ Partial Public Class FrmImportVouchers
                 OpnItmInfo.udtItmJobIdRef(mCntr).WastagePer = 0
                 OpnItmInfo.udtItmJobIdRef(mCntr).WastageQty = 0
                 OpnItmInfo.udtItmJobIdRef(mCntr).WastageAmt = 0
-                OpnItmInfo.udtItmJobIdRef(mCntr).ListPriceSU = rstJobVch.Fields("Price").Value
+                OpnItmInfo.udtItmJobIdRef(mCntr).ListPriceSU = Itemdata.ListPriceMU
                 OpnItmInfo.udtItmJobIdRef(mCntr).Remarks = ""
                 OpnItmInfo.udtItmJobIdRef(mCntr).Rectype = 0801
                 OpnItmInfo.udtItmJobIdRef(mCntr).EnablePara = False
@@ -248,6 +247,7 @@ Partial Public Class FrmImportVouchers
             If RS.RecordCount > 0 Then
                 OpnItmInfo.udtItmJobIdRef(mCntr).Refcode = RS.Fields("RefCode").Value.ToString
             End If
+            RS.Close()
 
             ' A zero Refcode flags the entry with the JobID text "Not Found" instead of dropping
             ' it.

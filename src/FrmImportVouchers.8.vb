@@ -41,6 +41,7 @@ Partial Public Class FrmImportVouchers
         rs1.Open("Select RefCode From MasterOpening Where    Ltrim(RefNo)='" & Replace(P_refNo & "", "'", "''") & "' and MasterCode=" & P_MasterCode & "", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
         getRefCode = rs1.Fields("RefCode").Value.ToString
+        rs1.Close()
     End Function
     ''' <summary>
     ''' Converts the B1 text to Boolean. A missing master or any error returns False.
@@ -176,9 +177,8 @@ EndImport:
             Exit Function
         End If
 
-        ' The # delimiters form a Jet/Access date literal built from the date's default string
-        ' form.
-        RsDate = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = #" & RomanDate & "#  ", 1)
+        ' The date literal is written as the target company's queries take it (#dd-MMM-yyyy#).
+        RsDate = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = " & GetDateQrySTrDollar(RomanDate) & "  ", 1)
 
         If RsDate.RecordCount > 0 Then
             SetRomanDate_2_NepaliDate = RsDate.Fields("NepaliDate").Value

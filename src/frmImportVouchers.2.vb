@@ -108,7 +108,13 @@ Partial Public Class FrmImportVouchers
 
         ' SeriesCodeAllowed goes into the In list as it stands, so it must already hold a
         ' comma-separated list of series codes.
+        Err.Clear()
         rs.Open("Select   * From Tran1  Where   VchSeriesCode In (" & SeriesCodeAllowed & ")    and    VchType=" & P_MasterType & ExtraCondition & datequery & " and Date>=" & BusStartDate & "   and Date<=" & BusEndDate & "    Order By VchCode ", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        ' A query that fails to open goes into the run's log, not passed over as no vouchers.
+        If Err.Number <> 0 Then
+            SaveLog(TallyVchName, CDate(Datefilter), "", Err.Description)
+            Exit Sub
+        End If
 
 
         ' With no matching vouchers, nothing is written to the error log for this type and
@@ -158,7 +164,7 @@ Partial Public Class FrmImportVouchers
                     SaveAccountingVoucher(rs, l_Vch_Type_name)
             End Select
 
-            SaveTextFile("Error", "Saving Error " & Err.Description)
+            If Err.Number <> 0 Then SaveTextFile("Error", "Saving Error " & Err.Description)
             i = i + 1
 
             rs.MoveNext()

@@ -43,6 +43,23 @@ Public Class FrmImportVouchersTests
     End Sub
 
     <Fact>
+    Public Sub DeliveryNoteSettlesOnlyItsOwnItemsJobsFirstInFirstOut()
+        ' Purchase 111 becomes a material receipt (100 bolts, 50 sheets), sale 101 a delivery note
+        ' of 10 bolts without an alternate quantity and 20 nuts, which have no job.
+        Const Series As String = "Insert Into Master1 (Code, MasterType, Name, ParentGrp, I1, PrintName) Values "
+        Value("source.db", Series & "(2304, 23, 'S-Material Receipt', 0, 4, 'S-Material Receipt'), (2311, 23, 'S-Delivery Note', 0, 11, 'S-Delivery Note')")
+        Value("target.db", Series & "(604, 23, 'Material Receipt', 0, 4, 'Material Receipt'), (611, 23, 'Delivery Note', 0, 11, 'Delivery Note')")
+        Value("source.db", "Update Tran1 Set VchType=4, VchSeriesCode=2304 Where VchCode=111")
+        Value("source.db", "Update Tran1 Set VchType=11, VchSeriesCode=2311 Where VchCode=101")
+        Value("source.db", "Update Tran2 Set Value2=0 Where VchCode=101 and RecType=2 and SrNo=1")
+        Import("02-04-2024", "03-04-2024", False, "CheckBoxInv3", "CheckBoxInv9", "ChBoxFifoJob")
+        Const Open As String = "Select Sum(V1) From VchJobDetails Where MasterCode1="
+        Const Item As String = "Select Code From Master1 Where MasterType=6 and Name="
+        Assert.Equal(90.0, Value("toollog.db", Open & Value("target.db", Item & "'Steel Bolt'")))
+        Assert.Equal(50.0, Value("toollog.db", Open & Value("target.db", Item & "'Iron Sheet'")))
+    End Sub
+
+    <Fact>
     Public Sub MissingMaterialCentresAreCreatedFromTheRightColumn()
         ' Production in Second Godown, then a transfer from a new centre to it; the target has neither.
         Value("source.db", "Insert Into Master1 (Code, MasterType, Name, ParentGrp, B1, PrintName) Values (1713, 11, 'Packing Floor', 0, 1, 'Packing Floor')")
