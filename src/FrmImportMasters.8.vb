@@ -102,6 +102,7 @@ Partial Public Class FrmImportMasters
                 If Rst_GST.State = 1 Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst125.State = 1 Then Rst125.Close()
                 Rst125.Open("Select * from Tran2 where (trantype = 1) and VchCode = " & V_VchCode & " order by SrNo", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
                 If Rst124.State = 1 Then Rst124.Close()
@@ -168,9 +169,9 @@ Partial Public Class FrmImportMasters
                 CTN_Series = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(CTN_Series, "&", " "), Chr(34), " "), "'", " "), Chr(34), " "), "<", " "), ">", " "), ":", ""), "", "")
                 If Rst123.RecordCount > 0 Then
                     ' The extra narration line is written only when a vchotherinfo row exists, but
-                    ' the text itself is read from Tran1.Narration1. Only the ampersand is
-                    ' replaced in it.
-                    Print(FileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & vbNewLine & Replace(Rst1.Fields!Narration1.Value, "&", " ") & "</NARRATION>")
+                    ' the text itself is read from Tran1.Narration1. The ampersand, < and > are
+                    ' replaced in it by spaces.
+                    Print(FileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & vbNewLine & Replace(Replace(Replace(Rst1.Fields!Narration1.Value, "&", " "), "<", " "), ">", " ") & "</NARRATION>")
                 Else
                     Print(FileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & "</NARRATION>")
                 End If
@@ -311,7 +312,7 @@ Partial Public Class FrmImportMasters
                 If Rst_GST.State = 1 Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 If Rst_GST.State = 1 Then Rst_GST.Close()
-                If V_Supp_Gst_Type = 0 Then
+                If Val(V_Supp_Gst_Type) = 0 Then
                     ' The GST type name read from Tran1.V3 selects the source of the tax totals.
                     ' The seven listed names sum voucher-level GSTSummary rows; every other name
                     ' sums the item lines in Tran2.
@@ -432,7 +433,7 @@ Partial Public Class FrmImportMasters
                                 Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                                 Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                 Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!VSurchamt * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
+                                Print(FileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
                                 Print(FileNumber2, "<AMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</AMOUNT>")
                                 Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
                                 Print(FileNumber2, "</LEDGERENTRIES.LIST>")
@@ -495,7 +496,7 @@ Partial Public Class FrmImportMasters
                                     Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                                     Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                     Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                    Print(FileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!VSurchamt * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
+                                    Print(FileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
                                     Print(FileNumber2, "<AMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</AMOUNT>")
                                     Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
                                     Print(FileNumber2, "</LEDGERENTRIES.LIST>")
@@ -557,6 +558,7 @@ Partial Public Class FrmImportMasters
                     VBPVchCode.MoveNext()
                 End While
 gkm:
+                If VBPVchCode.State = 1 Then VBPVchCode.Close()
                 If Rst_GST.State = 1 Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 If Rst_GST.State = 1 Then Rst_GST.Close()

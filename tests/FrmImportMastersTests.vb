@@ -119,6 +119,34 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
+    Public Sub CmdSaveInvVoucherWritesAPurchaseReturnNarrationWithAngleBracketsAsSpaces()
+        BusyConn.Execute("Update Tran1 Set Narration1 = 'Nuts <5 mm> returned' Where VchCode = 132")
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = "01-04-2024"
+        Form.txtEndDateInv.Text = "30-04-2024"
+        Form.CheckPurcRtnInv.Checked = True
+        Form.CmdSaveInvVoucher.PerformClick()
+
+        Dim Return_ = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Single(Function(V) V.Element("VOUCHERNUMBER").Value = "2")
+        Assert.Equal("Being Bill No.2" & vbLf & "Nuts  5 mm  returned", Return_.Element("NARRATION").Value)
+    End Sub
+
+    <Fact>
+    Public Sub CmdSaveInvVoucherWritesATaxInclusiveInterstatePurchaseReturnItemAsInterstateWhateverItsName()
+        BusyConn.Execute("Update Master1 Set Name = 'I/GST-TaxIncl.' Where Code = 1812")
+        BusyConn.Execute("Update Master1 Set Name = 'Lock Nut' Where Code = 1402")
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = "01-04-2024"
+        Form.txtEndDateInv.Text = "30-04-2024"
+        Form.CheckPurcRtnInv.Checked = True
+        Form.CmdSaveInvVoucher.PerformClick()
+
+        Dim Return_ = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Single(Function(V) V.Element("VOUCHERNUMBER").Value = "2")
+        Assert.Equal("Lock Nut", Return_.Descendants("STOCKITEMNAME").Single.Value)
+        Assert.Equal("Interstate Sales Taxable", Return_.Descendants("GSTOVRDNNATURE").Single.Value)
+    End Sub
+
+    <Fact>
     Public Sub CmdSaveAccVoucherWritesTheTickedTypesWithBalancedEntries()
         Form.txtDataACCVCH.Text = Folder
         Form.txtStartDate.Text = "01-04-2024"
