@@ -141,7 +141,7 @@ Partial Public Class FrmImportVouchers
 
 
             ' With item-level material centres enabled, a 0 BOM code is let through, and the
-            ' Master1 query below then looks up Code=0.
+            ' Master1 query below then finds no row and leaves the BOM unit code at 0.
             If udtSource.BOMCode = 0 And UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = False Then
                 ErrStr = "BOM Not Found  (Name : " & udtSource.PartyName & ")"
                 GoTo ExitLine
@@ -161,7 +161,7 @@ Partial Public Class FrmImportVouchers
             RSLI.Open("Select V2 From Master1 " & _
             " Where  Code=" & udtSource.BOMCode, DollarConn, _
                       CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
-            udtSource.BomUnitCode = RSLI.Fields("V2").Value
+            If Not RSLI.EOF Then udtSource.BomUnitCode = RSLI.Fields("V2").Value
             udtSource.Currency = 0
             udtSource.CreationTime = Now()
             udtSource.CreationDate = Now()
@@ -921,10 +921,10 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).MCCode = udtSource.GridInfoConsumed(Icount).PartyCode
                 udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).TargetBin = C_MS.MasterMC2BinDefCode(udtSource.GridInfoConsumed(Icount).PartyCode)
                 udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).Bin = udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).TargetBin
-                If VchType = 8 Or VchType = 9 Or VchType = 10 Or VchType = 11 Then
-                    ' Consumed rows were negated above for types 6, 8, 9, 10 and 11, but only 8 to
-                    ' 11 are negated again here. A source Value1 of 5 ends as 5 in the bin entry
-                    ' for type 8 and as -5 for type 6.
+                If VchType = 6 Or VchType = 8 Or VchType = 9 Or VchType = 10 Or VchType = 11 Then
+                    ' Consumed rows were negated above for types 6, 8, 9, 10 and 11, so negating
+                    ' again gives the bin entry the source sign back. A source Value1 of -20 ends
+                    ' as -20 in the bin entry.
                     udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).MainQty = udtSource.GridInfoConsumed(Icount).MainQtyPlusFreeQty * -1
                     udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).AltQty = udtSource.GridInfoConsumed(Icount).AltQtyPlusFreeQty * -1
                     udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).SubQty = udtSource.GridInfoConsumed(Icount).SubQtyPlusFreeQty * -1

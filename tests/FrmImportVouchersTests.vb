@@ -56,6 +56,15 @@ Public Class FrmImportVouchersTests
     End Sub
 
     <Fact>
+    Public Sub ProductionWithoutBomLandsWhenItemsKeepTheirOwnCentres()
+        ' Voucher 221 on the 6th brings the BOM and its items; 222 on the 17th names no BOM.
+        Value("target.db", "Update Config Set Value='1' Where Name='EnableItemLevelMC'")
+        Value("source.db", "Update Tran1 Set MasterCode2=0 Where VchCode=222")
+        Import("06-04-2024", "17-04-2024", False, "CheckBoxInv5")
+        Assert.Equal(4L, Lines("SRC/6/2/222", 2))
+    End Sub
+
+    <Fact>
     Public Sub SecondRunSkipsOrOverwrites()
         Const Amount As String = "Select VchAmtBaseCur From Tran1 Where ExternalVchId='SRC/2/1/111'"
         Import("02-04-2024", "02-04-2024", False, "CheckBoxInv1")
