@@ -57,9 +57,9 @@ Partial Public Class FrmImportMasters
                               "   and Vchtype = 3  and Dated>='" & TDATE & "' And Dated<='" & TDATE2 & "' order by vchno,vchcode", BusyConn, adOpenDynamic, adLockBatchOptimistic)
         End If
 
-        ' With no vouchers in the range nothing is written, and the code goes straight to closing
-        ' Rst.
-        If Not Rst.EOF And Not Rst.BOF Then
+        ' With no vouchers in the range, or when the query fails (as for a date it can't read),
+        ' nothing is written, and the code goes straight to closing Rst.
+        If Rst.State = 1 AndAlso (Not Rst.EOF And Not Rst.BOF) Then
 
             While Not Rst.EOF
 
@@ -219,10 +219,9 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>YES</ISLASTDEEMEDPOSITIVE>")
                 Print(fileNumber2, "<ISCAPVATNOTCLAIMED>NO</ISCAPVATNOTCLAIMED>")
 
-                ' FormatNumber rounds to V_TXTDecimal places. With digit grouping left at its
-                ' default, separators follow the regional settings. For example, 12345.5 at 2
-                ' places gives 12,345.50 on a typical English locale.
-                Print(fileNumber2, "<AMOUNT>" & FormatNumber((CDbl(Rst3.Fields("Amount").Value) * 1), V_TXTDecimal) & "</AMOUNT>")
+                ' FormatNumber rounds to V_TXTDecimal places, with no digit grouping. For example,
+                ' 12345.5 at 2 places gives 12345.50.
+                Print(fileNumber2, "<AMOUNT>" & FormatNumber((CDbl(Rst3.Fields("Amount").Value) * 1), V_TXTDecimal, , , TriState.False) & "</AMOUNT>")
 
                 Rst6.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 If Rst6.State = 1 Then Rst6.Close()
@@ -457,9 +456,9 @@ Partial Public Class FrmImportMasters
                                 Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                                 Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                Print(fileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!VSurchamt * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
-                                Print(fileNumber2, "<AMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal) & "</AMOUNT>")
-                                Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal, , , TriState.False) & "</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<AMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal, , , TriState.False) & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal, , , TriState.False) & "</VATEXPAMOUNT>")
                                 Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
                         End If
@@ -514,9 +513,9 @@ Partial Public Class FrmImportMasters
                                 Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                                 Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                Print(fileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!VSurchamt * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
-                                Print(fileNumber2, "<AMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal) & "</AMOUNT>")
-                                Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal, , , TriState.False) & "</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<AMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal, , , TriState.False) & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst2.Fields("VSurchamt").Value * -1, V_TXTDecimal, , , TriState.False) & "</VATEXPAMOUNT>")
                                 Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
                         End If
@@ -549,9 +548,9 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                             Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                             Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                            Print(fileNumber2, "<AMOUNT>-" & FormatNumber(Rst12.Fields("v3").Value, 2) & "</AMOUNT>")
+                            Print(fileNumber2, "<AMOUNT>" & FormatNumber(Rst12.Fields("v3").Value * -1, 2, , , TriState.False) & "</AMOUNT>")
 
-                            Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst12.Fields("v3").Value, 2) & "</VATEXPAMOUNT>")
+                            Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst12.Fields("v3").Value, 2, , , TriState.False) & "</VATEXPAMOUNT>")
                             Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                         Else
                             Print(fileNumber2, "<LEDGERENTRIES.LIST>")
@@ -566,14 +565,15 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                             Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                             Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                            Print(fileNumber2, "<AMOUNT>-" & FormatNumber(Rst12.Fields("V3").Value, 2) & "</AMOUNT>")
-                            Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst12.Fields("V3").Value, 2) & "</VATEXPAMOUNT>")
+                            Print(fileNumber2, "<AMOUNT>-" & FormatNumber(Rst12.Fields("V3").Value, 2, , , TriState.False) & "</AMOUNT>")
+                            Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(Rst12.Fields("V3").Value, 2, , , TriState.False) & "</VATEXPAMOUNT>")
                             Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                         End If
                         Rst12.MoveNext()
 
                     End While
                 End If
+                If Rst12.State = 1 Then Rst12.Close()
 
                 If Rst2.State = 1 Then Rst2.Close()
                 Rst2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -676,8 +676,8 @@ Partial Public Class FrmImportMasters
                                 ' as -0.
                                 Print(fileNumber2, "<AMOUNT>" & "-" & Rst2.Fields("V3").Value * -1 & "</AMOUNT>")
 
-                                Print(fileNumber2, "<PREVAMOUNT>-" & Rst2.Fields("V3").Value * 1 & "</PREVAMOUNT>")
-                                Print(fileNumber2, "<PREVINVTOTALAMT>-" & Rst2.Fields("V3").Value & "</PREVINVTOTALAMT>")
+                                Print(fileNumber2, "<PREVAMOUNT>" & Rst2.Fields("V3").Value * 1 & "</PREVAMOUNT>")
+                                Print(fileNumber2, "<PREVINVTOTALAMT>" & Rst2.Fields("V3").Value & "</PREVINVTOTALAMT>")
                                 Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
 
