@@ -75,9 +75,9 @@ Partial Public Class FrmImportMasters
                                                                   " and Dated>='" & TDATE & "' And Dated<='" & TDATE2 & "' order by vchno,vchcode", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         End If
 
-        ' With no vouchers in the range, nothing is written to the file and the recordset is
-        ' simply closed.
-        If Not Rst.EOF And Not Rst.BOF Then
+        ' With no vouchers in the range, or when the query fails (as for a date it can't read),
+        ' nothing is written to the file and the recordset is simply closed.
+        If Rst.State = 1 AndAlso (Not Rst.EOF And Not Rst.BOF) Then
             While Not Rst.EOF
 
                 ' DoEvents lets the label and the bar repaint during the long loop. It also

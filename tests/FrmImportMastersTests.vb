@@ -183,11 +183,12 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
-    Public Sub CmdSaveInvVoucherEndsWithNoSaleReturnsForADateItCannotRead()
+    Public Sub CmdSaveInvVoucherEndsWithNoReturnsForADateItCannotRead()
         Form.txtDataInvVCH.Text = Folder
         Form.txtStartDateInv.Text = "01.04.2024"
         Form.txtEndDateInv.Text = "30-04-2024"
         Form.CheckSaIeRtnnv.Checked = True
+        Form.CheckPurcRtnInv.Checked = True
         Form.CmdSaveInvVoucher.PerformClick()
 
         Assert.True(Form.IsDisposed)
