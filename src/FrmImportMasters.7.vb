@@ -88,9 +88,9 @@ Partial Public Class FrmImportMasters
                       " and Vchtype = 2  and Dated>='" & TDATE & "' And Dated<='" & TDATE2 & "' order by vchno,vchcode", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
         End If
 
-        ' When the range has no header rows, nothing is written and the header recordset is just
-        ' closed.
-        If Not RST3.EOF And Not RST3.BOF Then
+        ' When the range has no header rows, or the header query failed, nothing is written and
+        ' the header recordset is just closed.
+        If RST3.State = 1 AndAlso (Not RST3.EOF And Not RST3.BOF) Then
             Do While Not RST3.EOF
                 lblStatus.Text = "Please Wait Import Purchase Voucher  " & RST3.Fields("Vchno").Value & " Voucher   " & "(" & row & " Out Of " & RST3.RecordCount & ")"
                 ' DoEvents lets the form repaint the label and bar while the loop runs, and it
@@ -212,6 +212,7 @@ Partial Public Class FrmImportMasters
                 RST6.Open("select * from BillSettlement where  VchCode = " & V_vchcode & " ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 ' The party name, place of supply, GSTIN, mobile and PAN come from the bill
                 ' settlement row. Countryname is set to India only inside this block.
+                slename = "" : vtStateName = "" : Countryname = "" : vtgstin = "" : vtMobile = "" : vtPanNo = ""
                 If RST6.RecordCount > 0 Then
                     slename = Replace(RST6.Fields("PartyName").Value, "'", "")
                     CTN_Name = ""
@@ -492,7 +493,7 @@ Partial Public Class FrmImportMasters
                                     Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                                     Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                     Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                    Print(fileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!CessTotal * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
+                                    Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(RST12.Fields("CessTotal").Value * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
                                     Print(fileNumber2, "<AMOUNT>" & FormatNumber(((RST12.Fields("CessTotal").Value) * -1), 2) & "</AMOUNT>")
                                     Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(((RST12.Fields("CessTotal").Value) * -1), 2) & "</VATEXPAMOUNT>")
                                     Print(fileNumber2, "</LEDGERENTRIES.LIST>")
@@ -509,7 +510,7 @@ Partial Public Class FrmImportMasters
                                     Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                                     Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                                     Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                    Print(fileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!VSurchamt * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
+                                    Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(RST12.Fields("VSurchamt").Value * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
                                     Print(fileNumber2, "<AMOUNT>" & FormatNumber(((RST12.Fields("VSurchamt").Value) * -1), 2) & "</AMOUNT>")
                                     Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(((RST12.Fields("VSurchamt").Value) * -1), 2) & "</VATEXPAMOUNT>")
                                     Print(fileNumber2, "</LEDGERENTRIES.LIST>")
@@ -593,7 +594,7 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                             Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                             Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                            Print(fileNumber2, "<PREVINVTOTALNUM>FormatNumber(Rst1!VSurchamt * -1, V_TXTDecimal)</PREVINVTOTALNUM>")
+                            Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(RST12.Fields("VSurchamt").Value * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
                             Print(fileNumber2, "<AMOUNT>" & FormatNumber(((RST12.Fields("VSurchamt").Value) * -1), 2) & "</AMOUNT>")
                             Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(((RST12.Fields("VSurchamt").Value) * -1), 2) & "</VATEXPAMOUNT>")
                             Print(fileNumber2, "</LEDGERENTRIES.LIST>")

@@ -99,6 +99,30 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
+    Public Sub CmdSaveInvVoucherWritesEachPurchaseWithItsOwnPartyTaxesAndLedgers()
+        BusyConn.Execute("Update GSTSummary Set AcessAmt = 40, SurchargeAmt = 10 Where VchCode = 111")
+        BusyConn.Execute("Update GSTSummary Set SurchargeAmt = 5 Where VchCode = 112")
+        BusyConn.Execute("Update Tran1 Set V3 = 1802 Where VchCode = 112")
+        BusyConn.Execute("Update Tran1 Set CM6 = 0 Where VchCode = 111")
+        BusyConn.Execute("Update Master1 Set Name = 'Lock Nut' Where Code = 1402")
+        BusyConn.Execute("Delete From BillSettlement Where VchCode = 112")
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = "01-04-2024"
+        Form.txtEndDateInv.Text = "30-04-2024"
+        Form.CheckPurcInv.Checked = True
+        Form.CmdSaveInvVoucher.PerformClick()
+
+        Dim Purchases = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").ToArray
+        Dim Lines = Function(V As XElement) V.Elements("LEDGERENTRIES.LIST").ToDictionary(Function(E) E.Element("LEDGERNAME").Value, Function(E) E.Element("PREVINVTOTALNUM")?.Value)
+        Assert.Equal({"-80.00", "-20.00"}, {Lines(Purchases(0))("Cess"), Lines(Purchases(0))("Add. Cess on GST Input")})
+        Assert.Equal("-5.00", Lines(Purchases(1))("Add. Cess on GST Input"))
+        Assert.DoesNotContain("Sharma", Purchases(1).ToString)
+        Assert.All(Purchases(1).Elements("PLACEOFSUPPLY"), Sub(E) Assert.Equal("Maharashtra", E.Value))
+        Assert.All(Purchases(0).Descendants("ACCOUNTINGALLOCATIONS.LIST"), Sub(A) Assert.Equal("purchase", A.Element("LEDGERNAME")?.Value))
+        Assert.Equal("Interstate Sales Taxable", Purchases(1).Descendants("ACCOUNTINGALLOCATIONS.LIST").Single.Element("GSTOVRDNNATURE").Value)
+    End Sub
+
+    <Fact>
     Public Sub CmdSaveInvVoucherWritesInterstateReturnsWithTheirIgstAndBalanced()
         Form.txtDataInvVCH.Text = Folder
         Form.txtStartDateInv.Text = "01-04-2024"
@@ -183,12 +207,13 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
-    Public Sub CmdSaveInvVoucherEndsWithNoReturnsForADateItCannotRead()
+    Public Sub CmdSaveInvVoucherEndsWithNoPurchasesOrReturnsForADateItCannotRead()
         Form.txtDataInvVCH.Text = Folder
         Form.txtStartDateInv.Text = "01.04.2024"
         Form.txtEndDateInv.Text = "30-04-2024"
-        Form.CheckSaIeRtnnv.Checked = True
-        Form.CheckPurcRtnInv.Checked = True
+        For Each Box In {Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv}
+            Box.Checked = True
+        Next
         Form.CmdSaveInvVoucher.PerformClick()
 
         Assert.True(Form.IsDisposed)
