@@ -533,7 +533,7 @@ Partial Public Class FrmImportMasters
                         Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                         Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                        Print(FileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</AMOUNT>")
+                        Print(FileNumber2, "<AMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value * -1, 2) & "</AMOUNT>")
                         Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
                         Print(FileNumber2, "</LEDGERENTRIES.LIST>")

@@ -190,17 +190,21 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
-    Public Sub CmdSaveInvVoucherWritesSaleReturnChargesAsPlainNumbers()
-        BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (121, 3, '2024-04-09', '2024-04-09', '1', 1, 3, 2, 1601, 100, 100, 1)")
-        BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (121, 3, '2024-04-09', '2024-04-09', '1', 2, 3, 2, 1602, -20, -20, 1)")
+    Public Sub CmdSaveInvVoucherWritesReturnChargesAsPlainNumbers()
+        For Each Return_ In {"121, 3, '2024-04-09', '2024-04-09', '1'", "131, 10, '2024-04-11', '2024-04-11', '1'"}
+            BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (" & Return_ & ", 1, 3, 2, 1601, 100, 100, 1)")
+            BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (" & Return_ & ", 2, 3, 2, 1602, -20, -20, 1)")
+        Next
         Form.txtDataInvVCH.Text = Folder
         Form.txtStartDateInv.Text = "01-04-2024"
         Form.txtEndDateInv.Text = "30-04-2024"
         Form.CheckSaIeRtnnv.Checked = True
+        Form.CheckPurcRtnInv.Checked = True
         Form.CmdSaveInvVoucher.PerformClick()
 
-        Dim V = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Single(Function(E) E.@VCHTYPE = "Credit Note" And E.Element("VOUCHERNUMBER").Value = "1")
-        Assert.All(V.Descendants.Where(Function(E) {"AMOUNT", "VATEXPAMOUNT", "PREVAMOUNT", "PREVINVTOTALAMT"}.Contains(E.Name.LocalName)), Sub(E) Assert.True(Double.TryParse(E.Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing), E.Value))
+        Dim Vouchers = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Where(Function(E) E.Element("VOUCHERNUMBER").Value = "1")
+        Assert.All(Vouchers.Descendants.Where(Function(E) {"AMOUNT", "VATEXPAMOUNT", "PREVAMOUNT", "PREVINVTOTALAMT"}.Contains(E.Name.LocalName)), Sub(E) Assert.True(Double.TryParse(E.Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing), E.Value))
+        Dim V = Vouchers.Single(Function(E) E.@VCHTYPE = "Credit Note")
         Dim Charge = Function(Name As String) V.Elements("LEDGERENTRIES.LIST").First(Function(L) L.Element("LEDGERNAME").Value = Name)
         Assert.Equal({"-100.00", "Yes"}, {"AMOUNT", "ISDEEMEDPOSITIVE"}.Select(Function(T) Charge("Freight").Element(T).Value))
         Assert.Equal({"20.00", "No"}, {"AMOUNT", "ISDEEMEDPOSITIVE"}.Select(Function(T) Charge("Discount").Element(T).Value))
