@@ -26,6 +26,18 @@ Public Class FrmImportMastersTests
                 Select CDbl(V.Element("LEDGERENTRIES.LIST").Element("AMOUNT").Value)).ToArray
     End Function
 
+    ''' <summary>Ticks Boxes, exports the inventory vouchers between the dates with CmdSaveInvVoucher and reads DayBook.xml.</summary>
+    Private Function ExportInvVouchers(ByVal StartDate As String, ByVal EndDate As String, ByVal ParamArray Boxes() As CheckBox) As XDocument
+        Form.txtDataInvVCH.Text = Folder
+        Form.txtStartDateInv.Text = StartDate
+        Form.txtEndDateInv.Text = EndDate
+        For Each Box In Boxes
+            Box.Checked = True
+        Next
+        Form.CmdSaveInvVoucher.PerformClick()
+        Return XDocument.Load(Folder & "DayBook.xml")
+    End Function
+
     <Fact>
     Public Sub CmdSaveWritesTheTickedMastersWithParentsLessWhatTheSkipBoxesDrop()
         Form.txtDataDirectory.Text = Folder
@@ -79,15 +91,7 @@ Public Class FrmImportMastersTests
 
     <Fact>
     Public Sub CmdSaveInvVoucherWritesTheSalesPurchasesAndReturnsWithTheirAmounts()
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        For Each Box In {Form.CheckSaleInv, Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv}
-            Box.Checked = True
-        Next
-        Form.CmdSaveInvVoucher.PerformClick()
-
-        Dim DayBook = XDocument.Load(Folder & "DayBook.xml")
+        Dim DayBook = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckSaleInv, Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv)
         Assert.Equal({-926.0, -2360.0}, FirstAmounts(DayBook, "Sales"))
         Assert.Equal({8080.0, 3150.0}, FirstAmounts(DayBook, "Purchase"))
         Assert.Equal({118.0, 472.0}, FirstAmounts(DayBook, "Credit Note"))
@@ -106,13 +110,7 @@ Public Class FrmImportMastersTests
         BusyConn.Execute("Update Tran1 Set CM6 = 0 Where VchCode = 111")
         BusyConn.Execute("Update Master1 Set Name = 'Lock Nut' Where Code = 1402")
         BusyConn.Execute("Delete From BillSettlement Where VchCode = 112")
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        Form.CheckPurcInv.Checked = True
-        Form.CmdSaveInvVoucher.PerformClick()
-
-        Dim Purchases = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").ToArray
+        Dim Purchases = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckPurcInv).Descendants("VOUCHER").ToArray
         Dim Lines = Function(V As XElement) V.Elements("LEDGERENTRIES.LIST").ToDictionary(Function(E) E.Element("LEDGERNAME").Value, Function(E) E.Element("PREVINVTOTALNUM")?.Value)
         Assert.Equal({"-80.00", "-20.00"}, {Lines(Purchases(0))("Cess"), Lines(Purchases(0))("Add. Cess on GST Input")})
         Assert.Equal("-5.00", Lines(Purchases(1))("Add. Cess on GST Input"))
@@ -124,14 +122,7 @@ Public Class FrmImportMastersTests
 
     <Fact>
     Public Sub CmdSaveInvVoucherWritesInterstateReturnsWithTheirIgstAndBalanced()
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "31-05-2024"
-        Form.CheckSaIeRtnnv.Checked = True
-        Form.CheckPurcRtnInv.Checked = True
-        Form.CmdSaveInvVoucher.PerformClick()
-
-        Dim DayBook = XDocument.Load(Folder & "DayBook.xml")
+        Dim DayBook = ExportInvVouchers("01-04-2024", "31-05-2024", Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv)
         For Each Return_ In {("Credit Note", "2", -72.0), ("Credit Note", "3", -38.25), ("Debit Note", "2", 45.0), ("Debit Note", "3", 36.09)}
             Dim V = DayBook.Descendants("VOUCHER").Single(Function(E) E.@VCHTYPE = Return_.Item1 And E.Element("VOUCHERNUMBER").Value = Return_.Item2)
             Dim Amounts = V.Descendants.Where(Function(E) E.Name = "LEDGERENTRIES.LIST" Or E.Name = "ACCOUNTINGALLOCATIONS.LIST").ToLookup(Function(E) E.Element("LEDGERNAME").Value, Function(E) CDbl(E.Element("AMOUNT").Value))
@@ -143,29 +134,12 @@ Public Class FrmImportMastersTests
     End Sub
 
     <Fact>
-    Public Sub CmdSaveInvVoucherWritesAPurchaseReturnNarrationWithAngleBracketsAsSpaces()
+    Public Sub CmdSaveInvVoucherWritesAPurchaseReturnsNarrationWithoutAngleBracketsAndItsTaxInclusiveItemAsInterstate()
         BusyConn.Execute("Update Tran1 Set Narration1 = 'Nuts <5 mm> returned' Where VchCode = 132")
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        Form.CheckPurcRtnInv.Checked = True
-        Form.CmdSaveInvVoucher.PerformClick()
-
-        Dim Return_ = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Single(Function(V) V.Element("VOUCHERNUMBER").Value = "2")
-        Assert.Equal("Being Bill No.2" & vbLf & "Nuts  5 mm  returned", Return_.Element("NARRATION").Value)
-    End Sub
-
-    <Fact>
-    Public Sub CmdSaveInvVoucherWritesATaxInclusiveInterstatePurchaseReturnItemAsInterstateWhateverItsName()
         BusyConn.Execute("Update Master1 Set Name = 'I/GST-TaxIncl.' Where Code = 1812")
         BusyConn.Execute("Update Master1 Set Name = 'Lock Nut' Where Code = 1402")
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        Form.CheckPurcRtnInv.Checked = True
-        Form.CmdSaveInvVoucher.PerformClick()
-
-        Dim Return_ = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Single(Function(V) V.Element("VOUCHERNUMBER").Value = "2")
+        Dim Return_ = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckPurcRtnInv).Descendants("VOUCHER").Single(Function(V) V.Element("VOUCHERNUMBER").Value = "2")
+        Assert.Equal("Being Bill No.2" & vbLf & "Nuts  5 mm  returned", Return_.Element("NARRATION").Value)
         Assert.Equal("Lock Nut", Return_.Descendants("STOCKITEMNAME").Single.Value)
         Assert.Equal("Interstate Sales Taxable", Return_.Descendants("GSTOVRDNNATURE").Single.Value)
     End Sub
@@ -195,14 +169,7 @@ Public Class FrmImportMastersTests
             BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (" & Return_ & ", 1, 3, 2, 1601, 100, 100, 1)")
             BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (" & Return_ & ", 2, 3, 2, 1602, -20, -20, 1)")
         Next
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        Form.CheckSaIeRtnnv.Checked = True
-        Form.CheckPurcRtnInv.Checked = True
-        Form.CmdSaveInvVoucher.PerformClick()
-
-        Dim Vouchers = XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER").Where(Function(E) E.Element("VOUCHERNUMBER").Value = "1")
+        Dim Vouchers = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv).Descendants("VOUCHER").Where(Function(E) E.Element("VOUCHERNUMBER").Value = "1")
         Assert.All(Vouchers.Descendants.Where(Function(E) {"AMOUNT", "VATEXPAMOUNT", "PREVAMOUNT", "PREVINVTOTALAMT"}.Contains(E.Name.LocalName)), Sub(E) Assert.True(Double.TryParse(E.Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing), E.Value))
         Dim V = Vouchers.Single(Function(E) E.@VCHTYPE = "Credit Note")
         Dim Charge = Function(Name As String) V.Elements("LEDGERENTRIES.LIST").First(Function(L) L.Element("LEDGERNAME").Value = Name)
@@ -212,16 +179,9 @@ Public Class FrmImportMastersTests
 
     <Fact>
     Public Sub CmdSaveInvVoucherEndsWithNoPurchasesOrReturnsForADateItCannotRead()
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01.04.2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        For Each Box In {Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv}
-            Box.Checked = True
-        Next
-        Form.CmdSaveInvVoucher.PerformClick()
-
+        Dim DayBook = ExportInvVouchers("01.04.2024", "30-04-2024", Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv)
         Assert.True(Form.IsDisposed)
-        Assert.Empty(XDocument.Load(Folder & "DayBook.xml").Descendants("VOUCHER"))
+        Assert.Empty(DayBook.Descendants("VOUCHER"))
     End Sub
 
     <Fact>
@@ -245,12 +205,8 @@ Public Class FrmImportMastersTests
     Public Sub StateNamesAreGivenInTheTargetsSpelling()
         BusyConn.Execute("Update Master1 Set Name = 'Odisha' Where Code = 2211")
         BusyConn.Execute("Update Master1 Set Name = 'Daman and Diu' Where Code = 2213")
-        Form.txtDataInvVCH.Text = Folder
-        Form.txtStartDateInv.Text = "01-04-2024"
-        Form.txtEndDateInv.Text = "30-04-2024"
-        Form.CheckPurcInv.Checked = True
-        Form.CmdSaveInvVoucher.PerformClick()
-        Assert.Equal({"Odisha", "Dadra and Nagar Haveli And Daman and Diu"}, XDocument.Load(Folder & "DayBook.xml").Descendants("STATENAME").Select(Function(N) N.Value))
+        Dim DayBook = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckPurcInv)
+        Assert.Equal({"Odisha", "Dadra and Nagar Haveli And Daman and Diu"}, DayBook.Descendants("STATENAME").Select(Function(N) N.Value))
     End Sub
 
     <Fact>
