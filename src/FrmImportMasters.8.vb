@@ -913,6 +913,7 @@ gkm:
 
         End If
         Rst.Close()
+        If Rst125.State = 1 Then Rst125.Close()
 Loopend:
     End Function
 

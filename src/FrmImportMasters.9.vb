@@ -1023,9 +1023,12 @@ Partial Public Class FrmImportMasters
                 Rst.MoveNext()
             End While
         End If
-        ' Only the voucher list is closed here. The other recordsets are left in whatever state
-        ' the last voucher left them.
+        ' The voucher list is closed here, and whichever of the per-voucher recordsets the last
+        ' voucher left open.
         Rst.Close()
+        For Each R As ADODB.Recordset In {Rst1, Rst2, Rst3, Rst5, Rst6, Rst7, Rst8, Rst9, Rst11}
+            If R.State = 1 Then R.Close()
+        Next
 
     End Function
 

@@ -769,6 +769,11 @@ SaveVoucher:
             SaveErrorToErrorLogFile(CurrentRunningPosition, Trim(RS.Fields("VchNo").Value), Trim(RS.Fields("Date").Value), GetErrorDetails(ex), "")
             SaveTextFile("Error", "Saving Error " & ex.ToString)
             SaveLog(P_VchName, BusyAccVchDetails.VchDate, BusyAccVchDetails.VchNo, ex.ToString)
+        Finally
+            ' Runs on every way out of the Try, the Exit Sub and GoTo Err_ included.
+            For Each R As ADODB.Recordset In {RS4, BusyRS, BusyrsEachMaster, RS6, RS7}
+                If R IsNot Nothing AndAlso R.State = 1 Then R.Close()
+            Next
         End Try
         ' Keeps the normal and Catch paths from falling into Err_.
         Exit Sub

@@ -527,6 +527,7 @@ SaveCompoundRaw:
             udtMasterItem.OptFld10 = GetStr(RS1.Fields("OF10").Value)
 
         End If
+        RS1.Close()
 
 
         udtMasterItem.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 5)
@@ -667,6 +668,7 @@ SaveCompoundRaw:
         End If
 
 
+        If RSPL.State = 1 Then RSPL.Close()
         RSPL = New ADODB.Recordset
         RSPL.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSPL.Open("Select Cm1,D1,D2,D3,I2,I3,I4,* From MasterSupport Where MasterType=6 and I1>900 and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -708,6 +710,7 @@ SaveCompoundRaw:
             End If
 
         End If
+        RSC.Close()
         RSC = New ADODB.Recordset
         RSC.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSC.Open("select * from MasterSupport  where Mastercode = " & P_RS.Fields("Code").Value & " Order by I2,I1 " _
@@ -735,6 +738,7 @@ SaveCompoundRaw:
                 RSC.MoveNext()
             Loop
         End If
+        RSC.Close()
 
 
         If udtMasterItem.MainOpnBal = 0 And udtMasterItem.MainOpnStkValue = 0 Then
@@ -838,6 +842,7 @@ SaveCompoundRaw:
                     InvLow = InvLow + 1
                     RSBatch.MoveNext()
                 Loop
+                RSBatch.Close()
 
 SerialNoImport:
                 If udtMasterItem.SerialNoWise = False Then GoTo ParameterImport
@@ -879,6 +884,7 @@ SerialNoImport:
                     InvLow = InvLow + 1
                     RSSerial.MoveNext()
                 Loop
+                RSSerial.Close()
 
 ParameterImport:
                 If udtMasterItem.ParameterDet = False Then GoTo MultiMRPWise
@@ -964,6 +970,7 @@ ParameterImport:
 
                     RSMC.MoveNext()
                 Loop
+                RSMC.Close()
 
 MultiMRPWise:
                 udtMasterItem.MRPWise = False
@@ -1003,11 +1010,13 @@ MultiMRPWise:
                     RSSubDetails.MoveNext()
 
                 Loop
+                RSSubDetails.Close()
 
 
                 i = i + 1
                 RSDetail.MoveNext()
             Loop
+            RSDetail.Close()
         End If
 CreateNewMaster:
 
@@ -1024,6 +1033,7 @@ CreateNewMaster:
         LastMsg = C_MC.SetItemMaster(udtMasterItem, DollarUserName)
         SaveMasterLogFile("Completed Den21")
 SaveItemMaster:
+        If RSPL.State = 1 Then RSPL.Close()
         SaveLog("Item Master", udtMasterItem.Name, LastMsg)
     End Sub
 
