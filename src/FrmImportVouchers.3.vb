@@ -772,7 +772,7 @@ SaveVoucher:
         Finally
             ' Runs on every way out of the Try, the Exit Sub and GoTo Err_ included.
             For Each R As ADODB.Recordset In {RS4, BusyRS, BusyrsEachMaster, RS6, RS7}
-                If R IsNot Nothing AndAlso R.State = 1 Then R.Close()
+                If R IsNot Nothing AndAlso R.State = ObjectStateEnum.adStateOpen Then R.Close()
             Next
         End Try
         ' Keeps the normal and Catch paths from falling into Err_.

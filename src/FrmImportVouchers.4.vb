@@ -239,7 +239,7 @@ Partial Public Class FrmImportVouchers
             OpnItmInfo.udtItmJobIdRef(mCntr).Refcode = 0
 
             RS = New ADODB.Recordset
-            If RS.State = 1 Then RS.Close()
+            If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
             RS.CursorLocation = CursorLocationEnum.adUseClient
             ' The RefCode comes from the first method 1 row for the same MasterCode1 on
             ' DollarConn. If no such row exists, Refcode stays 0.

@@ -155,7 +155,7 @@ Partial Public Class FrmImportVouchers
             " Where SrNo=1 and   VchCode=" & RS.Fields("VchCode").Value.ToString, BusyConn, _
                       CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
             udtSource.BOMQty = RSLI.Fields("Value1").Value
-            If RSLI.State = 1 Then RSLI.Close()
+            If RSLI.State = ObjectStateEnum.adStateOpen Then RSLI.Close()
             ' The same recordset is reused on the target connection to read the BOM's unit code
             ' from Master1.V2.
             RSLI.Open("Select V2 From Master1 " & _
@@ -389,7 +389,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSGST As New Recordset
                 RSGST = New ADODB.Recordset
-                If RSGST.State = 1 Then RSGST.Close()
+                If RSGST.State = ObjectStateEnum.adStateOpen Then RSGST.Close()
                 RSGST.CursorLocation = CursorLocationEnum.adUseClient
                 RSGST.Open("Select   * From VchGStSumItemWise " & _
                           "Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & Icount + 1, _
@@ -435,7 +435,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSItemDesc As New Recordset
                 RSItemDesc = New ADODB.Recordset
-                If RSItemDesc.State = 1 Then RSItemDesc.Close()
+                If RSItemDesc.State = ObjectStateEnum.adStateOpen Then RSItemDesc.Close()
                 RSItemDesc.CursorLocation = CursorLocationEnum.adUseClient
                 RSItemDesc.Open("Select * From ItemDesc " & _
                                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & Icount + 1, BusyConn, _
@@ -491,7 +491,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSPStk As New Recordset
                 RSPStk = New ADODB.Recordset
-                If RSPStk.State = 1 Then RSPStk.Close()
+                If RSPStk.State = ObjectStateEnum.adStateOpen Then RSPStk.Close()
                 ' A client-side cursor is needed so that RecordCount returns the real row count,
                 ' which sizes the parameter array. ADO makes such a cursor static whatever cursor
                 ' type Open asks for.
@@ -604,7 +604,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfo(Icount).udtVchItemMCBinRef(binCounter).udtItemSRNoRef = Nothing
                 Dim RSSRNo As New Recordset
                 RSSRNo = New ADODB.Recordset
-                If RSSRNo.State = 1 Then RSSRNo.Close()
+                If RSSRNo.State = ObjectStateEnum.adStateOpen Then RSSRNo.Close()
                 RSSRNo.CursorLocation = CursorLocationEnum.adUseClient
                 RSSRNo.Open("Select   * From  ItemSerialNo" & _
                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSource.GridInfo(Icount).SrNo & " Order By GridSN", BusyConn, _
@@ -660,7 +660,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RS2a As New Recordset
                 RS2a = New ADODB.Recordset
-                If RS2a.State = 1 Then RS2a.Close()
+                If RS2a.State = ObjectStateEnum.adStateOpen Then RS2a.Close()
                 RS2a.CursorLocation = CursorLocationEnum.adUseClient
                 ' Batches are Tran3 rows of RecType 2, keyed by the grid SrNo.
                 RS2a.Open("Select   * From  Tran3 " & _
@@ -751,7 +751,7 @@ Partial Public Class FrmImportVouchers
             End If
 
 
-            If RSTran2.State = 1 Then RSTran2.Close()
+            If RSTran2.State = ObjectStateEnum.adStateOpen Then RSTran2.Close()
             If VchType = 8 Or VchType = 6 Then
                 RSTran2.Open("Select * From Tran2 " & _
                               " Where RecType In (2,7) and SrNo>1000 and VchCode=" & RS.Fields("VchCode").Value.ToString & " Order by Srno", _
@@ -854,7 +854,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSGST As New Recordset
                 RSGST = New ADODB.Recordset
-                If RSGST.State = 1 Then RSGST.Close()
+                If RSGST.State = ObjectStateEnum.adStateOpen Then RSGST.Close()
                 RSGST.CursorLocation = CursorLocationEnum.adUseClient
                 RSGST.Open("Select   * From VchGStSumItemWise " & _
                           "Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & udtSource.GridInfoConsumed(Icount).SrNo, BusyConn, _
@@ -892,7 +892,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSItemDesc As New Recordset
                 RSItemDesc = New ADODB.Recordset
-                If RSItemDesc.State = 1 Then RSItemDesc.Close()
+                If RSItemDesc.State = ObjectStateEnum.adStateOpen Then RSItemDesc.Close()
                 RSItemDesc.CursorLocation = CursorLocationEnum.adUseClient
                 RSItemDesc.Open("Select * From ItemDesc " & _
                                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & udtSource.GridInfoConsumed(Icount).SrNo, BusyConn, _
@@ -945,7 +945,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSPStk As New Recordset
                 RSPStk = New ADODB.Recordset
-                If RSPStk.State = 1 Then RSPStk.Close()
+                If RSPStk.State = ObjectStateEnum.adStateOpen Then RSPStk.Close()
                 RSPStk.CursorLocation = CursorLocationEnum.adUseClient
                 RSPStk.Open("Select   * From  ItemParamDet" & _
                           " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSn=" & udtSource.GridInfoConsumed(Icount).SrNo & " Order By SrNo", BusyConn, _
@@ -1045,7 +1045,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).udtItemSRNoRef = Nothing
                 Dim RSSRNo As New Recordset
                 RSSRNo = New ADODB.Recordset
-                If RSSRNo.State = 1 Then RSSRNo.Close()
+                If RSSRNo.State = ObjectStateEnum.adStateOpen Then RSSRNo.Close()
                 RSSRNo.CursorLocation = CursorLocationEnum.adUseClient
                 RSSRNo.Open("Select   * From  ItemSerialNo" & _
                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSource.GridInfoConsumed(Icount).SrNo & " Order By GridSN", BusyConn, _
@@ -1099,7 +1099,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RS2a As New Recordset
                 RS2a = New ADODB.Recordset
-                If RS2a.State = 1 Then RS2a.Close()
+                If RS2a.State = ObjectStateEnum.adStateOpen Then RS2a.Close()
                 RS2a.CursorLocation = CursorLocationEnum.adUseClient
                 RS2a.Open("Select   * From  Tran3 " & _
                             " Where RecType=2 and  VchCode=" & RS.Fields("VchCode").Value.ToString & _
@@ -1172,7 +1172,7 @@ Partial Public Class FrmImportVouchers
 
             If Icount > 0 Then NullEntry = False
 
-            If RSTran2.State = 1 Then RSTran2.Close()
+            If RSTran2.State = ObjectStateEnum.adStateOpen Then RSTran2.Close()
             ' Bill sundries are the RecType 3 rows of the voucher, read in SrNo order.
             RSTran2.Open("Select * From Tran2 " & _
                               " Where RecType In (3) and VchCode=" & RS.Fields("VchCode").Value.ToString & " Order by Srno", BusyConn, _
