@@ -2,11 +2,7 @@ Imports Microsoft.VisualBasic.ApplicationServices
 Imports VB = Microsoft.VisualBasic
 Imports ADODB
 Imports System.Data.OleDb
-Imports LanriZo.Module1
-Imports LanriZo.ExceltoDataset
-Imports LanriZo.CustomControls
 Imports System.Text.RegularExpressions
-Imports LanriZo.importmodule
 Imports DEN21
 
 Partial Public Class FrmImportVouchers
