@@ -210,7 +210,7 @@ Partial Public Class FrmImportVouchers
             ' Only the fixed-mode order type clears the material issue record type, and the NRGP
             ' path leaves it unchanged.
             If MorderTye = "Fixed Mode" Then
-                udtSource.MatIssRecType = 0
+                udtSource.MatIssRecType = TranModule.EnumVchMatIssueRecType.None
             End If
 
             ' Default currency code and rate, kept when the source has no positive CM5.
@@ -1243,7 +1243,7 @@ Partial Public Class FrmImportVouchers
 
                 udtSource.GridBSInfo(Icount).AccountPost = AccountCode
                 udtSource.GridBSInfo(Icount).AccountPartyPost = AccountPartyCode
-                udtSource.GridBSInfo(Icount).BS_NonAffectiveNature = 1
+                udtSource.GridBSInfo(Icount).BS_NonAffectiveNature = TranModule.EnumBSNonAffectiveNature.Normal
 
                 Icount = Icount + 1
                 RSTran2.MoveNext()

@@ -194,9 +194,9 @@ EndImport:
     Public Function MasterDrCr2Code(ByVal DRCR As String) As Long
         MasterDrCr2Code = 0
         If DRCR = "D" Then
-            MasterDrCr2Code = 1
+            MasterDrCr2Code = DEN21.DrCr_Enum.Dr
         Else
-            MasterDrCr2Code = 2
+            MasterDrCr2Code = DEN21.DrCr_Enum.Cr
         End If
     End Function
     Private Sub CmdSelectAll_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CmdSelectAll.CheckedChanged
