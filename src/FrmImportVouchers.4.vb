@@ -198,7 +198,7 @@ Partial Public Class FrmImportVouchers
             OpnItmInfo.udtItmJobIdRef(mCntr).TrackingID = P_RS.Fields("C3").Value
             OpnItmInfo.udtItmJobIdRef(mCntr).OpnJobID = ""
             OpnItmInfo.udtItmJobIdRef(mCntr).SrNo = mCntr + 1
-            OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode1 = CreateMasterAuto(P_RS.Fields("MasterCode1").Value.ToString, 6)
+            OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode1 = CreateMasterAuto(P_RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.Items)
             OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode2 = vchData.Party
             OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode3 = 0
             OpnItmInfo.udtItmJobIdRef(mCntr).DueDate = vchData.JobworkDate

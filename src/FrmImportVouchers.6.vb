@@ -64,17 +64,17 @@ Partial Public Class FrmImportVouchers
             End If
             ' BOM names resolve against master type 15 and material centres against type 11, and 0
             ' means not found.
-            udtSource.BOMCode = C_MS.MasterName2Code(udtSource.PartyName, 15, 0)
-            udtSource.MatCent = C_MS.MasterName2Code(udtSource.MatCentName, 11, 0)
+            udtSource.BOMCode = C_MS.MasterName2Code(udtSource.PartyName, BusyMasterTypeEnum.BillOfMaterial, 0)
+            udtSource.MatCent = C_MS.MasterName2Code(udtSource.MatCentName, BusyMasterTypeEnum.CostCenters, 0)
 
             udtSource.Party = udtSource.MatCent
             udtSource.SalePurType = 0
 
             If udtSource.MatCent = 0 Then
                 If VchType = 8 Then
-                    udtSource.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, 11)
+                    udtSource.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 Else
-                    udtSource.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 11)
+                    udtSource.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 End If
             End If
             ' Party is set again after the auto-create so that it follows the created material
@@ -86,9 +86,9 @@ Partial Public Class FrmImportVouchers
             ' stops the import below unless item-level material centres are enabled.
             If udtSource.BOMCode = 0 And P_ImportType = 3 Then
                 If VchType = 8 Then
-                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 15)
+                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.BillOfMaterial)
                 Else
-                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, 15)
+                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.BillOfMaterial)
                 End If
             End If
 
@@ -221,7 +221,7 @@ Partial Public Class FrmImportVouchers
             ' A positive CM5 names the currency master (type 7), and CurConRate gives the rate. An
             ' unknown currency stops the import before any item is read.
             If Val(RS.Fields("CM5").Value.ToString) > 0 Then
-                udtSource.CurrencyCode = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), 7, 0)
+                udtSource.CurrencyCode = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), enm_Masters.Currency, 0)
                 udtSource.CurrencyRate = RS.Fields("CurConRate").Value.ToString
                 If udtSource.CurrencyCode = 0 Then
                     ErrStr = "Currency Master Not Found  (Name : " & BusyMasterCode2Name(RS.Fields("CM5").Value.ToString) & ")"
@@ -304,7 +304,7 @@ Partial Public Class FrmImportVouchers
                 ' GST, parameter, serial and batch rows are looked up by this number. They only
                 ' line up when the source finished rows run 1, 2, 3 with no gaps.
                 udtSource.GridInfo(Icount).SrNo = Icount + 1
-                udtSource.GridInfo(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), 6, 0)
+                udtSource.GridInfo(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), BusyMasterTypeEnum.Items, 0)
 
                 If udtSource.GridInfo(Icount).ItemCode = 0 Then
                     ErrStr = "Item Master Not Found At SrNo " & Icount + 1 & " (Name : " & BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString) & ")"
@@ -318,7 +318,7 @@ Partial Public Class FrmImportVouchers
                 If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then
                     ' With item-level material centres, each row takes its own centre from the
                     ' source row's MasterCode2, and the centre is created if missing.
-                    udtSource.GridInfo(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, 11)
+                    udtSource.GridInfo(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
 
                 End If
 
@@ -340,7 +340,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfo(Icount).PerUnitSelectionName = udtMasterItem.MainUnit
                 ' CM3 names the unit master (type 8), which is created if missing. The returned
                 ' code also becomes the selected unit.
-                udtSource.GridInfo(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, 8)
+                udtSource.GridInfo(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, enm_Masters.Unit)
 
                 udtSource.GridInfo(Icount).PerUnitSelection = udtSource.GridInfo(Icount).GrdTag_UnitName
                 udtSource.GridInfo(Icount).ConFTypeAU = udtMasterItem.AltConType
@@ -770,7 +770,7 @@ Partial Public Class FrmImportVouchers
                 ' rows below are looked up by this number, so they match only when the source
                 ' consumed rows start at 1001 with no gaps.
                 udtSource.GridInfoConsumed(Icount).SrNo = Icount + 1001
-                udtSource.GridInfoConsumed(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), 6, 0)
+                udtSource.GridInfoConsumed(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), BusyMasterTypeEnum.Items, 0)
 
                 If udtSource.GridInfoConsumed(Icount).ItemCode = 0 Then
                     ErrStr = "Item Master Not Found At SrNo " & Icount + 1001 & " (Name : " & BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString) & ")"
@@ -786,7 +786,7 @@ Partial Public Class FrmImportVouchers
                 ' only MatCentCode.
                 udtSource.GridInfoConsumed(Icount).MatCentCode = udtSource.Party
                 If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then
-                    udtSource.GridInfoConsumed(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, 11)
+                    udtSource.GridInfoConsumed(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
 
                 End If
 
@@ -803,7 +803,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfoConsumed(Icount).ItemName = udtMasterItem.Name
                 udtSource.GridInfoConsumed(Icount).MatCentName = udtSource.MatCentName
                 udtSource.GridInfoConsumed(Icount).PerUnitSelectionName = udtMasterItem.MainUnit
-                udtSource.GridInfoConsumed(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, 8)
+                udtSource.GridInfoConsumed(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, enm_Masters.Unit)
 
                 udtSource.GridInfoConsumed(Icount).PerUnitSelection = udtSource.GridInfoConsumed(Icount).GrdTag_UnitName
                 udtSource.GridInfoConsumed(Icount).ConFTypeAU = udtMasterItem.AltConType
@@ -1185,7 +1185,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridBSInfo(Icount).BSundryName = BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString)
                 ' Bill sundry masters are type 9. The not-found check comes after the row is
                 ' filled, but an unknown sundry still stops the import before the save.
-                udtSource.GridBSInfo(Icount).BSCode = C_MS.MasterName2Code(udtSource.GridBSInfo(Icount).BSundryName, 9, 0)
+                udtSource.GridBSInfo(Icount).BSCode = C_MS.MasterName2Code(udtSource.GridBSInfo(Icount).BSundryName, BusyMasterTypeEnum.BillSundry, 0)
                 udtSource.GridBSInfo(Icount).Amount = RSTran2.Fields("Value3").Value.ToString
                 udtSource.GridBSInfo(Icount).V1 = udtSource.GridBSInfo(Icount).Amount
                 udtSource.GridBSInfo(Icount).V2 = 0

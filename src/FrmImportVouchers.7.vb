@@ -65,26 +65,26 @@ Partial Public Class FrmImportVouchers
                 udtSaleVchHdr.MatCentName = Publicvariables.BusyMasterCode2Name(RS.Fields("MasterCode1").Value.ToString)
             End If
 
-            udtSaleVchHdr.Party = C_MS.MasterName2Code(udtSaleVchHdr.PartyName, 11)
-            udtSaleVchHdr.MatCent = C_MS.MasterName2Code(udtSaleVchHdr.MatCentName, 11)
+            udtSaleVchHdr.Party = C_MS.MasterName2Code(udtSaleVchHdr.PartyName, BusyMasterTypeEnum.CostCenters)
+            udtSaleVchHdr.MatCent = C_MS.MasterName2Code(udtSaleVchHdr.MatCentName, BusyMasterTypeEnum.CostCenters)
             udtSaleVchHdr.SalePurType = 0
 
             ' Missing masters are created only when P_ImportType is 3. In any other mode a zero
             ' code stays and is rejected by the checks below.
             If udtSaleVchHdr.MatCent = 0 And P_ImportType = 3 Then
                 If VchType = 8 Then
-                    udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, 11)
+                    udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 Else
-                    udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 11)
+                    udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 End If
 
             End If
 
             If udtSaleVchHdr.Party = 0 And P_ImportType = 3 Then
                 If VchType = 8 Then
-                    udtSaleVchHdr.Party = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 11)
+                    udtSaleVchHdr.Party = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 Else
-                    udtSaleVchHdr.Party = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, 11)
+                    udtSaleVchHdr.Party = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 End If
             End If
 
@@ -190,7 +190,7 @@ Partial Public Class FrmImportVouchers
             ' Val returns 0 for an empty or non-numeric CM5, so such vouchers keep the default
             ' currency code and a rate of 1.
             If Val(RS.Fields("CM5").Value.ToString) > 0 Then
-                udtSaleVchHdr.CurrencyCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), 7)
+                udtSaleVchHdr.CurrencyCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), DEN21.enm_Masters.Currency)
                 udtSaleVchHdr.CurrencyRate = RS.Fields("CurConRate").Value.ToString
 
                 ' A non-zero CM5 whose name has no currency master aborts the voucher, rather than
@@ -274,7 +274,7 @@ Partial Public Class FrmImportVouchers
                 ' The per-line lookups below key on this number.
                 udtSaleVchHdr.GridInfo(iCnt1).SrNo = iCnt1 + 1
 
-                udtSaleVchHdr.GridInfo(iCnt1).ItemCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString), 6)
+                udtSaleVchHdr.GridInfo(iCnt1).ItemCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString), BusyMasterTypeEnum.Items)
                 ' An unknown item aborts the whole voucher. Nothing is saved for it.
                 If udtSaleVchHdr.GridInfo(iCnt1).ItemCode = 0 Then
                     ErrorMsg = "Item Master Not Found At SrNo " & iCnt1 + 1 & " (Name : " & Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString) & ")"
@@ -291,7 +291,7 @@ Partial Public Class FrmImportVouchers
                 ' the line's MasterCode2. That centre is created if missing, whatever the import
                 ' type.
                 If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then
-                    udtSaleVchHdr.GridInfo(iCnt1).MatCentCode = CreateMasterAuto(RsTran2.Fields("MasterCode2").Value.ToString, 11)
+                    udtSaleVchHdr.GridInfo(iCnt1).MatCentCode = CreateMasterAuto(RsTran2.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
 
                 End If
 
@@ -310,7 +310,7 @@ Partial Public Class FrmImportVouchers
 
                 udtSaleVchHdr.GridInfo(iCnt1).PerUnitSelectionName = udtItem.MainUnit
                 ' The unit master (type 8) is created from CM3 when missing.
-                udtSaleVchHdr.GridInfo(iCnt1).GrdTag_UnitName = CreateMasterAuto(RsTran2.Fields("CM3").Value.ToString, 8)
+                udtSaleVchHdr.GridInfo(iCnt1).GrdTag_UnitName = CreateMasterAuto(RsTran2.Fields("CM3").Value.ToString, DEN21.enm_Masters.Unit)
                 udtSaleVchHdr.GridInfo(iCnt1).PerUnitSelection = udtSaleVchHdr.GridInfo(iCnt1).GrdTag_UnitName
                 udtSaleVchHdr.GridInfo(iCnt1).ConFTypeAU = udtItem.AltConType
                 udtSaleVchHdr.GridInfo(iCnt1).ConFSU = udtItem.SubConFact
@@ -728,7 +728,7 @@ Partial Public Class FrmImportVouchers
                 ' are matched on this number.
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).SrNo = iCnt1 + 1001
 
-                udtSaleVchHdr.GridInfoConsumed(iCnt1).ItemCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString), 6)
+                udtSaleVchHdr.GridInfoConsumed(iCnt1).ItemCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString), BusyMasterTypeEnum.Items)
                 If udtSaleVchHdr.GridInfoConsumed(iCnt1).ItemCode = 0 Then
                     ErrorMsg = "Item Master Not Found At SrNo " & iCnt1 + 1001 & " (Name : " & Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString) & ")"
                     GoTo FormatError
@@ -742,7 +742,7 @@ Partial Public Class FrmImportVouchers
                 ' PartyCode takes the header material centre.
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).MatCentCode = udtSaleVchHdr.Party
                 If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).MatCentCode = CreateMasterAuto(RsTran2.Fields("MasterCode2").Value.ToString, 11)
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).MatCentCode = CreateMasterAuto(RsTran2.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
 
                 End If
 
@@ -759,7 +759,7 @@ Partial Public Class FrmImportVouchers
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).ItemName = udtItem.Name
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).MatCentName = udtSaleVchHdr.MatCentName
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).PerUnitSelectionName = udtItem.MainUnit
-                udtSaleVchHdr.GridInfoConsumed(iCnt1).GrdTag_UnitName = CreateMasterAuto(RsTran2.Fields("CM3").Value.ToString, 8)
+                udtSaleVchHdr.GridInfoConsumed(iCnt1).GrdTag_UnitName = CreateMasterAuto(RsTran2.Fields("CM3").Value.ToString, DEN21.enm_Masters.Unit)
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).PerUnitSelection = udtSaleVchHdr.GridInfoConsumed(iCnt1).GrdTag_UnitName
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).ConFTypeAU = udtItem.AltConType
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).ConFSU = udtItem.SubConFact
@@ -1131,7 +1131,7 @@ Partial Public Class FrmImportVouchers
             While Not RsTran2.EOF
                 udtSaleVchHdr.GridBSInfo(iCnt1).SrNo = iCnt1 + 1
                 udtSaleVchHdr.GridBSInfo(iCnt1).BSundryName = Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString)
-                udtSaleVchHdr.GridBSInfo(iCnt1).BSCode = C_MS.MasterName2Code(udtSaleVchHdr.GridBSInfo(iCnt1).BSundryName, 9)
+                udtSaleVchHdr.GridBSInfo(iCnt1).BSCode = C_MS.MasterName2Code(udtSaleVchHdr.GridBSInfo(iCnt1).BSundryName, BusyMasterTypeEnum.BillSundry)
 
                 udtSaleVchHdr.GridBSInfo(iCnt1).Amount = RsTran2.Fields("Value3").Value.ToString
 

@@ -58,13 +58,13 @@ Partial Public Class FrmImportVouchers
             End If
 
             udtSaleVchHdr.PartyName = Publicvariables.BusyMasterCode2Name(RS.Fields("MasterCode1").Value.ToString)
-            udtSaleVchHdr.Party = CreateMasterAuto(RS.Fields("MasterCode1").Value, 2)
+            udtSaleVchHdr.Party = CreateMasterAuto(RS.Fields("MasterCode1").Value, DEN21.enm_Masters.Party)
             udtSaleVchHdr.MatCentName = Publicvariables.BusyMasterCode2Name(RS.Fields("CM1").Value.ToString)
-            udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("CM1").Value, 11)
+            udtSaleVchHdr.MatCent = CreateMasterAuto(RS.Fields("CM1").Value, BusyMasterTypeEnum.CostCenters)
             If SaleSide = True Then
-                udtSaleVchHdr.SalePurType = CreateMasterAuto(RS.Fields("CM2").Value, 13)
+                udtSaleVchHdr.SalePurType = CreateMasterAuto(RS.Fields("CM2").Value, BusyMasterTypeEnum.SaleType)
             Else
-                udtSaleVchHdr.SalePurType = CreateMasterAuto(RS.Fields("CM2").Value, 14)
+                udtSaleVchHdr.SalePurType = CreateMasterAuto(RS.Fields("CM2").Value, BusyMasterTypeEnum.PurchaseType)
             End If
             If udtSaleVchHdr.SeriesCode = 0 Then
                 ErrorMsg = "Voucher Series Not Found  (Name : " & SeriesName & ")"
@@ -101,7 +101,7 @@ Partial Public Class FrmImportVouchers
             udtSaleVchHdr.CurrencyCode = 1391
             udtSaleVchHdr.CurrencyRate = 1
             If Val(RS.Fields("CM5").Value.ToString) > 0 Then
-                udtSaleVchHdr.CurrencyCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), 7)
+                udtSaleVchHdr.CurrencyCode = C_MS.MasterName2Code(Publicvariables.BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), DEN21.enm_Masters.Currency)
                 udtSaleVchHdr.CurrencyRate = RS.Fields("CurConRate").Value
                 If udtSaleVchHdr.CurrencyCode = 0 Then
                     ErrorMsg = "Currency Master Not Found  (Name : " & Publicvariables.BusyMasterCode2Name(RS.Fields("CM5").Value.ToString) & ")"
@@ -120,7 +120,7 @@ Partial Public Class FrmImportVouchers
             While Not RsTran2.EOF
                 With udtSaleVchHdr.GridInfo(iCnt1)
                     .SrNo = iCnt1 + 1
-                    .ItemCode = CreateMasterAuto(RsTran2.Fields("MasterCode1").Value, 6)
+                    .ItemCode = CreateMasterAuto(RsTran2.Fields("MasterCode1").Value, BusyMasterTypeEnum.Items)
                     If .ItemCode = 0 Then
                         ErrorMsg = "Item Master Not Found At SrNo " & iCnt1 + 1 & " (Name : " & Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString) & ")"
                         GoTo FormatError
@@ -132,7 +132,7 @@ Partial Public Class FrmImportVouchers
                     .PartyCode = udtSaleVchHdr.Party
                     .MatCentCode = udtSaleVchHdr.MatCent
                     .MatCentName = udtSaleVchHdr.MatCentName
-                    If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then .MatCentCode = CreateMasterAuto(RsTran2.Fields("MasterCode2").Value, 11)
+                    If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then .MatCentCode = CreateMasterAuto(RsTran2.Fields("MasterCode2").Value, BusyMasterTypeEnum.CostCenters)
 
                     Dim udtItem As DEN21.NewMasterService.udtMasterItem = C_NMS.LoadItemInfo_Vch(.ItemCode)
                     .ItemName = udtItem.Name
@@ -144,7 +144,7 @@ Partial Public Class FrmImportVouchers
                     .ConFSU = udtItem.SubConFact
                     .ConFTypeSU = udtItem.subConType
                     .PerUnitSelectionName = udtItem.MainUnit
-                    .GrdTag_UnitName = CreateMasterAuto(RsTran2.Fields("CM3").Value, 8)
+                    .GrdTag_UnitName = CreateMasterAuto(RsTran2.Fields("CM3").Value, DEN21.enm_Masters.Unit)
                     .GrdTag_Unit = .GrdTag_UnitName
                     .PerUnitSelection = .GrdTag_UnitName
 
@@ -233,7 +233,7 @@ Partial Public Class FrmImportVouchers
                 With udtSaleVchHdr.GridBSInfo(iCnt1)
                     .SrNo = iCnt1 + 1
                     .BSundryName = Publicvariables.BusyMasterCode2Name(RsTran2.Fields("MasterCode1").Value.ToString)
-                    .BSCode = CreateMasterAuto(RsTran2.Fields("MasterCode1").Value, 9)
+                    .BSCode = CreateMasterAuto(RsTran2.Fields("MasterCode1").Value, BusyMasterTypeEnum.BillSundry)
                     If .BSCode = 0 Then
                         ErrorMsg = "Bill Sundry Master Not Found At SrNo " & iCnt1 + 1 & " (Name : " & .BSundryName & ")"
                         GoTo FormatError
