@@ -20,17 +20,17 @@ Partial Public Class FrmImportVouchers
         Dim Err As String = ""
 
         Dim BusyVchSName As String
-        Dim BusyVchNo As Long
-        Dim ArrParty As String
+        Dim BusyVchCode As Long
+        Dim DrCrSide As String
         Dim k As Integer
         Dim j As Integer
         Dim L As Integer
-        Dim BusyRS As ADODB.Recordset
+        Dim TargetRS As ADODB.Recordset
         Dim RS4 As ADODB.Recordset
         Dim busyrefrs As ADODB.Recordset
         Dim RS6 As ADODB.Recordset
         Dim RS7 As ADODB.Recordset
-        Dim BusyVchCode As Long
+        Dim TargetVchCode As Long
         Dim ExtVchId As String
         Dim TranType As String
         Dim i As Integer
@@ -53,9 +53,9 @@ Partial Public Class FrmImportVouchers
             BusyVchSName = Microsoft.VisualBasic.Right(BusyVchSName, BusyVchSName.Length - 2)
 
             AccVchType = CInt(RS.Fields("VchType").Value.ToString)
-            ' BusyVchNo holds the source VchCode, not the voucher number. It is the key for the
+            ' BusyVchCode holds the source VchCode, not the voucher number. It is the key for the
             ' Tran2 and VchGSTSumItemWise queries.
-            BusyVchNo = CLng(RS.Fields("VchCode").Value.ToString)
+            BusyVchCode = CLng(RS.Fields("VchCode").Value.ToString)
             With BusyAccVchDetails
                 .Vchcode = 0
                 .SeriesCode = C_MS.MasterSeriesName2Code(BusyVchSName, AccVchType)
@@ -143,16 +143,16 @@ Partial Public Class FrmImportVouchers
                 BusyAccVchDetails.Narr2 = Microsoft.VisualBasic.Left(RS4.Fields("Narration2").Value.ToString, 80)
             End If
 
-            BusyRS = New ADODB.Recordset
-            BusyVchCode = 0
-            BusyRS.CursorLocation = CursorLocationEnum.adUseClient
+            TargetRS = New ADODB.Recordset
+            TargetVchCode = 0
+            TargetRS.CursorLocation = CursorLocationEnum.adUseClient
             ' Finds a target voucher already imported under the same key. The Len check leaves out
             ' rows with an empty ExternalVchId, and quotes are doubled so the key can sit inside a
             ' SQL string literal.
-            BusyRS = C_EQ.RunSqlQueryReturn("Select VchCode,VchNo,AutoVchNo From Tran1  Where  Len(ExternalVchId)>0 and  ExternalVchId ='" & Replace(ExtVchId, "'", "''") & "'  ", 1)
+            TargetRS = C_EQ.RunSqlQueryReturn("Select VchCode,VchNo,AutoVchNo From Tran1  Where  Len(ExternalVchId)>0 and  ExternalVchId ='" & Replace(ExtVchId, "'", "''") & "'  ", 1)
 
-            If BusyRS.RecordCount > 0 Then
-                BusyVchCode = BusyRS.Fields("VchCode").Value
+            If TargetRS.RecordCount > 0 Then
+                TargetVchCode = TargetRS.Fields("VchCode").Value
                 ' With RadioButton2 checked, existing vouchers are logged as already present and
                 ' left unchanged. Otherwise they are overwritten with the source data.
                 If RadioButton2.Checked = True Then
@@ -162,12 +162,12 @@ Partial Public Class FrmImportVouchers
                     ' Reusing the target VchCode turns the save into an update of the existing
                     ' voucher. It must be set before the ledger loop, because each body row copies
                     ' Vchcode from the header.
-                    BusyAccVchDetails.Vchcode = BusyVchCode
+                    BusyAccVchDetails.Vchcode = TargetVchCode
                     ' The existing target voucher number and AutoVchNo replace the source values,
                     ' so an update keeps the numbering already stored in the target. The number is
                     ' re-padded to 20 characters the same way as a new one.
-                    BusyAccVchDetails.VchNo = Microsoft.VisualBasic.Left(BusyRS.Fields("VchNo").Value.ToString.Trim.PadLeft(20), 20)
-                    BusyAccVchDetails.AutoVchNo = CLng(BusyRS.Fields("AutoVchNo").Value.ToString)
+                    BusyAccVchDetails.VchNo = Microsoft.VisualBasic.Left(TargetRS.Fields("VchNo").Value.ToString.Trim.PadLeft(20), 20)
+                    BusyAccVchDetails.AutoVchNo = CLng(TargetRS.Fields("AutoVchNo").Value.ToString)
                 End If
             End If
 
@@ -216,7 +216,7 @@ Partial Public Class FrmImportVouchers
             BusyrsEachMaster.CursorLocation = CursorLocationEnum.adUseClient
             ' Only ledger rows of RecType 1 and 5 are imported, in SrNo order. A voucher with none
             ' of these rows is rejected.
-            BusyrsEachMaster.Open("Select * From Tran2 Where  RecType  In (1,5)  and  VchCode=" & BusyVchNo & "   Order By SrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+            BusyrsEachMaster.Open("Select * From Tran2 Where  RecType  In (1,5)  and  VchCode=" & BusyVchCode & "   Order By SrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
             If BusyrsEachMaster.RecordCount = 0 Then
                 Err = "No Accounting Row Found"
                 GoTo Err_
@@ -225,7 +225,7 @@ Partial Public Class FrmImportVouchers
             BusyAccVchDetails.PartyCode = CreateMasterAuto(BusyrsEachMaster.Fields("MasterCode1").Value.ToString, enm_Masters.Party)
             k = 0
             j = 0
-            ArrParty = ""
+            DrCrSide = ""
             Do While Not BusyrsEachMaster.EOF
                 ' ReDim Preserve to j + 1 keeps one spare default element at the end, so the final
                 ' array holds one more element than the number of rows read.
@@ -233,14 +233,14 @@ Partial Public Class FrmImportVouchers
                 ' The Dr/Cr side always comes from the sign of Value1, even when Value2 supplies
                 ' the amount below. Negative means debit, zero or positive means credit.
                 If BusyrsEachMaster.Fields("Value1").Value < 0 Then
-                    ArrParty = "D"
+                    DrCrSide = "D"
                 Else
-                    ArrParty = "C"
+                    DrCrSide = "C"
                 End If
                 k = j
                 BusyAccVchDetails.UdtTranBodyDetails(j).SrNo = j + 1
                 BusyAccVchDetails.UdtTranBodyDetails(j).SeriesCode = BusyAccVchDetails.SeriesCode
-                BusyAccVchDetails.UdtTranBodyDetails(j).DC_Nature = MasterDrCr2Code(ArrParty)
+                BusyAccVchDetails.UdtTranBodyDetails(j).DC_Nature = MasterDrCr2Code(DrCrSide)
                 BusyAccVchDetails.UdtTranBodyDetails(j).VchType = BusyAccVchDetails.VchType
                 BusyAccVchDetails.UdtTranBodyDetails(j).VchDate = BusyAccVchDetails.VchDate
                 BusyAccVchDetails.UdtTranBodyDetails(j).vchcode = BusyAccVchDetails.Vchcode
@@ -257,13 +257,13 @@ Partial Public Class FrmImportVouchers
                     BusyAmount1 = CDbl(BusyrsEachMaster.Fields("Value2").Value.ToString)
                 End If
 
-                If ArrParty = "D" Then
+                If DrCrSide = "D" Then
                     ' Debit amounts are stored positive while Amount keeps the source sign. With
                     ' Value1 = -500 and Value2 = 0, DebitAmt is 500 and Amount is -500.
                     BusyAccVchDetails.UdtTranBodyDetails(j).DebitAmt = BusyAmount1 * -1
                     BusyAccVchDetails.UdtTranBodyDetails(j).CreditAmt = 0
                     BusyAccVchDetails.UdtTranBodyDetails(j).Amount = BusyAmount1
-                ElseIf ArrParty = "C" Then
+                ElseIf DrCrSide = "C" Then
                     BusyAccVchDetails.UdtTranBodyDetails(j).DebitAmt = 0
                     BusyAccVchDetails.UdtTranBodyDetails(j).CreditAmt = BusyAmount1
                     BusyAccVchDetails.UdtTranBodyDetails(j).Amount = BusyAmount1
@@ -417,7 +417,7 @@ Partial Public Class FrmImportVouchers
             RS7.CursorLocation = CursorLocationEnum.adUseClient
             'HSN Amount Details
             If AccVchType = 17 Or AccVchType = 18 Then
-                RS7.Open("Select   * From  VchGSTSumItemWise  Where VchCode=" & BusyVchNo & "   Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                RS7.Open("Select   * From  VchGSTSumItemWise  Where VchCode=" & BusyVchCode & "   Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 ' An empty item-wise summary jumps straight to SaveVoucher, so none of the later
                 ' GST blocks (Advance Receipt, Registered Expense, RCM, GST payment) run for this
                 ' voucher.
@@ -527,7 +527,7 @@ Partial Public Class FrmImportVouchers
             ' Advance receipts take AdvAmt from D1 rather than TaxableAmt and set no ITC or
             ' transaction nature.
             If BusyAccVchDetails.GstNature = "Advance Receipt" Then 'Advance Receipt with PO
-                RS7.Open("Select   * From  VchGSTSumItemWise  Where VchCode=" & BusyVchNo & "   Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                RS7.Open("Select   * From  VchGSTSumItemWise  Where VchCode=" & BusyVchCode & "   Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 If RS7.RecordCount = 0 Then GoTo SaveVoucher
                 j = 0
                 Do While Not RS7.EOF
@@ -565,7 +565,7 @@ Partial Public Class FrmImportVouchers
             End If
 
             If BusyAccVchDetails.GstNature = "Registered Expense(B2B)" Or BusyAccVchDetails.GstNature = "Registered Expense (B2B)" Then
-                RS7.Open("Select   * From  VchGSTSumItemWise  Where VchCode=" & BusyVchNo & "   Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                RS7.Open("Select   * From  VchGSTSumItemWise  Where VchCode=" & BusyVchCode & "   Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 If RS7.RecordCount = 0 Then GoTo SaveVoucher
                 j = 0
                 Do While Not RS7.EOF
@@ -614,7 +614,7 @@ Partial Public Class FrmImportVouchers
             End If
 
             If BusyAccVchDetails.GstNature = "Consolidated RCM Payable" Then
-                RS7.Open("Select  * from VchGSTSumItemWise Where VchCode=" & BusyVchNo & " Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                RS7.Open("Select  * from VchGSTSumItemWise Where VchCode=" & BusyVchCode & " Order By ItemSrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 ' Here an empty summary jumps to NOItem instead, which skips only the RCM block
                 ' and still reaches the GST payment check below.
                 If RS7.RecordCount = 0 Then GoTo NOItem
@@ -714,7 +714,7 @@ NOItem:
             ' array, so when several rows exist only the values of the last row remain at save
             ' time.
             If BusyAccVchDetails.GstNature = "GST Payment to Government" Then ' GST Challan
-                RS7.Open("Select   * From  GSTInfo  Where VchCode=" & BusyVchNo & " ", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                RS7.Open("Select   * From  GSTInfo  Where VchCode=" & BusyVchCode & " ", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 If RS7.RecordCount = 0 Then GoTo SaveVoucher
                 j = 0
                 Do While Not RS7.EOF
@@ -771,7 +771,7 @@ SaveVoucher:
             SaveLog(P_VchName, BusyAccVchDetails.VchDate, BusyAccVchDetails.VchNo, ex.ToString)
         Finally
             ' Runs on every way out of the Try, the Exit Sub and GoTo Err_ included.
-            For Each R As ADODB.Recordset In {RS4, BusyRS, BusyrsEachMaster, RS6, RS7}
+            For Each R As ADODB.Recordset In {RS4, TargetRS, BusyrsEachMaster, RS6, RS7}
                 If R IsNot Nothing AndAlso R.State = ObjectStateEnum.adStateOpen Then R.Close()
             Next
         End Try
