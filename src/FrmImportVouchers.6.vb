@@ -20,7 +20,7 @@ Partial Public Class FrmImportVouchers
         Dim udtSource As New DEN21.InventryVoucherUDT.TranSaleVchHeaderDetails
         Dim newInvVchr As DEN21.InventryVoucherUDT
 
-        Dim RetrunVchCode As Long
+        Dim NewVchCode As Long
         udtSource = Nothing
         newInvVchr = New DEN21.InventryVoucherUDT
         Try
@@ -185,31 +185,31 @@ Partial Public Class FrmImportVouchers
             ' `+` binds tighter than `&`, so the second part is the following year as a number.
             ' The result is the start year, a hyphen, then the next year.
             udtSource.NepaliFY = Year(CompInfo.FYBegin) & "-" & Year(CompInfo.FYBegin) + 1
-            Dim MorderTye As String = ""
+            Dim MOrderType As String = ""
             Dim MProcessMode As String = ""
 
             ' These strings are passed unchanged to GetVchRectypeID. Types 4 and 11 use the NRGP
             ' order type, all other types use "Fixed Mode", and every type uses "Direct".
             If VchType = 4 Then
-                MorderTye = "NRGP - Non Returnable Goods"
+                MOrderType = "NRGP - Non Returnable Goods"
                 MProcessMode = "Direct"
             ElseIf VchType = 11 Then
-                MorderTye = "NRGP - Non Returnable Goods"
+                MOrderType = "NRGP - Non Returnable Goods"
                 MProcessMode = "Direct"
             Else
-                MorderTye = "Fixed Mode"
+                MOrderType = "Fixed Mode"
                 MProcessMode = "Direct"
             End If
 
             Dim TMp As New TranModule.udtRectypeID
-            TMp = GetVchRectypeID(VchType, MorderTye, MProcessMode)
+            TMp = GetVchRectypeID(VchType, MOrderType, MProcessMode)
 
 
             udtSource.Rectype = TMp.newRectypeID
             udtSource.RectypeAdjustID = TMp.AdjRectypeID
             ' Only the fixed-mode order type clears the material issue record type, and the NRGP
             ' path leaves it unchanged.
-            If MorderTye = "Fixed Mode" Then
+            If MOrderType = "Fixed Mode" Then
                 udtSource.MatIssRecType = TranModule.EnumVchMatIssueRecType.None
             End If
 
@@ -1257,11 +1257,11 @@ Partial Public Class FrmImportVouchers
             Dim bcompyear As Date = CompInfo.BooksFrom
             ' udtSource.VchCode is 0 for a new voucher and the existing code when overwriting. The
             ' returned code feeds regeneration.
-            RetrunVchCode = newInvVchr.SaveInvVoucher(udtSource, VchType, bProgress, udtSource.VchCode, "", bcompyear, ReturnVoucher, False, CompInfo.BooksFrom, True)
+            NewVchCode = newInvVchr.SaveInvVoucher(udtSource, VchType, bProgress, udtSource.VchCode, "", bcompyear, ReturnVoucher, False, CompInfo.BooksFrom, True)
             If NullEntry = False Then
                 ' Regeneration runs unless CheckReGen is ticked, and never for a voucher with no
                 ' item rows.
-                If CheckReGen.Checked = False Then C_Addon.AfterSaveRegenerate(RetrunVchCode, VchType, udtSource)
+                If CheckReGen.Checked = False Then C_Addon.AfterSaveRegenerate(NewVchCode, VchType, udtSource)
             End If
 
             ' Marks the source voucher by copying Stamp into D1. It runs only after a successful
