@@ -258,7 +258,7 @@ Partial Public Class FrmImportVouchers
 
                 ' Creates the transport master (type 70) from the Transport text so the name
                 ' exists in the target.
-                Dim TrasportCode As Long = CreateMasterGeneralAuto(mRdoTemp.Fields("Transport").Value, 70)
+                CreateMasterGeneralAuto(mRdoTemp.Fields("Transport").Value, 70)
             End If
 
 
@@ -364,29 +364,29 @@ Partial Public Class FrmImportVouchers
 
                 udtSaleVchHdr.GridInfo(iCnt1).NetAmt_MultiCurr = udtSaleVchHdr.GridInfo(iCnt1).NetAmt
 
-                Dim mRdoVGond As New Recordset
-                mRdoVGond.CursorLocation = CursorLocationEnum.adUseClient
+                Dim mRdoGST As New Recordset
+                mRdoGST.CursorLocation = CursorLocationEnum.adUseClient
 
-                If mRdoVGond.State = ObjectStateEnum.adStateOpen Then mRdoVGond.Close()
+                If mRdoGST.State = ObjectStateEnum.adStateOpen Then mRdoGST.Close()
 
                 ' GST and description rows are matched by the line position counted from 1. This
                 ' equals SrNo for produced lines.
-                mRdoVGond.Open("Select   * From VchGStSumItemWise Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & iCnt1 + 1, BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                mRdoGST.Open("Select   * From VchGStSumItemWise Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & iCnt1 + 1, BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
 
                 ' When a GST summary row exists, AmtBeforeTax is replaced by Value3 instead of D5.
-                If mRdoVGond.RecordCount > 0 Then
+                If mRdoGST.RecordCount > 0 Then
                     udtSaleVchHdr.GridInfo(iCnt1).AmtBeforeTax = RsTran2.Fields("Value3").Value.ToString
                     udtSaleVchHdr.GridInfo(iCnt1).AmtBeforTax_MultiCurr = udtSaleVchHdr.GridInfo(iCnt1).AmtBeforeTax
 
                     ' LocType "1" fills IGST from TaxRate and D14. Any other value fills CGST from
                     ' TaxRate and D14, and SGST from TaxRate1 and D34. The unused component stays
                     ' at the array default of 0.
-                    If mRdoVGond.Fields("LocType").Value.ToString = "1" Then
-                        udtSaleVchHdr.GridInfo(iCnt1).IGSTPer = mRdoVGond.Fields("TaxRate").Value.ToString
+                    If mRdoGST.Fields("LocType").Value.ToString = "1" Then
+                        udtSaleVchHdr.GridInfo(iCnt1).IGSTPer = mRdoGST.Fields("TaxRate").Value.ToString
                         udtSaleVchHdr.GridInfo(iCnt1).GSTIGST_AMT = RsTran2.Fields("D14").Value.ToString
                     Else
-                        udtSaleVchHdr.GridInfo(iCnt1).CGSTPer = mRdoVGond.Fields("TaxRate").Value.ToString
-                        udtSaleVchHdr.GridInfo(iCnt1).SGSTPer = mRdoVGond.Fields("TaxRate1").Value.ToString
+                        udtSaleVchHdr.GridInfo(iCnt1).CGSTPer = mRdoGST.Fields("TaxRate").Value.ToString
+                        udtSaleVchHdr.GridInfo(iCnt1).SGSTPer = mRdoGST.Fields("TaxRate1").Value.ToString
                         udtSaleVchHdr.GridInfo(iCnt1).GSTCGST_AMT = RsTran2.Fields("D14").Value.ToString
                         udtSaleVchHdr.GridInfo(iCnt1).GSTSGST_AMT = RsTran2.Fields("D34").Value.ToString
 
@@ -567,53 +567,53 @@ Partial Public Class FrmImportVouchers
 
                 udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef = Nothing
 
-                Dim RsSerailNo As New Recordset
-                RsSerailNo.CursorLocation = CursorLocationEnum.adUseClient
-                If RsSerailNo.State = ObjectStateEnum.adStateOpen Then RsSerailNo.Close()
-                RsSerailNo.Open("Select   * From  ItemSerialNo Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSaleVchHdr.GridInfo(iCnt1).SrNo & " Order By GridSN", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                Dim RsSerialNo As New Recordset
+                RsSerialNo.CursorLocation = CursorLocationEnum.adUseClient
+                If RsSerialNo.State = ObjectStateEnum.adStateOpen Then RsSerialNo.Close()
+                RsSerialNo.Open("Select   * From  ItemSerialNo Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSaleVchHdr.GridInfo(iCnt1).SrNo & " Order By GridSN", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
                 ' Sized to RecordCount, so zero serial rows still leave one default element, and n
                 ' rows leave n + 1.
-                ReDim udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(RsSerailNo.RecordCount)
+                ReDim udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(RsSerialNo.RecordCount)
                 Dim mSerialCnt As Integer = 0
 
-                While Not RsSerailNo.EOF
+                While Not RsSerialNo.EOF
 
                     ' Voucher code, type and number are left empty on each serial row. Only the
                     ' item, material centre and bin tie it to this voucher here.
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchCode = 0
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchType = 0
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchNo = ""
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Dated = RsSerailNo.Fields("date").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Dated = RsSerialNo.Fields("date").Value
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).ItemCode = udtSaleVchHdr.GridInfo(iCnt1).ItemCode
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MCCode = udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).MCCode
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).BINCode = udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).Bin
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchItemSN = RsSerailNo.Fields("VchItemSN").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).GridSN = RsSerailNo.Fields("GridSN").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MRP = RsSerailNo.Fields("D3").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchItemSN = RsSerialNo.Fields("VchItemSN").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).GridSN = RsSerialNo.Fields("GridSN").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MRP = RsSerialNo.Fields("D3").Value
                     udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainAfterDiscount = 0
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainAmount = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SerialNum = RsSerailNo.Fields("SerialNo").Value.ToString.Trim
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainUnit = RsSerailNo.Fields("Value1").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltUnit = RsSerailNo.Fields("Value2").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubUnit = RsSerailNo.Fields("Value2").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainPrice = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltPrice = RsSerailNo.Fields("D2").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubPrice = RsSerailNo.Fields("D2").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v1 = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v5 = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc1 = RsSerailNo.Fields("C1").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc2 = RsSerailNo.Fields("C2").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc3 = RsSerailNo.Fields("C3").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc4 = RsSerailNo.Fields("C4").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc5 = RsSerailNo.Fields("C5").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc6 = RsSerailNo.Fields("C6").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc7 = RsSerailNo.Fields("C7").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc8 = RsSerailNo.Fields("C8").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc9 = RsSerailNo.Fields("C9").Value
-                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc10 = RsSerailNo.Fields("C10").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainAmount = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SerialNum = RsSerialNo.Fields("SerialNo").Value.ToString.Trim
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainUnit = RsSerialNo.Fields("Value1").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltUnit = RsSerialNo.Fields("Value2").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubUnit = RsSerialNo.Fields("Value2").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainPrice = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltPrice = RsSerialNo.Fields("D2").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubPrice = RsSerialNo.Fields("D2").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v1 = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v5 = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc1 = RsSerialNo.Fields("C1").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc2 = RsSerialNo.Fields("C2").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc3 = RsSerialNo.Fields("C3").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc4 = RsSerialNo.Fields("C4").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc5 = RsSerialNo.Fields("C5").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc6 = RsSerialNo.Fields("C6").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc7 = RsSerialNo.Fields("C7").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc8 = RsSerialNo.Fields("C8").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc9 = RsSerialNo.Fields("C9").Value
+                    udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc10 = RsSerialNo.Fields("C10").Value
 
                     mSerialCnt = mSerialCnt + 1
-                    RsSerailNo.MoveNext()
+                    RsSerialNo.MoveNext()
                 End While
 
                 udtSaleVchHdr.GridInfo(iCnt1).udtVchItemMCBinRef(NewRow).udtItemBatchRef = Nothing
@@ -991,49 +991,49 @@ Partial Public Class FrmImportVouchers
 
                 udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef = Nothing
 
-                Dim RsSerailNo As New Recordset
-                RsSerailNo.CursorLocation = CursorLocationEnum.adUseClient
-                If RsSerailNo.State = ObjectStateEnum.adStateOpen Then RsSerailNo.Close()
-                RsSerailNo.Open("Select   * From  ItemSerialNo Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSaleVchHdr.GridInfoConsumed(iCnt1).SrNo & " Order By GridSN", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+                Dim RsSerialNo As New Recordset
+                RsSerialNo.CursorLocation = CursorLocationEnum.adUseClient
+                If RsSerialNo.State = ObjectStateEnum.adStateOpen Then RsSerialNo.Close()
+                RsSerialNo.Open("Select   * From  ItemSerialNo Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSaleVchHdr.GridInfoConsumed(iCnt1).SrNo & " Order By GridSN", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
 
-                ReDim udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(RsSerailNo.RecordCount)
+                ReDim udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(RsSerialNo.RecordCount)
                 Dim mSerialCnt As Integer = 0
-                While Not RsSerailNo.EOF
+                While Not RsSerialNo.EOF
 
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchCode = 0
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchType = 0
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchNo = ""
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Dated = RsSerailNo.Fields("date").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Dated = RsSerialNo.Fields("date").Value
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).ItemCode = udtSaleVchHdr.GridInfoConsumed(iCnt1).ItemCode
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MCCode = udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).MCCode
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).BINCode = udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).Bin
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchItemSN = RsSerailNo.Fields("VchItemSN").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).GridSN = RsSerailNo.Fields("GridSN").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MRP = RsSerailNo.Fields("D3").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).VchItemSN = RsSerialNo.Fields("VchItemSN").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).GridSN = RsSerialNo.Fields("GridSN").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MRP = RsSerialNo.Fields("D3").Value
                     udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainAfterDiscount = 0
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainAmount = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SerialNum = RsSerailNo.Fields("SerialNo").Value.ToString.Trim
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainUnit = RsSerailNo.Fields("Value1").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltUnit = RsSerailNo.Fields("Value2").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubUnit = RsSerailNo.Fields("Value2").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainPrice = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltPrice = RsSerailNo.Fields("D2").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubPrice = RsSerailNo.Fields("D2").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v1 = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v5 = RsSerailNo.Fields("D1").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc1 = RsSerailNo.Fields("C1").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc2 = RsSerailNo.Fields("C2").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc3 = RsSerailNo.Fields("C3").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc4 = RsSerailNo.Fields("C4").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc5 = RsSerailNo.Fields("C5").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc6 = RsSerailNo.Fields("C6").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc7 = RsSerailNo.Fields("C7").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc8 = RsSerailNo.Fields("C8").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc9 = RsSerailNo.Fields("C9").Value
-                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc10 = RsSerailNo.Fields("C10").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainAmount = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SerialNum = RsSerialNo.Fields("SerialNo").Value.ToString.Trim
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainUnit = RsSerialNo.Fields("Value1").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltUnit = RsSerialNo.Fields("Value2").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubUnit = RsSerialNo.Fields("Value2").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).MainPrice = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).AltPrice = RsSerialNo.Fields("D2").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).SubPrice = RsSerialNo.Fields("D2").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v1 = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).v5 = RsSerialNo.Fields("D1").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc1 = RsSerialNo.Fields("C1").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc2 = RsSerialNo.Fields("C2").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc3 = RsSerialNo.Fields("C3").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc4 = RsSerialNo.Fields("C4").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc5 = RsSerialNo.Fields("C5").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc6 = RsSerialNo.Fields("C6").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc7 = RsSerialNo.Fields("C7").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc8 = RsSerialNo.Fields("C8").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc9 = RsSerialNo.Fields("C9").Value
+                    udtSaleVchHdr.GridInfoConsumed(iCnt1).udtVchItemMCBinRef(NewRow).udtItemSRNoRef(mSerialCnt).Desc10 = RsSerialNo.Fields("C10").Value
 
                     mSerialCnt = mSerialCnt + 1
-                    RsSerailNo.MoveNext()
+                    RsSerialNo.MoveNext()
                 End While
 
 
