@@ -67,7 +67,7 @@ Partial Public Class FrmImportVouchers
         End Select
     End Function
 
-    Private Sub LoadVouchersFromBusy(ByVal P_MasterType As Integer, ByVal P_VoucherNo As String, Optional ByVal SelectedOnly As String = "-1", Optional ByVal Datefilter As String = "01-04-2022")
+    Private Sub LoadVouchersFromBusy(ByVal P_VchType As Integer, ByVal P_VchName As String, Optional ByVal SelectedOnly As String = "-1", Optional ByVal Datefilter As String = "01-04-2022")
         On Error Resume Next
         Dim rs As New ADODB.Recordset
         Dim rsTask As New ADODB.Recordset
@@ -89,7 +89,7 @@ Partial Public Class FrmImportVouchers
         If SelectedOnly <> "-1" Then
             ExtraCondition = " and VchCode In (" & ToVchCodeList(SelectedOnly) & ")"
         End If
-        TallyVchName = GetVchType2Name(P_MasterType)
+        TallyVchName = GetVchType2Name(P_VchType)
         lblStatus.Text = "Please Wait While Checking  " & TallyVchName & " Voucher  ( Date -" & Datefilter & ")"
         lblVchDetails.Text = " "
         System.Windows.Forms.Application.DoEvents()
@@ -109,7 +109,7 @@ Partial Public Class FrmImportVouchers
         ' SeriesCodeAllowed goes into the In list as it stands, so it must already hold a
         ' comma-separated list of series codes.
         Err.Clear()
-        rs.Open("Select   * From Tran1  Where   VchSeriesCode In (" & SeriesCodeAllowed & ")    and    VchType=" & P_MasterType & ExtraCondition & datequery & " and Date>=" & BusStartDate & "   and Date<=" & BusEndDate & "    Order By VchCode ", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        rs.Open("Select   * From Tran1  Where   VchSeriesCode In (" & SeriesCodeAllowed & ")    and    VchType=" & P_VchType & ExtraCondition & datequery & " and Date>=" & BusStartDate & "   and Date<=" & BusEndDate & "    Order By VchCode ", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         ' A query that fails to open goes into the run's log, not passed over as no vouchers.
         If Err.Number <> 0 Then
             SaveLog(TallyVchName, CDate(Datefilter), "", Err.Description)
@@ -127,7 +127,7 @@ Partial Public Class FrmImportVouchers
         SaveErrorToErrorLogFile("Voucher", "Date  - " & Datefilter, TallyVchName, "Total Records", rs.RecordCount)
 
         Dim l_Vch_Type_name As String
-        l_Vch_Type_name = GetVchType2Name(P_MasterType)
+        l_Vch_Type_name = GetVchType2Name(P_VchType)
         Do While rs.EOF = False
 
             ' The quit flag is checked once per voucher, so vouchers saved before it was set
@@ -138,7 +138,7 @@ Partial Public Class FrmImportVouchers
             ' Rounded percent of vouchers reached. For example, voucher 3 of 8 gives 37.5,
             ' shown as 38. The last voucher always gives 100.
             ProgressBar1.Value = CInt(System.Math.Round(i / rs.RecordCount * 100))
-            lblStatus.Text = "Please Wait While Saving " & P_VoucherNo & " Voucher   (" & i & " Out Of " & rs.RecordCount & ")"
+            lblStatus.Text = "Please Wait While Saving " & P_VchName & " Voucher   (" & i & " Out Of " & rs.RecordCount & ")"
             lblVchDetails.Text = "VchNo :  " & rs.Fields("VchNo").Value.ToString().Trim() & "    ,   Date   : " & VB.Format(rs.Fields("Date").Value, "dd-MM-yyy")
 
 
@@ -152,7 +152,7 @@ Partial Public Class FrmImportVouchers
 
             ' Type codes not listed here, such as 7 or 20 to 23, still advance the counter and
             ' the log, but no save routine runs for them.
-            Select Case P_MasterType
+            Select Case P_VchType
 
                 Case 2, 3, 4, 9, 10, 11, 12, 13, 26, 27
                     SaveInventoryVoucher(rs, l_Vch_Type_name)
