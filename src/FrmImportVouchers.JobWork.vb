@@ -65,7 +65,7 @@ Partial Public Class FrmImportVouchers
 
         Dim rstJobVch As New ADODB.Recordset
         Dim mCntr As Integer = 0
-        Dim mOrginalMqty As Double = 0
+        Dim mOriginalMQty As Double = 0
         Dim mItmMQty As Double = Itemdata.MainQty
         Dim mItmAQty As Double = Itemdata.AltQty
 
@@ -88,9 +88,9 @@ Partial Public Class FrmImportVouchers
             ' The balance is rounded to 2 decimals only for the positive test. A residue such as
             ' 0.004 counts as closed, while the subtraction further down still uses the unrounded
             ' field.
-            mOrginalMqty = FormatNumber(rstJobVch.Fields("mQ").Value.ToString, 2)
+            mOriginalMQty = FormatNumber(rstJobVch.Fields("mQ").Value.ToString, 2)
 
-            If mOrginalMqty > 0 Then
+            If mOriginalMQty > 0 Then
                 ' Allocation stops as soon as the main remainder reaches zero.
                 If mItmMQty = 0 Then Exit Do
                 ' The array grows by one per allocated balance and keeps earlier entries. Its

@@ -16,7 +16,7 @@ Partial Public Class FrmImportVouchers
         Dim ErrStr As String = ""
         Dim VchType As Integer
         Dim MasterName As String
-        Dim UdtMastrConfig As New DEN21.MasterConfig
+        Dim ObjMasterConfig As New DEN21.MasterConfig
         Dim udtSource As New DEN21.InventryVoucherUDT.TranSaleVchHeaderDetails
         Dim newInvVchr As DEN21.InventryVoucherUDT
 
@@ -513,7 +513,7 @@ Partial Public Class FrmImportVouchers
 
 
                     If RSPStk.RecordCount > 0 Then
-                        UdtMastrConfig.GetParamGrpConfig(udtSource.GridInfo(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
+                        ObjMasterConfig.GetParamGrpConfig(udtSource.GridInfo(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
                     End If
 
                     Do While Not RSPStk.EOF
@@ -552,17 +552,17 @@ Partial Public Class FrmImportVouchers
                                 .Para1 = (RSPStk.Fields("C1").Value)
                             Else
 
-                                .Para1 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
+                                .Para1 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
                             End If
                             If GridParameterB = 0 Then
                                 .Para2 = (RSPStk.Fields("C2").Value)
                             Else
-                                .Para2 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
+                                .Para2 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
                             End If
                             If GridParameterC = 0 Then
                                 .Para3 = (RSPStk.Fields("C3").Value)
                             Else
-                                .Para3 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
+                                .Para3 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
                             End If
 
                             .BCN = RSPStk.Fields("BCN").Value
@@ -964,7 +964,7 @@ Partial Public Class FrmImportVouchers
 
 
                     If RSPStk.RecordCount > 0 Then
-                        UdtMastrConfig.GetParamGrpConfig(udtSource.GridInfoConsumed(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
+                        ObjMasterConfig.GetParamGrpConfig(udtSource.GridInfoConsumed(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
                     End If
 
                     Do While Not RSPStk.EOF
@@ -999,17 +999,17 @@ Partial Public Class FrmImportVouchers
                                 .Para1 = (RSPStk.Fields("C1").Value)
                             Else
 
-                                .Para1 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
+                                .Para1 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
                             End If
                             If GridParameterB = 0 Then
                                 .Para2 = (RSPStk.Fields("C2").Value)
                             Else
-                                .Para2 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
+                                .Para2 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
                             End If
                             If GridParameterC = 0 Then
                                 .Para3 = (RSPStk.Fields("C3").Value)
                             Else
-                                .Para3 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
+                                .Para3 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
                             End If
 
                             .BCN = RSPStk.Fields("BCN").Value
