@@ -16,11 +16,11 @@ Partial Public Class FrmImportVouchers
         Dim ErrStr As String = ""
         Dim VchType As Integer
         Dim MasterName As String
-        Dim UdtMastrConfig As New DEN21.MasterConfig
+        Dim ObjMasterConfig As New DEN21.MasterConfig
         Dim udtSource As New DEN21.InventryVoucherUDT.TranSaleVchHeaderDetails
         Dim newInvVchr As DEN21.InventryVoucherUDT
 
-        Dim RetrunVchCode As Long
+        Dim NewVchCode As Long
         udtSource = Nothing
         newInvVchr = New DEN21.InventryVoucherUDT
         Try
@@ -64,17 +64,17 @@ Partial Public Class FrmImportVouchers
             End If
             ' BOM names resolve against master type 15 and material centres against type 11, and 0
             ' means not found.
-            udtSource.BOMCode = C_MS.MasterName2Code(udtSource.PartyName, 15, 0)
-            udtSource.MatCent = C_MS.MasterName2Code(udtSource.MatCentName, 11, 0)
+            udtSource.BOMCode = C_MS.MasterName2Code(udtSource.PartyName, BusyMasterTypeEnum.BillOfMaterial, 0)
+            udtSource.MatCent = C_MS.MasterName2Code(udtSource.MatCentName, BusyMasterTypeEnum.CostCenters, 0)
 
             udtSource.Party = udtSource.MatCent
             udtSource.SalePurType = 0
 
             If udtSource.MatCent = 0 Then
                 If VchType = 8 Then
-                    udtSource.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, 11)
+                    udtSource.MatCent = CreateMasterAuto(RS.Fields("CM1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 Else
-                    udtSource.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 11)
+                    udtSource.MatCent = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.CostCenters)
                 End If
             End If
             ' Party is set again after the auto-create so that it follows the created material
@@ -86,9 +86,9 @@ Partial Public Class FrmImportVouchers
             ' stops the import below unless item-level material centres are enabled.
             If udtSource.BOMCode = 0 And P_ImportType = 3 Then
                 If VchType = 8 Then
-                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, 15)
+                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.BillOfMaterial)
                 Else
-                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, 15)
+                    udtSource.BOMCode = CreateMasterAuto(RS.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.BillOfMaterial)
                 End If
             End If
 
@@ -155,7 +155,7 @@ Partial Public Class FrmImportVouchers
             " Where SrNo=1 and   VchCode=" & RS.Fields("VchCode").Value.ToString, BusyConn, _
                       CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
             udtSource.BOMQty = RSLI.Fields("Value1").Value
-            If RSLI.State = 1 Then RSLI.Close()
+            If RSLI.State = ObjectStateEnum.adStateOpen Then RSLI.Close()
             ' The same recordset is reused on the target connection to read the BOM's unit code
             ' from Master1.V2.
             RSLI.Open("Select V2 From Master1 " & _
@@ -185,32 +185,32 @@ Partial Public Class FrmImportVouchers
             ' `+` binds tighter than `&`, so the second part is the following year as a number.
             ' The result is the start year, a hyphen, then the next year.
             udtSource.NepaliFY = Year(CompInfo.FYBegin) & "-" & Year(CompInfo.FYBegin) + 1
-            Dim MorderTye As String = ""
+            Dim MOrderType As String = ""
             Dim MProcessMode As String = ""
 
             ' These strings are passed unchanged to GetVchRectypeID. Types 4 and 11 use the NRGP
             ' order type, all other types use "Fixed Mode", and every type uses "Direct".
             If VchType = 4 Then
-                MorderTye = "NRGP - Non Returnable Goods"
+                MOrderType = "NRGP - Non Returnable Goods"
                 MProcessMode = "Direct"
             ElseIf VchType = 11 Then
-                MorderTye = "NRGP - Non Returnable Goods"
+                MOrderType = "NRGP - Non Returnable Goods"
                 MProcessMode = "Direct"
             Else
-                MorderTye = "Fixed Mode"
+                MOrderType = "Fixed Mode"
                 MProcessMode = "Direct"
             End If
 
             Dim TMp As New TranModule.udtRectypeID
-            TMp = GetVchRectypeID(VchType, MorderTye, MProcessMode)
+            TMp = GetVchRectypeID(VchType, MOrderType, MProcessMode)
 
 
             udtSource.Rectype = TMp.newRectypeID
             udtSource.RectypeAdjustID = TMp.AdjRectypeID
             ' Only the fixed-mode order type clears the material issue record type, and the NRGP
             ' path leaves it unchanged.
-            If MorderTye = "Fixed Mode" Then
-                udtSource.MatIssRecType = 0
+            If MOrderType = "Fixed Mode" Then
+                udtSource.MatIssRecType = TranModule.EnumVchMatIssueRecType.None
             End If
 
             ' Default currency code and rate, kept when the source has no positive CM5.
@@ -221,7 +221,7 @@ Partial Public Class FrmImportVouchers
             ' A positive CM5 names the currency master (type 7), and CurConRate gives the rate. An
             ' unknown currency stops the import before any item is read.
             If Val(RS.Fields("CM5").Value.ToString) > 0 Then
-                udtSource.CurrencyCode = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), 7, 0)
+                udtSource.CurrencyCode = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CM5").Value.ToString), enm_Masters.Currency, 0)
                 udtSource.CurrencyRate = RS.Fields("CurConRate").Value.ToString
                 If udtSource.CurrencyCode = 0 Then
                     ErrStr = "Currency Master Not Found  (Name : " & BusyMasterCode2Name(RS.Fields("CM5").Value.ToString) & ")"
@@ -304,7 +304,7 @@ Partial Public Class FrmImportVouchers
                 ' GST, parameter, serial and batch rows are looked up by this number. They only
                 ' line up when the source finished rows run 1, 2, 3 with no gaps.
                 udtSource.GridInfo(Icount).SrNo = Icount + 1
-                udtSource.GridInfo(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), 6, 0)
+                udtSource.GridInfo(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), BusyMasterTypeEnum.Items, 0)
 
                 If udtSource.GridInfo(Icount).ItemCode = 0 Then
                     ErrStr = "Item Master Not Found At SrNo " & Icount + 1 & " (Name : " & BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString) & ")"
@@ -318,7 +318,7 @@ Partial Public Class FrmImportVouchers
                 If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then
                     ' With item-level material centres, each row takes its own centre from the
                     ' source row's MasterCode2, and the centre is created if missing.
-                    udtSource.GridInfo(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, 11)
+                    udtSource.GridInfo(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
 
                 End If
 
@@ -340,7 +340,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfo(Icount).PerUnitSelectionName = udtMasterItem.MainUnit
                 ' CM3 names the unit master (type 8), which is created if missing. The returned
                 ' code also becomes the selected unit.
-                udtSource.GridInfo(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, 8)
+                udtSource.GridInfo(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, enm_Masters.Unit)
 
                 udtSource.GridInfo(Icount).PerUnitSelection = udtSource.GridInfo(Icount).GrdTag_UnitName
                 udtSource.GridInfo(Icount).ConFTypeAU = udtMasterItem.AltConType
@@ -389,7 +389,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSGST As New Recordset
                 RSGST = New ADODB.Recordset
-                If RSGST.State = 1 Then RSGST.Close()
+                If RSGST.State = ObjectStateEnum.adStateOpen Then RSGST.Close()
                 RSGST.CursorLocation = CursorLocationEnum.adUseClient
                 RSGST.Open("Select   * From VchGStSumItemWise " & _
                           "Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & Icount + 1, _
@@ -435,7 +435,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSItemDesc As New Recordset
                 RSItemDesc = New ADODB.Recordset
-                If RSItemDesc.State = 1 Then RSItemDesc.Close()
+                If RSItemDesc.State = ObjectStateEnum.adStateOpen Then RSItemDesc.Close()
                 RSItemDesc.CursorLocation = CursorLocationEnum.adUseClient
                 RSItemDesc.Open("Select * From ItemDesc " & _
                                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & Icount + 1, BusyConn, _
@@ -491,7 +491,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSPStk As New Recordset
                 RSPStk = New ADODB.Recordset
-                If RSPStk.State = 1 Then RSPStk.Close()
+                If RSPStk.State = ObjectStateEnum.adStateOpen Then RSPStk.Close()
                 ' A client-side cursor is needed so that RecordCount returns the real row count,
                 ' which sizes the parameter array. ADO makes such a cursor static whatever cursor
                 ' type Open asks for.
@@ -513,7 +513,7 @@ Partial Public Class FrmImportVouchers
 
 
                     If RSPStk.RecordCount > 0 Then
-                        UdtMastrConfig.GetParamGrpConfig(udtSource.GridInfo(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
+                        ObjMasterConfig.GetParamGrpConfig(udtSource.GridInfo(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
                     End If
 
                     Do While Not RSPStk.EOF
@@ -552,17 +552,17 @@ Partial Public Class FrmImportVouchers
                                 .Para1 = (RSPStk.Fields("C1").Value)
                             Else
 
-                                .Para1 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
+                                .Para1 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
                             End If
                             If GridParameterB = 0 Then
                                 .Para2 = (RSPStk.Fields("C2").Value)
                             Else
-                                .Para2 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
+                                .Para2 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
                             End If
                             If GridParameterC = 0 Then
                                 .Para3 = (RSPStk.Fields("C3").Value)
                             Else
-                                .Para3 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
+                                .Para3 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
                             End If
 
                             .BCN = RSPStk.Fields("BCN").Value
@@ -604,7 +604,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfo(Icount).udtVchItemMCBinRef(binCounter).udtItemSRNoRef = Nothing
                 Dim RSSRNo As New Recordset
                 RSSRNo = New ADODB.Recordset
-                If RSSRNo.State = 1 Then RSSRNo.Close()
+                If RSSRNo.State = ObjectStateEnum.adStateOpen Then RSSRNo.Close()
                 RSSRNo.CursorLocation = CursorLocationEnum.adUseClient
                 RSSRNo.Open("Select   * From  ItemSerialNo" & _
                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSource.GridInfo(Icount).SrNo & " Order By GridSN", BusyConn, _
@@ -660,7 +660,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RS2a As New Recordset
                 RS2a = New ADODB.Recordset
-                If RS2a.State = 1 Then RS2a.Close()
+                If RS2a.State = ObjectStateEnum.adStateOpen Then RS2a.Close()
                 RS2a.CursorLocation = CursorLocationEnum.adUseClient
                 ' Batches are Tran3 rows of RecType 2, keyed by the grid SrNo.
                 RS2a.Open("Select   * From  Tran3 " & _
@@ -751,7 +751,7 @@ Partial Public Class FrmImportVouchers
             End If
 
 
-            If RSTran2.State = 1 Then RSTran2.Close()
+            If RSTran2.State = ObjectStateEnum.adStateOpen Then RSTran2.Close()
             If VchType = 8 Or VchType = 6 Then
                 RSTran2.Open("Select * From Tran2 " & _
                               " Where RecType In (2,7) and SrNo>1000 and VchCode=" & RS.Fields("VchCode").Value.ToString & " Order by Srno", _
@@ -770,7 +770,7 @@ Partial Public Class FrmImportVouchers
                 ' rows below are looked up by this number, so they match only when the source
                 ' consumed rows start at 1001 with no gaps.
                 udtSource.GridInfoConsumed(Icount).SrNo = Icount + 1001
-                udtSource.GridInfoConsumed(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), 6, 0)
+                udtSource.GridInfoConsumed(Icount).ItemCode = C_MS.MasterName2Code(BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString), BusyMasterTypeEnum.Items, 0)
 
                 If udtSource.GridInfoConsumed(Icount).ItemCode = 0 Then
                     ErrStr = "Item Master Not Found At SrNo " & Icount + 1001 & " (Name : " & BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString) & ")"
@@ -786,7 +786,7 @@ Partial Public Class FrmImportVouchers
                 ' only MatCentCode.
                 udtSource.GridInfoConsumed(Icount).MatCentCode = udtSource.Party
                 If UdtInvConfig.udtInvMultiGodownDet.EnableItemLevelMC = True Then
-                    udtSource.GridInfoConsumed(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, 11)
+                    udtSource.GridInfoConsumed(Icount).MatCentCode = CreateMasterAuto(RSTran2.Fields("MasterCode2").Value.ToString, BusyMasterTypeEnum.CostCenters)
 
                 End If
 
@@ -803,7 +803,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfoConsumed(Icount).ItemName = udtMasterItem.Name
                 udtSource.GridInfoConsumed(Icount).MatCentName = udtSource.MatCentName
                 udtSource.GridInfoConsumed(Icount).PerUnitSelectionName = udtMasterItem.MainUnit
-                udtSource.GridInfoConsumed(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, 8)
+                udtSource.GridInfoConsumed(Icount).GrdTag_UnitName = CreateMasterAuto(RSTran2.Fields("CM3").Value.ToString, enm_Masters.Unit)
 
                 udtSource.GridInfoConsumed(Icount).PerUnitSelection = udtSource.GridInfoConsumed(Icount).GrdTag_UnitName
                 udtSource.GridInfoConsumed(Icount).ConFTypeAU = udtMasterItem.AltConType
@@ -854,7 +854,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSGST As New Recordset
                 RSGST = New ADODB.Recordset
-                If RSGST.State = 1 Then RSGST.Close()
+                If RSGST.State = ObjectStateEnum.adStateOpen Then RSGST.Close()
                 RSGST.CursorLocation = CursorLocationEnum.adUseClient
                 RSGST.Open("Select   * From VchGStSumItemWise " & _
                           "Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and ItemSrNo=" & udtSource.GridInfoConsumed(Icount).SrNo, BusyConn, _
@@ -892,7 +892,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSItemDesc As New Recordset
                 RSItemDesc = New ADODB.Recordset
-                If RSItemDesc.State = 1 Then RSItemDesc.Close()
+                If RSItemDesc.State = ObjectStateEnum.adStateOpen Then RSItemDesc.Close()
                 RSItemDesc.CursorLocation = CursorLocationEnum.adUseClient
                 RSItemDesc.Open("Select * From ItemDesc " & _
                                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and SrNo=" & udtSource.GridInfoConsumed(Icount).SrNo, BusyConn, _
@@ -945,7 +945,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RSPStk As New Recordset
                 RSPStk = New ADODB.Recordset
-                If RSPStk.State = 1 Then RSPStk.Close()
+                If RSPStk.State = ObjectStateEnum.adStateOpen Then RSPStk.Close()
                 RSPStk.CursorLocation = CursorLocationEnum.adUseClient
                 RSPStk.Open("Select   * From  ItemParamDet" & _
                           " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSn=" & udtSource.GridInfoConsumed(Icount).SrNo & " Order By SrNo", BusyConn, _
@@ -964,7 +964,7 @@ Partial Public Class FrmImportVouchers
 
 
                     If RSPStk.RecordCount > 0 Then
-                        UdtMastrConfig.GetParamGrpConfig(udtSource.GridInfoConsumed(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
+                        ObjMasterConfig.GetParamGrpConfig(udtSource.GridInfoConsumed(Icount).ItemCode, GridParameterA, GridParameterB, GridParameterC, 0, 0, ParaMeterCode)
                     End If
 
                     Do While Not RSPStk.EOF
@@ -999,17 +999,17 @@ Partial Public Class FrmImportVouchers
                                 .Para1 = (RSPStk.Fields("C1").Value)
                             Else
 
-                                .Para1 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
+                                .Para1 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C1").Value, 1, ParaMeterCode)
                             End If
                             If GridParameterB = 0 Then
                                 .Para2 = (RSPStk.Fields("C2").Value)
                             Else
-                                .Para2 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
+                                .Para2 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C2").Value, 2, ParaMeterCode)
                             End If
                             If GridParameterC = 0 Then
                                 .Para3 = (RSPStk.Fields("C3").Value)
                             Else
-                                .Para3 = UdtMastrConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
+                                .Para3 = ObjMasterConfig.MasterParameterName2Code(RSPStk.Fields("C3").Value, 3, ParaMeterCode)
                             End If
 
                             .BCN = RSPStk.Fields("BCN").Value
@@ -1045,7 +1045,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridInfoConsumed(Icount).udtVchItemMCBinRef(binCounter).udtItemSRNoRef = Nothing
                 Dim RSSRNo As New Recordset
                 RSSRNo = New ADODB.Recordset
-                If RSSRNo.State = 1 Then RSSRNo.Close()
+                If RSSRNo.State = ObjectStateEnum.adStateOpen Then RSSRNo.Close()
                 RSSRNo.CursorLocation = CursorLocationEnum.adUseClient
                 RSSRNo.Open("Select   * From  ItemSerialNo" & _
                 " Where VchCode=" & RS.Fields("VchCode").Value.ToString & " and VchItemSN=" & udtSource.GridInfoConsumed(Icount).SrNo & " Order By GridSN", BusyConn, _
@@ -1099,7 +1099,7 @@ Partial Public Class FrmImportVouchers
 
                 Dim RS2a As New Recordset
                 RS2a = New ADODB.Recordset
-                If RS2a.State = 1 Then RS2a.Close()
+                If RS2a.State = ObjectStateEnum.adStateOpen Then RS2a.Close()
                 RS2a.CursorLocation = CursorLocationEnum.adUseClient
                 RS2a.Open("Select   * From  Tran3 " & _
                             " Where RecType=2 and  VchCode=" & RS.Fields("VchCode").Value.ToString & _
@@ -1172,7 +1172,7 @@ Partial Public Class FrmImportVouchers
 
             If Icount > 0 Then NullEntry = False
 
-            If RSTran2.State = 1 Then RSTran2.Close()
+            If RSTran2.State = ObjectStateEnum.adStateOpen Then RSTran2.Close()
             ' Bill sundries are the RecType 3 rows of the voucher, read in SrNo order.
             RSTran2.Open("Select * From Tran2 " & _
                               " Where RecType In (3) and VchCode=" & RS.Fields("VchCode").Value.ToString & " Order by Srno", BusyConn, _
@@ -1185,7 +1185,7 @@ Partial Public Class FrmImportVouchers
                 udtSource.GridBSInfo(Icount).BSundryName = BusyMasterCode2Name(RSTran2.Fields("MasterCode1").Value.ToString)
                 ' Bill sundry masters are type 9. The not-found check comes after the row is
                 ' filled, but an unknown sundry still stops the import before the save.
-                udtSource.GridBSInfo(Icount).BSCode = C_MS.MasterName2Code(udtSource.GridBSInfo(Icount).BSundryName, 9, 0)
+                udtSource.GridBSInfo(Icount).BSCode = C_MS.MasterName2Code(udtSource.GridBSInfo(Icount).BSundryName, BusyMasterTypeEnum.BillSundry, 0)
                 udtSource.GridBSInfo(Icount).Amount = RSTran2.Fields("Value3").Value.ToString
                 udtSource.GridBSInfo(Icount).V1 = udtSource.GridBSInfo(Icount).Amount
                 udtSource.GridBSInfo(Icount).V2 = 0
@@ -1243,7 +1243,7 @@ Partial Public Class FrmImportVouchers
 
                 udtSource.GridBSInfo(Icount).AccountPost = AccountCode
                 udtSource.GridBSInfo(Icount).AccountPartyPost = AccountPartyCode
-                udtSource.GridBSInfo(Icount).BS_NonAffectiveNature = 1
+                udtSource.GridBSInfo(Icount).BS_NonAffectiveNature = TranModule.EnumBSNonAffectiveNature.Normal
 
                 Icount = Icount + 1
                 RSTran2.MoveNext()
@@ -1257,11 +1257,11 @@ Partial Public Class FrmImportVouchers
             Dim bcompyear As Date = CompInfo.BooksFrom
             ' udtSource.VchCode is 0 for a new voucher and the existing code when overwriting. The
             ' returned code feeds regeneration.
-            RetrunVchCode = newInvVchr.SaveInvVoucher(udtSource, VchType, bProgress, udtSource.VchCode, "", bcompyear, ReturnVoucher, False, CompInfo.BooksFrom, True)
+            NewVchCode = newInvVchr.SaveInvVoucher(udtSource, VchType, bProgress, udtSource.VchCode, "", bcompyear, ReturnVoucher, False, CompInfo.BooksFrom, True)
             If NullEntry = False Then
                 ' Regeneration runs unless CheckReGen is ticked, and never for a voucher with no
                 ' item rows.
-                If CheckReGen.Checked = False Then C_Addon.AfterSaveRegenerate(RetrunVchCode, VchType, udtSource)
+                If CheckReGen.Checked = False Then C_Addon.AfterSaveRegenerate(NewVchCode, VchType, udtSource)
             End If
 
             ' Marks the source voucher by copying Stamp into D1. It runs only after a successful

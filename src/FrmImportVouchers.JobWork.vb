@@ -2,11 +2,7 @@ Imports Microsoft.VisualBasic.ApplicationServices
 Imports VB = Microsoft.VisualBasic
 Imports ADODB
 Imports System.Data.OleDb
-Imports LanriZo.Module1
-Imports LanriZo.ExceltoDataset
-Imports LanriZo.CustomControls
 Imports System.Text.RegularExpressions
-Imports LanriZo.importmodule
 Imports DEN21
 
 Partial Public Class FrmImportVouchers
@@ -69,7 +65,7 @@ Partial Public Class FrmImportVouchers
 
         Dim rstJobVch As New ADODB.Recordset
         Dim mCntr As Integer = 0
-        Dim mOrginalMqty As Double = 0
+        Dim mOriginalMQty As Double = 0
         Dim mItmMQty As Double = Itemdata.MainQty
         Dim mItmAQty As Double = Itemdata.AltQty
 
@@ -92,9 +88,9 @@ Partial Public Class FrmImportVouchers
             ' The balance is rounded to 2 decimals only for the positive test. A residue such as
             ' 0.004 counts as closed, while the subtraction further down still uses the unrounded
             ' field.
-            mOrginalMqty = FormatNumber(rstJobVch.Fields("mQ").Value.ToString, 2)
+            mOriginalMQty = FormatNumber(rstJobVch.Fields("mQ").Value.ToString, 2)
 
-            If mOrginalMqty > 0 Then
+            If mOriginalMQty > 0 Then
                 ' Allocation stops as soon as the main remainder reaches zero.
                 If mItmMQty = 0 Then Exit Do
                 ' The array grows by one per allocated balance and keeps earlier entries. Its
@@ -202,7 +198,7 @@ Partial Public Class FrmImportVouchers
             OpnItmInfo.udtItmJobIdRef(mCntr).TrackingID = P_RS.Fields("C3").Value
             OpnItmInfo.udtItmJobIdRef(mCntr).OpnJobID = ""
             OpnItmInfo.udtItmJobIdRef(mCntr).SrNo = mCntr + 1
-            OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode1 = CreateMasterAuto(P_RS.Fields("MasterCode1").Value.ToString, 6)
+            OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode1 = CreateMasterAuto(P_RS.Fields("MasterCode1").Value.ToString, BusyMasterTypeEnum.Items)
             OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode2 = vchData.Party
             OpnItmInfo.udtItmJobIdRef(mCntr).MasterCode3 = 0
             OpnItmInfo.udtItmJobIdRef(mCntr).DueDate = vchData.JobworkDate
@@ -239,7 +235,7 @@ Partial Public Class FrmImportVouchers
             OpnItmInfo.udtItmJobIdRef(mCntr).Refcode = 0
 
             RS = New ADODB.Recordset
-            If RS.State = 1 Then RS.Close()
+            If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
             RS.CursorLocation = CursorLocationEnum.adUseClient
             ' The RefCode comes from the first method 1 row for the same MasterCode1 on
             ' DollarConn. If no such row exists, Refcode stays 0.
