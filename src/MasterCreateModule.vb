@@ -88,7 +88,7 @@ Module MasterCreateModule
             Case 1
                 AddAccountGroup(RS)
             Case 2
-                AddAccountMastrer(RS)
+                AddAccountMaster(RS)
             Case 5
                 AddItemGroup(RS)
             Case 6
@@ -368,84 +368,84 @@ SaveCompoundRaw:
     End Sub
 
 
-    Private Function P_Category(ByVal P_Val As Long) As String
+    Private Function PriceListName(ByVal P_Val As Long) As String
         If P_Val = 101 Then
-            P_Category = "Price List 1"
+            PriceListName = "Price List 1"
 
         ElseIf P_Val = 102 Then
-            P_Category = "Price List 2"
+            PriceListName = "Price List 2"
 
         ElseIf P_Val = 103 Then
-            P_Category = "Price List 3"
+            PriceListName = "Price List 3"
 
         ElseIf P_Val = 104 Then
-            P_Category = "Price List 4"
+            PriceListName = "Price List 4"
 
         ElseIf P_Val = 105 Then
-            P_Category = "Price List 5"
+            PriceListName = "Price List 5"
 
         ElseIf P_Val = 106 Then
-            P_Category = "Price List 6"
+            PriceListName = "Price List 6"
 
         ElseIf P_Val = 107 Then
-            P_Category = "Price List 7"
+            PriceListName = "Price List 7"
 
         ElseIf P_Val = 108 Then
-            P_Category = "Price List 8"
+            PriceListName = "Price List 8"
 
         ElseIf P_Val = 109 Then
-            P_Category = "Price List 9"
+            PriceListName = "Price List 9"
 
         ElseIf P_Val = 110 Then
-            P_Category = "Price List 10"
+            PriceListName = "Price List 10"
 
         ElseIf P_Val = 111 Then
-            P_Category = "Price List 11"
+            PriceListName = "Price List 11"
 
         ElseIf P_Val = 112 Then
-            P_Category = "Price List 12"
+            PriceListName = "Price List 12"
 
         ElseIf P_Val = 113 Then
-            P_Category = "Price List 13"
+            PriceListName = "Price List 13"
 
         ElseIf P_Val = 114 Then
-            P_Category = "Price List 14"
+            PriceListName = "Price List 14"
 
         ElseIf P_Val = 115 Then
-            P_Category = "Price List 15"
+            PriceListName = "Price List 15"
 
         ElseIf P_Val = 116 Then
-            P_Category = "Price List 16"
+            PriceListName = "Price List 16"
 
         ElseIf P_Val = 117 Then
-            P_Category = "Price List 17"
+            PriceListName = "Price List 17"
 
         ElseIf P_Val = 118 Then
-            P_Category = "Price List 18"
+            PriceListName = "Price List 18"
 
         ElseIf P_Val = 119 Then
-            P_Category = "Price List 19"
+            PriceListName = "Price List 19"
 
         ElseIf P_Val = 120 Then
-            P_Category = "Price List 20"
+            PriceListName = "Price List 20"
 
         ElseIf P_Val = 121 Then
-            P_Category = "Price List 21"
+            PriceListName = "Price List 21"
 
         ElseIf P_Val = 122 Then
-            P_Category = "Price List 22"
+            PriceListName = "Price List 22"
 
         ElseIf P_Val = 123 Then
-            P_Category = "Price List 23"
+            PriceListName = "Price List 23"
 
         ElseIf P_Val = 124 Then
-            P_Category = "Price List 24"
+            PriceListName = "Price List 24"
 
         ElseIf P_Val = 125 Then
-            P_Category = "Price List 25"
+            PriceListName = "Price List 25"
 
         ElseIf P_Val = 126 Then
-            P_Category = "Price List 26"
+            PriceListName = "Price List 26"
 
         End If
     End Function
@@ -728,7 +728,7 @@ SaveCompoundRaw:
                     udtMasterItem.udtMasterItemMultiPriceList(i).MRP = RSC.Fields("D3").Value
                     udtMasterItem.udtMasterItemMultiPriceList(i).Notional = ""
                     udtMasterItem.udtMasterItemMultiPriceList(i).Price = RSC.Fields("D1").Value
-                    udtMasterItem.udtMasterItemMultiPriceList(i).PriceListCode = P_Category(RSC.Fields("I1").Value)
+                    udtMasterItem.udtMasterItemMultiPriceList(i).PriceListCode = PriceListName(RSC.Fields("I1").Value)
                     udtMasterItem.udtMasterItemMultiPriceList(i).SalePurType = RSC.Fields("I2").Value
 
                     Category = Category + 1
@@ -899,9 +899,9 @@ ParameterImport:
                 Dim PrvPara1 As Long = 0
                 Dim ParaGrpHeadOption As Integer = 0
                 Dim ParaGrpHeadOption2 As Integer = 0
-                Dim ParaGrpHeadoption3 As Integer = 0
+                Dim ParaGrpHeadOption3 As Integer = 0
                 If RSMC.RecordCount > 0 Then
-                    MC.GetParamGrpConfig(udtMasterItem.UnderGrp, ParaGrpHeadOption, ParaGrpHeadOption2, ParaGrpHeadoption3, 0, 0, PrvPara1)
+                    MC.GetParamGrpConfig(udtMasterItem.UnderGrp, ParaGrpHeadOption, ParaGrpHeadOption2, ParaGrpHeadOption3, 0, 0, PrvPara1)
                 End If
                 Do Until RSMC.EOF
                     udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Vchcode = 0
@@ -944,7 +944,7 @@ ParameterImport:
                     Else
                         udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Para2 = MC.MasterParameterName2Code(RSMC.Fields("C2").Value, 2, PrvPara1)
                     End If
-                    If ParaGrpHeadoption3 = 0 Then
+                    If ParaGrpHeadOption3 = 0 Then
                         udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Para3 = RSMC.Fields("C3").Value
                     Else
                         udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Para3 = MC.MasterParameterName2Code(RSMC.Fields("C3").Value, 3, PrvPara1)
@@ -1533,7 +1533,7 @@ EditExistingBS:
         SaveLog("Sales Man", udtMasterSalesMan.Name, LastMsg)
     End Sub
 
-    Public Sub AddAccountMastrer(ByVal P_RS As ADODB.Recordset)
+    Public Sub AddAccountMaster(ByVal P_RS As ADODB.Recordset)
         SaveMasterLogFile("Start")
         Dim LastMsg As String
         Dim RS, RS1 As New ADODB.Recordset
