@@ -305,7 +305,7 @@ Module MasterCreateModule
         Loop
 
 ByProductBOM:
-        If RS.State = 1 Then RS.Close()
+        If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
         RS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RS.Open("Select   * From  MasterSupport  Where MasterCode=" & P_RS.Fields("Code").Value & " and I1=3  Order By I2", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -608,7 +608,7 @@ SaveCompoundRaw:
             udtMasterItem.MaintainStk = True
         End If
 
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL = New ADODB.Recordset
         RSPL.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 501 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -616,7 +616,7 @@ SaveCompoundRaw:
             udtMasterItem.SaleSpcDiscount = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 30, 0)
 
         End If
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 601 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSPL.RecordCount > 0 Then
             udtMasterItem.PurSpcDiscount = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 30, 0)
@@ -637,13 +637,13 @@ SaveCompoundRaw:
         If udtMasterItem.PurCompMarkup = "" Then udtMasterItem.PurCompMarkup = P_RS.Fields("D17").Value
 
 
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 701 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSPL.RecordCount > 0 Then
             udtMasterItem.SaleSpcMarkup = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 31, 0)
 
         End If
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 801 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSPL.RecordCount > 0 Then
             udtMasterItem.PurSpcMarkup = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 31, 0)
@@ -668,7 +668,7 @@ SaveCompoundRaw:
         End If
 
 
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL = New ADODB.Recordset
         RSPL.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSPL.Open("Select Cm1,D1,D2,D3,I2,I3,I4,* From MasterSupport Where MasterType=6 and I1>900 and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -781,7 +781,7 @@ SaveCompoundRaw:
 
                 If udtMasterItem.BatchWise = False Then GoTo SerialNoImport
                 Dim RSBatch As New ADODB.Recordset
-                If RSBatch.State = 1 Then RSBatch.Close()
+                If RSBatch.State = ObjectStateEnum.adStateOpen Then RSBatch.Close()
                 RSBatch.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSBatch.Open("Select  *  From Tran3 Where rectype=2 and VchType=1  and MasterCode1=" & P_RS.Fields("Code").Value & "   and MasterCode2=" & RSDetail.Fields("MasterCode2").Value & "     Order By SrNo" _
                 , BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -850,7 +850,7 @@ SerialNoImport:
                 ' New Serial No Import
                 Dim RSSerial As New ADODB.Recordset
 
-                If RSSerial.State = 1 Then RSSerial.Close()
+                If RSSerial.State = ObjectStateEnum.adStateOpen Then RSSerial.Close()
                 RSSerial.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSSerial.Open("Select * From ItemSerialNo Where VchType=1 and ItemCode=" & P_RS.Fields("Code").Value & " and MCCode=" & RSDetail.Fields("MasterCode2").Value & "       ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -889,7 +889,7 @@ SerialNoImport:
 ParameterImport:
                 If udtMasterItem.ParameterDet = False Then GoTo MultiMRPWise
 
-                If RSMC.State = 1 Then RSMC.Close()
+                If RSMC.State = ObjectStateEnum.adStateOpen Then RSMC.Close()
                 RSMC.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSMC.Open("Select * From ItemParamDet Where VchType=1 and ItemCode=" & P_RS.Fields("Code").Value & " and MCCode=" & RSDetail.Fields("MasterCode2").Value & " Order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -975,14 +975,14 @@ ParameterImport:
 MultiMRPWise:
                 udtMasterItem.MRPWise = False
                 Dim RSSubDetails As New ADODB.Recordset
-                If RSSubDetails.State = 1 Then RSSubDetails.Close()
+                If RSSubDetails.State = ObjectStateEnum.adStateOpen Then RSSubDetails.Close()
 
-                RSSubDetails.CursorLocation = 3
+                RSSubDetails.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
                 RSSubDetails.Open("Select * From Tran2 Where Rectype=6 and mastercode1=" & P_RS.Fields("Code").Value & " and mastercode2=" & RSDetail.Fields("MasterCode2").Value & " Order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 If RSSubDetails.RecordCount > 0 Then udtMasterItem.MRPWise = True
-                If RSSubDetails.State = 1 Then RSSubDetails.Close()
-                RSSubDetails.CursorLocation = 3
+                If RSSubDetails.State = ObjectStateEnum.adStateOpen Then RSSubDetails.Close()
+                RSSubDetails.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSSubDetails.Open("Select * From Tran2 Where Rectype=6 and mastercode1=" & P_RS.Fields("Code").Value & " and mastercode2=" & RSDetail.Fields("MasterCode2").Value & " Order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                 ReDim udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmMRPWiseRef(0 To RSSubDetails.RecordCount - 1)
@@ -1033,7 +1033,7 @@ CreateNewMaster:
         LastMsg = C_MC.SetItemMaster(udtMasterItem, DollarUserName)
         SaveMasterLogFile("Completed Den21")
 SaveItemMaster:
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         SaveLog("Item Master", udtMasterItem.Name, LastMsg)
     End Sub
 
@@ -1349,7 +1349,7 @@ EditExistingBS:
         Else
             udtTaxCate.BasisAppOn = 18
         End If
-        If RS.State = 1 Then RS.Close()
+        If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
 
         RS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RS.Open("Select * From MasterSupport Where   Date>=" & GetDateQrySTrDollar(GetDateString("01-01-2000")) & "  and   MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -1872,8 +1872,8 @@ SaveLogParty:
                 IsDebtorCredtor = True
                 Exit Function
             End If
-            If RSConfig.State = 1 Then RSConfig.Close()
-            RSConfig.CursorLocation = 3
+            If RSConfig.State = ObjectStateEnum.adStateOpen Then RSConfig.Close()
+            RSConfig.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             RSConfig.Open("Select ParentGrp From Master1  Where Code=" & P_GrpCode & "", DollarConn, adOpenDynamic, adLockBatchOptimistic)
             If RSConfig.RecordCount = 0 Then
                 IsDebtorCredtor = False
