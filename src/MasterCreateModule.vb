@@ -85,29 +85,29 @@ Module MasterCreateModule
         Last_Master_Created = 0
         C_MC.AfterSaveMasterCode = 0
         Select Case P_MasterType
-            Case 1
+            Case BusyMasterTypeEnum.AccountGroups
                 AddAccountGroup(RS)
-            Case 2
+            Case BusyMasterTypeEnum.Accounts
                 AddAccountMaster(RS)
-            Case 5
+            Case BusyMasterTypeEnum.ItemGroups
                 AddItemGroup(RS)
-            Case 6
+            Case BusyMasterTypeEnum.Items
                 AddItemMaster(RS)
-            Case 8
+            Case BusyMasterTypeEnum.ItemUnits
                 AddItemUnit(RS)
-            Case 9
+            Case BusyMasterTypeEnum.BillSundry
                 AddBillSundry(RS)
-            Case 10
+            Case BusyMasterTypeEnum.CostCenterGroups
                 AddMaterialCenterGroup(RS)
-            Case 11
+            Case BusyMasterTypeEnum.CostCenters
                 AddMaterialCenter(RS)
-            Case 13, 14
+            Case BusyMasterTypeEnum.SaleType, BusyMasterTypeEnum.PurchaseType
                 AddSaleType(RS)
-            Case 15
+            Case BusyMasterTypeEnum.BillOfMaterial
                 AddBomMaster(RS)
-            Case 19
+            Case BusyMasterTypeEnum.SalesMan
                 AddSalesMan(RS)
-            Case 25
+            Case BusyMasterTypeEnum.Tax_Rule
                 AddTaxCategory(RS)
         End Select
 
@@ -154,7 +154,7 @@ Module MasterCreateModule
         Else
 
             udtMasterAccGrp.PrimaryGrp = False
-            udtMasterAccGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 1)
+            udtMasterAccGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.AccountGroups)
         End If
 
         LastMsg = C_MC.SetAccountGrpMaster(udtMasterAccGrp, DollarUserName)
@@ -247,13 +247,13 @@ Module MasterCreateModule
         udtMasterBOM.BOMParam4 = ""
         udtMasterBOM.BOMParam5 = ""
 
-        udtMasterBOM.ItemProduce = CreateMasterAuto(P_RS.Fields("CM1").Value, 6)
-        udtMasterBOM.Unit = CreateMasterAuto(P_RS.Fields("CM2").Value, 8)
-        udtMasterBOM.DefaultMCGenerate = CreateMasterAuto(P_RS.Fields("CM3").Value, 11)
+        udtMasterBOM.ItemProduce = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Items)
+        udtMasterBOM.Unit = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
+        udtMasterBOM.DefaultMCGenerate = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.CostCenters)
         If udtMasterBOM.DefaultMCGenerate = 0 Then
             udtMasterBOM.DefaultMCGenerate = 201
         End If
-        udtMasterBOM.DefaultMCConsume = CreateMasterAuto(P_RS.Fields("CM4").Value, 11)
+        udtMasterBOM.DefaultMCConsume = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.CostCenters)
         If udtMasterBOM.DefaultMCConsume = 0 Then
             udtMasterBOM.DefaultMCConsume = 201
         End If
@@ -280,9 +280,9 @@ Module MasterCreateModule
             ReDim Preserve udtMasterBOM.udtMasterBOMRawConsumedDetails(i + 1)
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).SrNo = i + 1
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Type = 1
-            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, 6)
+            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, BusyMasterTypeEnum.Items)
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Qty = RS.Fields("D1").Value
-            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, 8)
+            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).YesNo = False
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).SubBom = 0
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).ParamYesNo = 0
@@ -317,9 +317,9 @@ ByProductBOM:
             ReDim Preserve udtMasterBOM.udtMasterBOMByProductDetails(i + 1)
             udtMasterBOM.udtMasterBOMByProductDetails(i).SrNo = i + 1
             udtMasterBOM.udtMasterBOMByProductDetails(i).Type = 2
-            udtMasterBOM.udtMasterBOMByProductDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, 6)
+            udtMasterBOM.udtMasterBOMByProductDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, BusyMasterTypeEnum.Items)
             udtMasterBOM.udtMasterBOMByProductDetails(i).Qty = RS.Fields("D1").Value
-            udtMasterBOM.udtMasterBOMByProductDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, 8)
+            udtMasterBOM.udtMasterBOMByProductDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
             udtMasterBOM.udtMasterBOMByProductDetails(i).YesNo = False
             udtMasterBOM.udtMasterBOMByProductDetails(i).SubBom = 0
             udtMasterBOM.udtMasterBOMByProductDetails(i).ParamYesNo = 0
@@ -530,31 +530,31 @@ SaveCompoundRaw:
         RS1.Close()
 
 
-        udtMasterItem.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 5)
+        udtMasterItem.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.ItemGroups)
 
-        udtMasterItem.MainUnit = CreateMasterAuto(P_RS.Fields("CM1").Value, 8)
-        udtMasterItem.AltUnit = CreateMasterAuto(P_RS.Fields("CM2").Value, 8)
+        udtMasterItem.MainUnit = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.ItemUnits)
+        udtMasterItem.AltUnit = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
         udtMasterItem.SubUnit = udtMasterItem.AltUnit
-        udtMasterItem.TaxCategory = CreateMasterAuto(P_RS.Fields("CM8").Value, 25)
+        udtMasterItem.TaxCategory = CreateMasterAuto(P_RS.Fields("CM8").Value, BusyMasterTypeEnum.Tax_Rule)
         If udtMasterItem.TaxCategory = 0 Then udtMasterItem.TaxCategory = C_MS.MasterName2Code("<<---None--->>", 25, 0)
         If udtMasterItem.TaxCategory = 0 Then
             LastMsg = "Item Tax Category Not Found  !"
             GoTo SaveItemMaster
         End If
 
-        udtMasterItem.VenderName = CreateMasterAuto(P_RS.Fields("CM9").Value, 2)
+        udtMasterItem.VenderName = CreateMasterAuto(P_RS.Fields("CM9").Value, BusyMasterTypeEnum.Accounts)
         If Val(udtMasterItem.VenderName) > 0 Then
             udtMasterItem.SpcDefVenderYesNo = True
         Else
             udtMasterItem.SpcDefVenderYesNo = False
         End If
 
-        udtMasterItem.SalesAccName = CreateMasterAuto(P_RS.Fields("CM3").Value, 2)
+        udtMasterItem.SalesAccName = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.Accounts)
         udtMasterItem.SpcSalesAccYesNo = P_RS.Fields("B31").Value
         udtMasterItem.SpcSalesAcc = P_RS.Fields("B36").Value
         If udtMasterItem.SpcSalesAcc Then udtMasterItem.SpcSalesAccYesNo = True
 
-        udtMasterItem.PurAccName = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
+        udtMasterItem.PurAccName = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
         udtMasterItem.SpcPurcAccYesNo = P_RS.Fields("B35").Value
         udtMasterItem.SpcPurcAcc = P_RS.Fields("B37").Value
         If udtMasterItem.SpcPurcAcc Then udtMasterItem.SpcPurcAccYesNo = True
@@ -678,7 +678,7 @@ SaveCompoundRaw:
             udtMasterItem.SetCritical = True
             Do While RSPL.EOF = False
                 udtMasterItem.udtMasterItemCriticalInfo(i).SrNo = i + 1
-                udtMasterItem.udtMasterItemCriticalInfo(i).MCCode = CreateMasterAuto(RSPL.Fields("CM1").Value, 11)
+                udtMasterItem.udtMasterItemCriticalInfo(i).MCCode = CreateMasterAuto(RSPL.Fields("CM1").Value, BusyMasterTypeEnum.CostCenters)
                 udtMasterItem.udtMasterItemCriticalInfo(i).MinQty = RSPL.Fields("D1").Value
                 udtMasterItem.udtMasterItemCriticalInfo(i).MaxQty = RSPL.Fields("D2").Value
                 udtMasterItem.udtMasterItemCriticalInfo(i).ReOrdQty = RSPL.Fields("D3").Value
@@ -762,7 +762,7 @@ SaveCompoundRaw:
                 Dim InvLow As Integer = 0
                 udtMasterItem.OpnItm(i).SrNo = i + 1
 
-                udtMasterItem.OpnItm(i).MC = CreateMasterAuto(RSDetail.Fields("MasterCode2").Value, 11)
+                udtMasterItem.OpnItm(i).MC = CreateMasterAuto(RSDetail.Fields("MasterCode2").Value, BusyMasterTypeEnum.CostCenters)
                 udtMasterItem.OpnItm(i).MainQty = RSDetail.Fields("D1").Value
                 udtMasterItem.OpnItm(i).AltQty = RSDetail.Fields("D2").Value
                 udtMasterItem.OpnItm(i).SubQty = RSDetail.Fields("D2").Value
@@ -1077,7 +1077,7 @@ SaveItemMaster:
 
 
         udtMasterBillSundry.PrvBSNo = P_RS.Fields("I4").Value + 1
-        udtMasterBillSundry.BSCalAccount = CreateMasterAuto(P_RS.Fields("CM11").Value, 9)
+        udtMasterBillSundry.BSCalAccount = CreateMasterAuto(P_RS.Fields("CM11").Value, BusyMasterTypeEnum.BillSundry)
         If P_RS.Fields("I6").Value = 0 Then
             udtMasterBillSundry.RoundOffBS = False
             udtMasterBillSundry.RoundOffBSLimit = P_RS.Fields("I6").Value
@@ -1260,10 +1260,10 @@ EditExistingBS:
             udtMasterBillSundry.PurAdjustPartyAmt = False
         End If
 
-        udtMasterBillSundry.SaleAccHeadPost = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterBillSundry.PurAccHeadPost = CreateMasterAuto(P_RS.Fields("CM2").Value, 2)
-        udtMasterBillSundry.SalePartyHeadPost = CreateMasterAuto(P_RS.Fields("CM3").Value, 2)
-        udtMasterBillSundry.PurPartyHeadPost = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
+        udtMasterBillSundry.SaleAccHeadPost = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterBillSundry.PurAccHeadPost = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterBillSundry.SalePartyHeadPost = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterBillSundry.PurPartyHeadPost = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
 
         If udtMasterBillSundry.SaleAccHeadPost = 0 Then udtMasterBillSundry.SaleAccHeadPost = 4
         If udtMasterBillSundry.PurAccHeadPost = 0 Then udtMasterBillSundry.PurAccHeadPost = 5
@@ -1410,7 +1410,7 @@ EditExistingBS:
         Else
 
             udtMasterMCGrp.PrimaryGrp = False
-            udtMasterMCGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 10)
+            udtMasterMCGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.CostCenterGroups)
         End If
 
         LastMsg = C_MC.SetMCGrpMaster(udtMasterMCGrp, DollarUserName)
@@ -1440,8 +1440,8 @@ EditExistingBS:
         udtMasterMC.AliasName = P_RS.Fields("Alias").Value
         udtMasterMC.PrintName = P_RS.Fields("PrintName").Value
 
-        udtMasterMC.StockAccount = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterMC.Group = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 10)
+        udtMasterMC.StockAccount = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterMC.Group = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.CostCenterGroups)
 
         udtMasterMC.ReflectBSheet = P_RS.Fields("B1").Value
 
@@ -1489,9 +1489,9 @@ EditExistingBS:
         udtMasterSalesMan.AliasName = P_RS.Fields("Alias").Value
         udtMasterSalesMan.PrintName = P_RS.Fields("PrintName").Value
 
-        udtMasterSalesMan.SalesManCreditAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterSalesMan.SalesManDebitSaleAmt = CreateMasterAuto(P_RS.Fields("CM2").Value, 2)
-        udtMasterSalesMan.SalesManDebitPurAmt = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
+        udtMasterSalesMan.SalesManCreditAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalesMan.SalesManDebitSaleAmt = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalesMan.SalesManDebitPurAmt = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
 
         udtMasterSalesMan.SalesManType = C_MS.MasterName2Code("Salesman1", 117, 0)
         udtMasterSalesMan.Commision = P_RS.Fields("D1").Value
@@ -1575,7 +1575,7 @@ EditExistingBS:
         udtMasterAcc.AliasName = P_RS.Fields("Alias").Value
         udtMasterAcc.PrintName = P_RS.Fields("PrintName").Value
 
-        udtMasterAcc.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 1)
+        udtMasterAcc.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.AccountGroups)
         udtMasterAcc.BillByBill = P_RS.Fields("B2").Value
 
         udtMasterAcc.CreditDaySale = P_RS.Fields("I2").Value
@@ -1599,12 +1599,12 @@ EditExistingBS:
         udtMasterAcc.DateOfAnniversary = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
         udtMasterAcc.PurchaseDate = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
 
-        udtMasterAcc.DefaultSaleType = CreateMasterAuto(P_RS.Fields("CM6").Value, 13)
-        udtMasterAcc.DefaultPurcType = CreateMasterAuto(P_RS.Fields("CM7").Value, 14)
+        udtMasterAcc.DefaultSaleType = CreateMasterAuto(P_RS.Fields("CM6").Value, BusyMasterTypeEnum.SaleType)
+        udtMasterAcc.DefaultPurcType = CreateMasterAuto(P_RS.Fields("CM7").Value, BusyMasterTypeEnum.PurchaseType)
 
         'Salesman Details
 
-        udtMasterAcc.udtSalemanDetails.SalesmanName1 = CreateMasterAuto(P_RS.Fields("CM3").Value, 19)
+        udtMasterAcc.udtSalemanDetails.SalesmanName1 = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.SalesMan)
         udtMasterAcc.udtSalemanDetails.SpecifySalesman1 = True
         udtMasterAcc.udtSalemanDetails.Mode1 = 0
         udtMasterAcc.udtSalemanDetails.Commission1 = P_RS.Fields("d13").Value
@@ -1910,10 +1910,10 @@ SaveLogParty:
         Else
 
             udtMasterItemGrp.PrimaryGrp = False
-            udtMasterItemGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 5)
+            udtMasterItemGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.ItemGroups)
         End If
         udtMasterItemGrp.HSNCode = P_RS.Fields("C2").Value
-        udtMasterItemGrp.TaxCate = CreateMasterAuto(P_RS.Fields("CM5").Value, 25)
+        udtMasterItemGrp.TaxCate = CreateMasterAuto(P_RS.Fields("CM5").Value, BusyMasterTypeEnum.Tax_Rule)
         If Len(udtMasterItemGrp.HSNCode) > 0 Then
             udtMasterItemGrp.SpcHSNCode = True
         Else
@@ -1965,14 +1965,14 @@ SaveLogParty:
         udtMasterSalePurchaseType.Cess = P_RS.Fields("D3").Value
         udtMasterSalePurchaseType.AdCess = P_RS.Fields("D5").Value
         udtMasterSalePurchaseType.Region = P_RS.Fields("I1").Value
-        udtMasterSalePurchaseType.GoodsAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterSalePurchaseType.TaxAccCGST = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
-        udtMasterSalePurchaseType.TaxAccSGST = CreateMasterAuto(P_RS.Fields("CM7").Value, 2)
-        udtMasterSalePurchaseType.TaxAccIGST = CreateMasterAuto(P_RS.Fields("CM6").Value, 2)
+        udtMasterSalePurchaseType.GoodsAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccCGST = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccSGST = CreateMasterAuto(P_RS.Fields("CM7").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccIGST = CreateMasterAuto(P_RS.Fields("CM6").Value, BusyMasterTypeEnum.Accounts)
 
-        udtMasterSalePurchaseType.TaxAccCess = CreateMasterAuto(P_RS.Fields("CM5").Value, 2)
-        udtMasterSalePurchaseType.TaxAccAddcess = CreateMasterAuto(P_RS.Fields("CM9").Value, 2)
-        udtMasterSalePurchaseType.PortalName = CreateMasterAuto(P_RS.Fields("CM8").Value, 2)
+        udtMasterSalePurchaseType.TaxAccCess = CreateMasterAuto(P_RS.Fields("CM5").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccAddcess = CreateMasterAuto(P_RS.Fields("CM9").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.PortalName = CreateMasterAuto(P_RS.Fields("CM8").Value, BusyMasterTypeEnum.Accounts)
         If udtMasterSalePurchaseType.PortalName > 0 Then
             udtMasterSalePurchaseType.SaleECom = True
         Else
