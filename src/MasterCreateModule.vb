@@ -536,7 +536,7 @@ SaveCompoundRaw:
         udtMasterItem.AltUnit = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
         udtMasterItem.SubUnit = udtMasterItem.AltUnit
         udtMasterItem.TaxCategory = CreateMasterAuto(P_RS.Fields("CM8").Value, BusyMasterTypeEnum.Tax_Rule)
-        If udtMasterItem.TaxCategory = 0 Then udtMasterItem.TaxCategory = C_MS.MasterName2Code("<<---None--->>", 25, 0)
+        If udtMasterItem.TaxCategory = 0 Then udtMasterItem.TaxCategory = C_MS.MasterName2Code("<<---None--->>", enm_Masters.TaxCategory, 0)
         If udtMasterItem.TaxCategory = 0 Then
             LastMsg = "Item Tax Category Not Found  !"
             GoTo SaveItemMaster
@@ -1716,8 +1716,8 @@ EditExistingBS:
             udtMasterAcc.CountryName = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CountryCodeLong").Value), 55, 0)
             If udtMasterAcc.CountryName = 0 Then udtMasterAcc.CountryName = C_MS.MasterName2Code("INDIA", 55, 0)
 
-            udtMasterAcc.StateName = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("StateCodeLong").Value), 56, 0)
-            If udtMasterAcc.StateName = 0 Then udtMasterAcc.StateName = C_MS.MasterName2Code("Delhi", 56, 0)
+            udtMasterAcc.StateName = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("StateCodeLong").Value), enm_Masters.OtherState, 0)
+            If udtMasterAcc.StateName = 0 Then udtMasterAcc.StateName = C_MS.MasterName2Code("Delhi", enm_Masters.OtherState, 0)
 
             udtMasterAcc.City = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CityCodeLong").Value), 57, 0)
             If udtMasterAcc.City = 0 Then udtMasterAcc.City = C_MS.MasterName2Code("Default City", 114, 0)
@@ -1815,7 +1815,7 @@ IgnoreMultiCurr:
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).DueDate = RSRef.Fields("DueDate").Value
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).MultiCur = 0
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).MiltiCurrAmt = 0
-            udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).RefGrp = C_MS.MasterName2Code("Default", 115, 0)
+            udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).RefGrp = C_MS.MasterName2Code("Default", enm_Masters.RefGroup, 0)
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).Narration = RSRef.Fields("Narration").Value
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).RefCode = 0
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).AccountRow = 0
