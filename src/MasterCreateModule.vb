@@ -2035,7 +2035,7 @@ SaveLogParty:
 
         Dim Cmd As New ADODB.Command
         Dim Affected As Object = Nothing
-        Dim Params As Object = New Object() {CStr(FormID), CStr(MasterType), MasterName.ToString, Status.ToString}
+        Dim Params As Object = New Object() {FormID, CStr(MasterType), MasterName.ToString, Status.ToString}
         Cmd.ActiveConnection = MyAtConn
         Cmd.CommandText = "Insert Into DollarTBSummary  (FormID,RecType,C1,C2,CStatus) Values  (?,1,?,?,?)"
         Cmd.Execute(Affected, Params, -1)
