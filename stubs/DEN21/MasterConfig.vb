@@ -53,7 +53,7 @@ Partial Public Class MasterConfig
             DeActivateAddOn()
             If TypeOf Conn Is ADODB.Connection Then
                 Target.Conn = DirectCast(Conn, ADODB.Connection)
-                If Target.Conn.State = 0 Then Target.Conn.Open()
+                If Target.Conn.State = ADODB.ObjectStateEnum.adStateClosed Then Target.Conn.Open()
                 OwnConnection = False
             Else
                 Target.Conn = New ADODB.Connection
@@ -70,7 +70,7 @@ Partial Public Class MasterConfig
 
     ''' <summary>Lets go of the target company, closing it when ActivateAddOn opened it.</summary>
     Public Sub DeActivateAddOn()
-        If Target.Conn IsNot Nothing AndAlso OwnConnection AndAlso Target.Conn.State <> 0 Then Target.Conn.Close()
+        If Target.Conn IsNot Nothing AndAlso OwnConnection AndAlso Target.Conn.State <> ADODB.ObjectStateEnum.adStateClosed Then Target.Conn.Close()
         Target.Conn = Nothing
         OwnConnection = False
     End Sub
