@@ -85,29 +85,29 @@ Module MasterCreateModule
         Last_Master_Created = 0
         C_MC.AfterSaveMasterCode = 0
         Select Case P_MasterType
-            Case 1
+            Case BusyMasterTypeEnum.AccountGroups
                 AddAccountGroup(RS)
-            Case 2
-                AddAccountMastrer(RS)
-            Case 5
+            Case BusyMasterTypeEnum.Accounts
+                AddAccountMaster(RS)
+            Case BusyMasterTypeEnum.ItemGroups
                 AddItemGroup(RS)
-            Case 6
+            Case BusyMasterTypeEnum.Items
                 AddItemMaster(RS)
-            Case 8
+            Case BusyMasterTypeEnum.ItemUnits
                 AddItemUnit(RS)
-            Case 9
+            Case BusyMasterTypeEnum.BillSundry
                 AddBillSundry(RS)
-            Case 10
+            Case BusyMasterTypeEnum.CostCenterGroups
                 AddMaterialCenterGroup(RS)
-            Case 11
+            Case BusyMasterTypeEnum.CostCenters
                 AddMaterialCenter(RS)
-            Case 13, 14
+            Case BusyMasterTypeEnum.SaleType, BusyMasterTypeEnum.PurchaseType
                 AddSaleType(RS)
-            Case 15
+            Case BusyMasterTypeEnum.BillOfMaterial
                 AddBomMaster(RS)
-            Case 19
+            Case BusyMasterTypeEnum.SalesMan
                 AddSalesMan(RS)
-            Case 25
+            Case BusyMasterTypeEnum.Tax_Rule
                 AddTaxCategory(RS)
         End Select
 
@@ -154,7 +154,7 @@ Module MasterCreateModule
         Else
 
             udtMasterAccGrp.PrimaryGrp = False
-            udtMasterAccGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 1)
+            udtMasterAccGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.AccountGroups)
         End If
 
         LastMsg = C_MC.SetAccountGrpMaster(udtMasterAccGrp, DollarUserName)
@@ -247,13 +247,13 @@ Module MasterCreateModule
         udtMasterBOM.BOMParam4 = ""
         udtMasterBOM.BOMParam5 = ""
 
-        udtMasterBOM.ItemProduce = CreateMasterAuto(P_RS.Fields("CM1").Value, 6)
-        udtMasterBOM.Unit = CreateMasterAuto(P_RS.Fields("CM2").Value, 8)
-        udtMasterBOM.DefaultMCGenerate = CreateMasterAuto(P_RS.Fields("CM3").Value, 11)
+        udtMasterBOM.ItemProduce = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Items)
+        udtMasterBOM.Unit = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
+        udtMasterBOM.DefaultMCGenerate = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.CostCenters)
         If udtMasterBOM.DefaultMCGenerate = 0 Then
             udtMasterBOM.DefaultMCGenerate = 201
         End If
-        udtMasterBOM.DefaultMCConsume = CreateMasterAuto(P_RS.Fields("CM4").Value, 11)
+        udtMasterBOM.DefaultMCConsume = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.CostCenters)
         If udtMasterBOM.DefaultMCConsume = 0 Then
             udtMasterBOM.DefaultMCConsume = 201
         End If
@@ -280,9 +280,9 @@ Module MasterCreateModule
             ReDim Preserve udtMasterBOM.udtMasterBOMRawConsumedDetails(i + 1)
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).SrNo = i + 1
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Type = 1
-            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, 6)
+            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, BusyMasterTypeEnum.Items)
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Qty = RS.Fields("D1").Value
-            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, 8)
+            udtMasterBOM.udtMasterBOMRawConsumedDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).YesNo = False
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).SubBom = 0
             udtMasterBOM.udtMasterBOMRawConsumedDetails(i).ParamYesNo = 0
@@ -305,7 +305,7 @@ Module MasterCreateModule
         Loop
 
 ByProductBOM:
-        If RS.State = 1 Then RS.Close()
+        If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
         RS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RS.Open("Select   * From  MasterSupport  Where MasterCode=" & P_RS.Fields("Code").Value & " and I1=3  Order By I2", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -317,9 +317,9 @@ ByProductBOM:
             ReDim Preserve udtMasterBOM.udtMasterBOMByProductDetails(i + 1)
             udtMasterBOM.udtMasterBOMByProductDetails(i).SrNo = i + 1
             udtMasterBOM.udtMasterBOMByProductDetails(i).Type = 2
-            udtMasterBOM.udtMasterBOMByProductDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, 6)
+            udtMasterBOM.udtMasterBOMByProductDetails(i).MasterCode = CreateMasterAuto(RS.Fields("CM1").Value, BusyMasterTypeEnum.Items)
             udtMasterBOM.udtMasterBOMByProductDetails(i).Qty = RS.Fields("D1").Value
-            udtMasterBOM.udtMasterBOMByProductDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, 8)
+            udtMasterBOM.udtMasterBOMByProductDetails(i).Unit = CreateMasterAuto(RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
             udtMasterBOM.udtMasterBOMByProductDetails(i).YesNo = False
             udtMasterBOM.udtMasterBOMByProductDetails(i).SubBom = 0
             udtMasterBOM.udtMasterBOMByProductDetails(i).ParamYesNo = 0
@@ -368,84 +368,84 @@ SaveCompoundRaw:
     End Sub
 
 
-    Private Function P_Category(ByVal P_Val As Long) As String
+    Private Function PriceListName(ByVal P_Val As Long) As String
         If P_Val = 101 Then
-            P_Category = "Price List 1"
+            PriceListName = "Price List 1"
 
         ElseIf P_Val = 102 Then
-            P_Category = "Price List 2"
+            PriceListName = "Price List 2"
 
         ElseIf P_Val = 103 Then
-            P_Category = "Price List 3"
+            PriceListName = "Price List 3"
 
         ElseIf P_Val = 104 Then
-            P_Category = "Price List 4"
+            PriceListName = "Price List 4"
 
         ElseIf P_Val = 105 Then
-            P_Category = "Price List 5"
+            PriceListName = "Price List 5"
 
         ElseIf P_Val = 106 Then
-            P_Category = "Price List 6"
+            PriceListName = "Price List 6"
 
         ElseIf P_Val = 107 Then
-            P_Category = "Price List 7"
+            PriceListName = "Price List 7"
 
         ElseIf P_Val = 108 Then
-            P_Category = "Price List 8"
+            PriceListName = "Price List 8"
 
         ElseIf P_Val = 109 Then
-            P_Category = "Price List 9"
+            PriceListName = "Price List 9"
 
         ElseIf P_Val = 110 Then
-            P_Category = "Price List 10"
+            PriceListName = "Price List 10"
 
         ElseIf P_Val = 111 Then
-            P_Category = "Price List 11"
+            PriceListName = "Price List 11"
 
         ElseIf P_Val = 112 Then
-            P_Category = "Price List 12"
+            PriceListName = "Price List 12"
 
         ElseIf P_Val = 113 Then
-            P_Category = "Price List 13"
+            PriceListName = "Price List 13"
 
         ElseIf P_Val = 114 Then
-            P_Category = "Price List 14"
+            PriceListName = "Price List 14"
 
         ElseIf P_Val = 115 Then
-            P_Category = "Price List 15"
+            PriceListName = "Price List 15"
 
         ElseIf P_Val = 116 Then
-            P_Category = "Price List 16"
+            PriceListName = "Price List 16"
 
         ElseIf P_Val = 117 Then
-            P_Category = "Price List 17"
+            PriceListName = "Price List 17"
 
         ElseIf P_Val = 118 Then
-            P_Category = "Price List 18"
+            PriceListName = "Price List 18"
 
         ElseIf P_Val = 119 Then
-            P_Category = "Price List 19"
+            PriceListName = "Price List 19"
 
         ElseIf P_Val = 120 Then
-            P_Category = "Price List 20"
+            PriceListName = "Price List 20"
 
         ElseIf P_Val = 121 Then
-            P_Category = "Price List 21"
+            PriceListName = "Price List 21"
 
         ElseIf P_Val = 122 Then
-            P_Category = "Price List 22"
+            PriceListName = "Price List 22"
 
         ElseIf P_Val = 123 Then
-            P_Category = "Price List 23"
+            PriceListName = "Price List 23"
 
         ElseIf P_Val = 124 Then
-            P_Category = "Price List 24"
+            PriceListName = "Price List 24"
 
         ElseIf P_Val = 125 Then
-            P_Category = "Price List 25"
+            PriceListName = "Price List 25"
 
         ElseIf P_Val = 126 Then
-            P_Category = "Price List 26"
+            PriceListName = "Price List 26"
 
         End If
     End Function
@@ -530,31 +530,31 @@ SaveCompoundRaw:
         RS1.Close()
 
 
-        udtMasterItem.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 5)
+        udtMasterItem.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.ItemGroups)
 
-        udtMasterItem.MainUnit = CreateMasterAuto(P_RS.Fields("CM1").Value, 8)
-        udtMasterItem.AltUnit = CreateMasterAuto(P_RS.Fields("CM2").Value, 8)
+        udtMasterItem.MainUnit = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.ItemUnits)
+        udtMasterItem.AltUnit = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.ItemUnits)
         udtMasterItem.SubUnit = udtMasterItem.AltUnit
-        udtMasterItem.TaxCategory = CreateMasterAuto(P_RS.Fields("CM8").Value, 25)
-        If udtMasterItem.TaxCategory = 0 Then udtMasterItem.TaxCategory = C_MS.MasterName2Code("<<---None--->>", 25, 0)
+        udtMasterItem.TaxCategory = CreateMasterAuto(P_RS.Fields("CM8").Value, BusyMasterTypeEnum.Tax_Rule)
+        If udtMasterItem.TaxCategory = 0 Then udtMasterItem.TaxCategory = C_MS.MasterName2Code("<<---None--->>", enm_Masters.TaxCategory, 0)
         If udtMasterItem.TaxCategory = 0 Then
             LastMsg = "Item Tax Category Not Found  !"
             GoTo SaveItemMaster
         End If
 
-        udtMasterItem.VenderName = CreateMasterAuto(P_RS.Fields("CM9").Value, 2)
+        udtMasterItem.VenderName = CreateMasterAuto(P_RS.Fields("CM9").Value, BusyMasterTypeEnum.Accounts)
         If Val(udtMasterItem.VenderName) > 0 Then
             udtMasterItem.SpcDefVenderYesNo = True
         Else
             udtMasterItem.SpcDefVenderYesNo = False
         End If
 
-        udtMasterItem.SalesAccName = CreateMasterAuto(P_RS.Fields("CM3").Value, 2)
+        udtMasterItem.SalesAccName = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.Accounts)
         udtMasterItem.SpcSalesAccYesNo = P_RS.Fields("B31").Value
         udtMasterItem.SpcSalesAcc = P_RS.Fields("B36").Value
         If udtMasterItem.SpcSalesAcc Then udtMasterItem.SpcSalesAccYesNo = True
 
-        udtMasterItem.PurAccName = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
+        udtMasterItem.PurAccName = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
         udtMasterItem.SpcPurcAccYesNo = P_RS.Fields("B35").Value
         udtMasterItem.SpcPurcAcc = P_RS.Fields("B37").Value
         If udtMasterItem.SpcPurcAcc Then udtMasterItem.SpcPurcAccYesNo = True
@@ -608,7 +608,7 @@ SaveCompoundRaw:
             udtMasterItem.MaintainStk = True
         End If
 
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL = New ADODB.Recordset
         RSPL.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 501 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -616,7 +616,7 @@ SaveCompoundRaw:
             udtMasterItem.SaleSpcDiscount = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 30, 0)
 
         End If
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 601 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSPL.RecordCount > 0 Then
             udtMasterItem.PurSpcDiscount = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 30, 0)
@@ -637,13 +637,13 @@ SaveCompoundRaw:
         If udtMasterItem.PurCompMarkup = "" Then udtMasterItem.PurCompMarkup = P_RS.Fields("D17").Value
 
 
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 701 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSPL.RecordCount > 0 Then
             udtMasterItem.SaleSpcMarkup = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 31, 0)
 
         End If
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL.Open("Select  CM1   From MasterSupport Where  I1=" & 801 & " and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSPL.RecordCount > 0 Then
             udtMasterItem.PurSpcMarkup = C_MS.MasterName2Code(BusyMasterCode2Name(RSPL.Fields("CM1").Value), 31, 0)
@@ -668,7 +668,7 @@ SaveCompoundRaw:
         End If
 
 
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         RSPL = New ADODB.Recordset
         RSPL.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSPL.Open("Select Cm1,D1,D2,D3,I2,I3,I4,* From MasterSupport Where MasterType=6 and I1>900 and MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -678,7 +678,7 @@ SaveCompoundRaw:
             udtMasterItem.SetCritical = True
             Do While RSPL.EOF = False
                 udtMasterItem.udtMasterItemCriticalInfo(i).SrNo = i + 1
-                udtMasterItem.udtMasterItemCriticalInfo(i).MCCode = CreateMasterAuto(RSPL.Fields("CM1").Value, 11)
+                udtMasterItem.udtMasterItemCriticalInfo(i).MCCode = CreateMasterAuto(RSPL.Fields("CM1").Value, BusyMasterTypeEnum.CostCenters)
                 udtMasterItem.udtMasterItemCriticalInfo(i).MinQty = RSPL.Fields("D1").Value
                 udtMasterItem.udtMasterItemCriticalInfo(i).MaxQty = RSPL.Fields("D2").Value
                 udtMasterItem.udtMasterItemCriticalInfo(i).ReOrdQty = RSPL.Fields("D3").Value
@@ -728,7 +728,7 @@ SaveCompoundRaw:
                     udtMasterItem.udtMasterItemMultiPriceList(i).MRP = RSC.Fields("D3").Value
                     udtMasterItem.udtMasterItemMultiPriceList(i).Notional = ""
                     udtMasterItem.udtMasterItemMultiPriceList(i).Price = RSC.Fields("D1").Value
-                    udtMasterItem.udtMasterItemMultiPriceList(i).PriceListCode = P_Category(RSC.Fields("I1").Value)
+                    udtMasterItem.udtMasterItemMultiPriceList(i).PriceListCode = PriceListName(RSC.Fields("I1").Value)
                     udtMasterItem.udtMasterItemMultiPriceList(i).SalePurType = RSC.Fields("I2").Value
 
                     Category = Category + 1
@@ -762,7 +762,7 @@ SaveCompoundRaw:
                 Dim InvLow As Integer = 0
                 udtMasterItem.OpnItm(i).SrNo = i + 1
 
-                udtMasterItem.OpnItm(i).MC = CreateMasterAuto(RSDetail.Fields("MasterCode2").Value, 11)
+                udtMasterItem.OpnItm(i).MC = CreateMasterAuto(RSDetail.Fields("MasterCode2").Value, BusyMasterTypeEnum.CostCenters)
                 udtMasterItem.OpnItm(i).MainQty = RSDetail.Fields("D1").Value
                 udtMasterItem.OpnItm(i).AltQty = RSDetail.Fields("D2").Value
                 udtMasterItem.OpnItm(i).SubQty = RSDetail.Fields("D2").Value
@@ -781,7 +781,7 @@ SaveCompoundRaw:
 
                 If udtMasterItem.BatchWise = False Then GoTo SerialNoImport
                 Dim RSBatch As New ADODB.Recordset
-                If RSBatch.State = 1 Then RSBatch.Close()
+                If RSBatch.State = ObjectStateEnum.adStateOpen Then RSBatch.Close()
                 RSBatch.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSBatch.Open("Select  *  From Tran3 Where rectype=2 and VchType=1  and MasterCode1=" & P_RS.Fields("Code").Value & "   and MasterCode2=" & RSDetail.Fields("MasterCode2").Value & "     Order By SrNo" _
                 , BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -850,7 +850,7 @@ SerialNoImport:
                 ' New Serial No Import
                 Dim RSSerial As New ADODB.Recordset
 
-                If RSSerial.State = 1 Then RSSerial.Close()
+                If RSSerial.State = ObjectStateEnum.adStateOpen Then RSSerial.Close()
                 RSSerial.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSSerial.Open("Select * From ItemSerialNo Where VchType=1 and ItemCode=" & P_RS.Fields("Code").Value & " and MCCode=" & RSDetail.Fields("MasterCode2").Value & "       ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -889,7 +889,7 @@ SerialNoImport:
 ParameterImport:
                 If udtMasterItem.ParameterDet = False Then GoTo MultiMRPWise
 
-                If RSMC.State = 1 Then RSMC.Close()
+                If RSMC.State = ObjectStateEnum.adStateOpen Then RSMC.Close()
                 RSMC.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSMC.Open("Select * From ItemParamDet Where VchType=1 and ItemCode=" & P_RS.Fields("Code").Value & " and MCCode=" & RSDetail.Fields("MasterCode2").Value & " Order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -899,9 +899,9 @@ ParameterImport:
                 Dim PrvPara1 As Long = 0
                 Dim ParaGrpHeadOption As Integer = 0
                 Dim ParaGrpHeadOption2 As Integer = 0
-                Dim ParaGrpHeadoption3 As Integer = 0
+                Dim ParaGrpHeadOption3 As Integer = 0
                 If RSMC.RecordCount > 0 Then
-                    MC.GetParamGrpConfig(udtMasterItem.UnderGrp, ParaGrpHeadOption, ParaGrpHeadOption2, ParaGrpHeadoption3, 0, 0, PrvPara1)
+                    MC.GetParamGrpConfig(udtMasterItem.UnderGrp, ParaGrpHeadOption, ParaGrpHeadOption2, ParaGrpHeadOption3, 0, 0, PrvPara1)
                 End If
                 Do Until RSMC.EOF
                     udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Vchcode = 0
@@ -944,7 +944,7 @@ ParameterImport:
                     Else
                         udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Para2 = MC.MasterParameterName2Code(RSMC.Fields("C2").Value, 2, PrvPara1)
                     End If
-                    If ParaGrpHeadoption3 = 0 Then
+                    If ParaGrpHeadOption3 = 0 Then
                         udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Para3 = RSMC.Fields("C3").Value
                     Else
                         udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmParameterRef(InvLow).Para3 = MC.MasterParameterName2Code(RSMC.Fields("C3").Value, 3, PrvPara1)
@@ -975,14 +975,14 @@ ParameterImport:
 MultiMRPWise:
                 udtMasterItem.MRPWise = False
                 Dim RSSubDetails As New ADODB.Recordset
-                If RSSubDetails.State = 1 Then RSSubDetails.Close()
+                If RSSubDetails.State = ObjectStateEnum.adStateOpen Then RSSubDetails.Close()
 
-                RSSubDetails.CursorLocation = 3
+                RSSubDetails.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
                 RSSubDetails.Open("Select * From Tran2 Where Rectype=6 and mastercode1=" & P_RS.Fields("Code").Value & " and mastercode2=" & RSDetail.Fields("MasterCode2").Value & " Order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 If RSSubDetails.RecordCount > 0 Then udtMasterItem.MRPWise = True
-                If RSSubDetails.State = 1 Then RSSubDetails.Close()
-                RSSubDetails.CursorLocation = 3
+                If RSSubDetails.State = ObjectStateEnum.adStateOpen Then RSSubDetails.Close()
+                RSSubDetails.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 RSSubDetails.Open("Select * From Tran2 Where Rectype=6 and mastercode1=" & P_RS.Fields("Code").Value & " and mastercode2=" & RSDetail.Fields("MasterCode2").Value & " Order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                 ReDim udtMasterItem.OpnItm(i).udtItemBinRef(MCW).udtItmMRPWiseRef(0 To RSSubDetails.RecordCount - 1)
@@ -1033,7 +1033,7 @@ CreateNewMaster:
         LastMsg = C_MC.SetItemMaster(udtMasterItem, DollarUserName)
         SaveMasterLogFile("Completed Den21")
 SaveItemMaster:
-        If RSPL.State = 1 Then RSPL.Close()
+        If RSPL.State = ObjectStateEnum.adStateOpen Then RSPL.Close()
         SaveLog("Item Master", udtMasterItem.Name, LastMsg)
     End Sub
 
@@ -1077,7 +1077,7 @@ SaveItemMaster:
 
 
         udtMasterBillSundry.PrvBSNo = P_RS.Fields("I4").Value + 1
-        udtMasterBillSundry.BSCalAccount = CreateMasterAuto(P_RS.Fields("CM11").Value, 9)
+        udtMasterBillSundry.BSCalAccount = CreateMasterAuto(P_RS.Fields("CM11").Value, BusyMasterTypeEnum.BillSundry)
         If P_RS.Fields("I6").Value = 0 Then
             udtMasterBillSundry.RoundOffBS = False
             udtMasterBillSundry.RoundOffBSLimit = P_RS.Fields("I6").Value
@@ -1260,10 +1260,10 @@ EditExistingBS:
             udtMasterBillSundry.PurAdjustPartyAmt = False
         End If
 
-        udtMasterBillSundry.SaleAccHeadPost = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterBillSundry.PurAccHeadPost = CreateMasterAuto(P_RS.Fields("CM2").Value, 2)
-        udtMasterBillSundry.SalePartyHeadPost = CreateMasterAuto(P_RS.Fields("CM3").Value, 2)
-        udtMasterBillSundry.PurPartyHeadPost = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
+        udtMasterBillSundry.SaleAccHeadPost = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterBillSundry.PurAccHeadPost = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterBillSundry.SalePartyHeadPost = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterBillSundry.PurPartyHeadPost = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
 
         If udtMasterBillSundry.SaleAccHeadPost = 0 Then udtMasterBillSundry.SaleAccHeadPost = 4
         If udtMasterBillSundry.PurAccHeadPost = 0 Then udtMasterBillSundry.PurAccHeadPost = 5
@@ -1349,7 +1349,7 @@ EditExistingBS:
         Else
             udtTaxCate.BasisAppOn = 18
         End If
-        If RS.State = 1 Then RS.Close()
+        If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
 
         RS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RS.Open("Select * From MasterSupport Where   Date>=" & GetDateQrySTrDollar(GetDateString("01-01-2000")) & "  and   MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
@@ -1410,7 +1410,7 @@ EditExistingBS:
         Else
 
             udtMasterMCGrp.PrimaryGrp = False
-            udtMasterMCGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 10)
+            udtMasterMCGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.CostCenterGroups)
         End If
 
         LastMsg = C_MC.SetMCGrpMaster(udtMasterMCGrp, DollarUserName)
@@ -1440,8 +1440,8 @@ EditExistingBS:
         udtMasterMC.AliasName = P_RS.Fields("Alias").Value
         udtMasterMC.PrintName = P_RS.Fields("PrintName").Value
 
-        udtMasterMC.StockAccount = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterMC.Group = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 10)
+        udtMasterMC.StockAccount = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterMC.Group = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.CostCenterGroups)
 
         udtMasterMC.ReflectBSheet = P_RS.Fields("B1").Value
 
@@ -1489,9 +1489,9 @@ EditExistingBS:
         udtMasterSalesMan.AliasName = P_RS.Fields("Alias").Value
         udtMasterSalesMan.PrintName = P_RS.Fields("PrintName").Value
 
-        udtMasterSalesMan.SalesManCreditAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterSalesMan.SalesManDebitSaleAmt = CreateMasterAuto(P_RS.Fields("CM2").Value, 2)
-        udtMasterSalesMan.SalesManDebitPurAmt = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
+        udtMasterSalesMan.SalesManCreditAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalesMan.SalesManDebitSaleAmt = CreateMasterAuto(P_RS.Fields("CM2").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalesMan.SalesManDebitPurAmt = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
 
         udtMasterSalesMan.SalesManType = C_MS.MasterName2Code("Salesman1", 117, 0)
         udtMasterSalesMan.Commision = P_RS.Fields("D1").Value
@@ -1533,7 +1533,7 @@ EditExistingBS:
         SaveLog("Sales Man", udtMasterSalesMan.Name, LastMsg)
     End Sub
 
-    Public Sub AddAccountMastrer(ByVal P_RS As ADODB.Recordset)
+    Public Sub AddAccountMaster(ByVal P_RS As ADODB.Recordset)
         SaveMasterLogFile("Start")
         Dim LastMsg As String
         Dim RS, RS1 As New ADODB.Recordset
@@ -1575,7 +1575,7 @@ EditExistingBS:
         udtMasterAcc.AliasName = P_RS.Fields("Alias").Value
         udtMasterAcc.PrintName = P_RS.Fields("PrintName").Value
 
-        udtMasterAcc.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 1)
+        udtMasterAcc.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.AccountGroups)
         udtMasterAcc.BillByBill = P_RS.Fields("B2").Value
 
         udtMasterAcc.CreditDaySale = P_RS.Fields("I2").Value
@@ -1599,12 +1599,12 @@ EditExistingBS:
         udtMasterAcc.DateOfAnniversary = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
         udtMasterAcc.PurchaseDate = Strings.Format(Busy_Comp_Dets.FinYrStartDate, "dd-MM-yyyy")
 
-        udtMasterAcc.DefaultSaleType = CreateMasterAuto(P_RS.Fields("CM6").Value, 13)
-        udtMasterAcc.DefaultPurcType = CreateMasterAuto(P_RS.Fields("CM7").Value, 14)
+        udtMasterAcc.DefaultSaleType = CreateMasterAuto(P_RS.Fields("CM6").Value, BusyMasterTypeEnum.SaleType)
+        udtMasterAcc.DefaultPurcType = CreateMasterAuto(P_RS.Fields("CM7").Value, BusyMasterTypeEnum.PurchaseType)
 
         'Salesman Details
 
-        udtMasterAcc.udtSalemanDetails.SalesmanName1 = CreateMasterAuto(P_RS.Fields("CM3").Value, 19)
+        udtMasterAcc.udtSalemanDetails.SalesmanName1 = CreateMasterAuto(P_RS.Fields("CM3").Value, BusyMasterTypeEnum.SalesMan)
         udtMasterAcc.udtSalemanDetails.SpecifySalesman1 = True
         udtMasterAcc.udtSalemanDetails.Mode1 = 0
         udtMasterAcc.udtSalemanDetails.Commission1 = P_RS.Fields("d13").Value
@@ -1716,8 +1716,8 @@ EditExistingBS:
             udtMasterAcc.CountryName = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CountryCodeLong").Value), 55, 0)
             If udtMasterAcc.CountryName = 0 Then udtMasterAcc.CountryName = C_MS.MasterName2Code("INDIA", 55, 0)
 
-            udtMasterAcc.StateName = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("StateCodeLong").Value), 56, 0)
-            If udtMasterAcc.StateName = 0 Then udtMasterAcc.StateName = C_MS.MasterName2Code("Delhi", 56, 0)
+            udtMasterAcc.StateName = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("StateCodeLong").Value), enm_Masters.OtherState, 0)
+            If udtMasterAcc.StateName = 0 Then udtMasterAcc.StateName = C_MS.MasterName2Code("Delhi", enm_Masters.OtherState, 0)
 
             udtMasterAcc.City = C_MS.MasterName2Code(BusyMasterCode2Name(RS.Fields("CityCodeLong").Value), 57, 0)
             If udtMasterAcc.City = 0 Then udtMasterAcc.City = C_MS.MasterName2Code("Default City", 114, 0)
@@ -1815,7 +1815,7 @@ IgnoreMultiCurr:
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).DueDate = RSRef.Fields("DueDate").Value
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).MultiCur = 0
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).MiltiCurrAmt = 0
-            udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).RefGrp = C_MS.MasterName2Code("Default", 115, 0)
+            udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).RefGrp = C_MS.MasterName2Code("Default", enm_Masters.RefGroup, 0)
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).Narration = RSRef.Fields("Narration").Value
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).RefCode = 0
             udtMasterAcc.OpnInfoMultiCurr(0).AccRef(i9).AccountRow = 0
@@ -1872,8 +1872,8 @@ SaveLogParty:
                 IsDebtorCredtor = True
                 Exit Function
             End If
-            If RSConfig.State = 1 Then RSConfig.Close()
-            RSConfig.CursorLocation = 3
+            If RSConfig.State = ObjectStateEnum.adStateOpen Then RSConfig.Close()
+            RSConfig.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             RSConfig.Open("Select ParentGrp From Master1  Where Code=" & P_GrpCode & "", DollarConn, adOpenDynamic, adLockBatchOptimistic)
             If RSConfig.RecordCount = 0 Then
                 IsDebtorCredtor = False
@@ -1910,10 +1910,10 @@ SaveLogParty:
         Else
 
             udtMasterItemGrp.PrimaryGrp = False
-            udtMasterItemGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, 5)
+            udtMasterItemGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, BusyMasterTypeEnum.ItemGroups)
         End If
         udtMasterItemGrp.HSNCode = P_RS.Fields("C2").Value
-        udtMasterItemGrp.TaxCate = CreateMasterAuto(P_RS.Fields("CM5").Value, 25)
+        udtMasterItemGrp.TaxCate = CreateMasterAuto(P_RS.Fields("CM5").Value, BusyMasterTypeEnum.Tax_Rule)
         If Len(udtMasterItemGrp.HSNCode) > 0 Then
             udtMasterItemGrp.SpcHSNCode = True
         Else
@@ -1965,14 +1965,14 @@ SaveLogParty:
         udtMasterSalePurchaseType.Cess = P_RS.Fields("D3").Value
         udtMasterSalePurchaseType.AdCess = P_RS.Fields("D5").Value
         udtMasterSalePurchaseType.Region = P_RS.Fields("I1").Value
-        udtMasterSalePurchaseType.GoodsAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, 2)
-        udtMasterSalePurchaseType.TaxAccCGST = CreateMasterAuto(P_RS.Fields("CM4").Value, 2)
-        udtMasterSalePurchaseType.TaxAccSGST = CreateMasterAuto(P_RS.Fields("CM7").Value, 2)
-        udtMasterSalePurchaseType.TaxAccIGST = CreateMasterAuto(P_RS.Fields("CM6").Value, 2)
+        udtMasterSalePurchaseType.GoodsAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccCGST = CreateMasterAuto(P_RS.Fields("CM4").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccSGST = CreateMasterAuto(P_RS.Fields("CM7").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccIGST = CreateMasterAuto(P_RS.Fields("CM6").Value, BusyMasterTypeEnum.Accounts)
 
-        udtMasterSalePurchaseType.TaxAccCess = CreateMasterAuto(P_RS.Fields("CM5").Value, 2)
-        udtMasterSalePurchaseType.TaxAccAddcess = CreateMasterAuto(P_RS.Fields("CM9").Value, 2)
-        udtMasterSalePurchaseType.PortalName = CreateMasterAuto(P_RS.Fields("CM8").Value, 2)
+        udtMasterSalePurchaseType.TaxAccCess = CreateMasterAuto(P_RS.Fields("CM5").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.TaxAccAddcess = CreateMasterAuto(P_RS.Fields("CM9").Value, BusyMasterTypeEnum.Accounts)
+        udtMasterSalePurchaseType.PortalName = CreateMasterAuto(P_RS.Fields("CM8").Value, BusyMasterTypeEnum.Accounts)
         If udtMasterSalePurchaseType.PortalName > 0 Then
             udtMasterSalePurchaseType.SaleECom = True
         Else
@@ -2035,7 +2035,7 @@ SaveLogParty:
 
         Dim Cmd As New ADODB.Command
         Dim Affected As Object = Nothing
-        Dim Params As Object = New Object() {CStr(FormID), CStr(MasterType), MasterName.ToString, Status.ToString}
+        Dim Params As Object = New Object() {FormID, CStr(MasterType), MasterName.ToString, Status.ToString}
         Cmd.ActiveConnection = MyAtConn
         Cmd.CommandText = "Insert Into DollarTBSummary  (FormID,RecType,C1,C2,CStatus) Values  (?,1,?,?,?)"
         Cmd.Execute(Affected, Params, -1)
