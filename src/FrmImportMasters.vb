@@ -1,4 +1,3 @@
-Imports O26 = LanriZo.Support26
 Imports VB = Microsoft.VisualBasic
 Imports DEN21
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
