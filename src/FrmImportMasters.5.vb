@@ -221,7 +221,7 @@ Partial Public Class FrmImportMasters
 
         ' When none of the four inventory boxes is ticked, only the message is shown.
         If Me.CheckSaleInv.Checked = False And Me.CheckPurcInv.Checked = False And _
-           Me.CheckSaIeRtnnv.Checked = False And Me.CheckPurcRtnInv.Checked = False Then
+           Me.CheckSaleRtnInv.Checked = False And Me.CheckPurcRtnInv.Checked = False Then
 
             MsgBox("Please Select Any Master To Import !", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "")
         Else
@@ -335,7 +335,7 @@ Partial Public Class FrmImportMasters
                 XML_Inv_Purchase(F_PathT)
             End If
 
-            If Me.CheckSaIeRtnnv.Checked = True Then
+            If Me.CheckSaleRtnInv.Checked = True Then
                 XML_Inv_Sale_Return(F_PathT)
             End If
 

@@ -95,7 +95,7 @@ Partial Class FrmImportMasters
         Me.CmdSaveInvVoucher = New System.Windows.Forms.Button
         Me.CheckSaleInv = New System.Windows.Forms.CheckBox
         Me.CheckPurcInv = New System.Windows.Forms.CheckBox
-        Me.CheckSaIeRtnnv = New System.Windows.Forms.CheckBox
+        Me.CheckSaleRtnInv = New System.Windows.Forms.CheckBox
         Me.CheckPurcRtnInv = New System.Windows.Forms.CheckBox
         Me.txtStartDateInv = New System.Windows.Forms.TextBox
         Me.Label17 = New System.Windows.Forms.Label
@@ -1134,17 +1134,17 @@ Partial Class FrmImportMasters
         Me.CheckPurcInv.Text = "Purchase"
         Me.CheckPurcInv.UseVisualStyleBackColor = False
         '
-        'CheckSaIeRtnnv
+        'CheckSaleRtnInv
         '
-        Me.CheckSaIeRtnnv.AutoSize = True
-        Me.CheckSaIeRtnnv.BackColor = System.Drawing.Color.White
-        Me.CheckSaIeRtnnv.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CheckSaIeRtnnv.Location = New System.Drawing.Point(194, 27)
-        Me.CheckSaIeRtnnv.Name = "CheckSaIeRtnnv"
-        Me.CheckSaIeRtnnv.Size = New System.Drawing.Size(94, 20)
-        Me.CheckSaIeRtnnv.TabIndex = 510
-        Me.CheckSaIeRtnnv.Text = "Sale Return"
-        Me.CheckSaIeRtnnv.UseVisualStyleBackColor = False
+        Me.CheckSaleRtnInv.AutoSize = True
+        Me.CheckSaleRtnInv.BackColor = System.Drawing.Color.White
+        Me.CheckSaleRtnInv.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.CheckSaleRtnInv.Location = New System.Drawing.Point(194, 27)
+        Me.CheckSaleRtnInv.Name = "CheckSaleRtnInv"
+        Me.CheckSaleRtnInv.Size = New System.Drawing.Size(94, 20)
+        Me.CheckSaleRtnInv.TabIndex = 510
+        Me.CheckSaleRtnInv.Text = "Sale Return"
+        Me.CheckSaleRtnInv.UseVisualStyleBackColor = False
         '
         'CheckPurcRtnInv
         '
@@ -1208,7 +1208,7 @@ Partial Class FrmImportMasters
         Me.GroupBox5.Controls.Add(Me.Label17)
         Me.GroupBox5.Controls.Add(Me.txtStartDateInv)
         Me.GroupBox5.Controls.Add(Me.CheckPurcRtnInv)
-        Me.GroupBox5.Controls.Add(Me.CheckSaIeRtnnv)
+        Me.GroupBox5.Controls.Add(Me.CheckSaleRtnInv)
         Me.GroupBox5.Controls.Add(Me.CheckPurcInv)
         Me.GroupBox5.Controls.Add(Me.CheckSaleInv)
         Me.GroupBox5.Controls.Add(Me.CmdSaveInvVoucher)

@@ -46,7 +46,7 @@ Partial Public Class FrmImportMasters
     Friend WithEvents CmdSaveInvVoucher As System.Windows.Forms.Button
     Friend WithEvents CheckSaleInv As System.Windows.Forms.CheckBox
     Friend WithEvents CheckPurcInv As System.Windows.Forms.CheckBox
-    Friend WithEvents CheckSaIeRtnnv As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckSaleRtnInv As System.Windows.Forms.CheckBox
     Friend WithEvents CheckPurcRtnInv As System.Windows.Forms.CheckBox
     Friend WithEvents txtStartDateInv As System.Windows.Forms.TextBox
     Friend WithEvents Label17 As System.Windows.Forms.Label

@@ -91,7 +91,7 @@ Public Class FrmImportMastersTests
 
     <Fact>
     Public Sub CmdSaveInvVoucherWritesTheSalesPurchasesAndReturnsWithTheirAmounts()
-        Dim DayBook = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckSaleInv, Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv)
+        Dim DayBook = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckSaleInv, Form.CheckPurcInv, Form.CheckSaleRtnInv, Form.CheckPurcRtnInv)
         Assert.Equal({-926.0, -2360.0}, FirstAmounts(DayBook, "Sales"))
         Assert.Equal({8080.0, 3150.0}, FirstAmounts(DayBook, "Purchase"))
         Assert.Equal({118.0, 472.0}, FirstAmounts(DayBook, "Credit Note"))
@@ -122,7 +122,7 @@ Public Class FrmImportMastersTests
 
     <Fact>
     Public Sub CmdSaveInvVoucherWritesInterstateReturnsWithTheirIgstAndBalanced()
-        Dim DayBook = ExportInvVouchers("01-04-2024", "31-05-2024", Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv)
+        Dim DayBook = ExportInvVouchers("01-04-2024", "31-05-2024", Form.CheckSaleRtnInv, Form.CheckPurcRtnInv)
         For Each Return_ In {("Credit Note", "2", -72.0), ("Credit Note", "3", -38.25), ("Debit Note", "2", 45.0), ("Debit Note", "3", 36.09)}
             Dim V = DayBook.Descendants("VOUCHER").Single(Function(E) E.@VCHTYPE = Return_.Item1 And E.Element("VOUCHERNUMBER").Value = Return_.Item2)
             Dim Amounts = V.Descendants.Where(Function(E) E.Name = "LEDGERENTRIES.LIST" Or E.Name = "ACCOUNTINGALLOCATIONS.LIST").ToLookup(Function(E) E.Element("LEDGERNAME").Value, Function(E) CDbl(E.Element("AMOUNT").Value))
@@ -169,7 +169,7 @@ Public Class FrmImportMastersTests
             BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (" & Return_ & ", 1, 3, 2, 1601, 100, 100, 1)")
             BusyConn.Execute("Insert Into Tran2 (VchCode, VchType, Date, Dated, VchNo, SrNo, RecType, TranType, MasterCode1, Value3, V3, V26) Values (" & Return_ & ", 2, 3, 2, 1602, -20, -20, 1)")
         Next
-        Dim Vouchers = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv).Descendants("VOUCHER").Where(Function(E) E.Element("VOUCHERNUMBER").Value = "1")
+        Dim Vouchers = ExportInvVouchers("01-04-2024", "30-04-2024", Form.CheckSaleRtnInv, Form.CheckPurcRtnInv).Descendants("VOUCHER").Where(Function(E) E.Element("VOUCHERNUMBER").Value = "1")
         Assert.All(Vouchers.Descendants.Where(Function(E) {"AMOUNT", "VATEXPAMOUNT", "PREVAMOUNT", "PREVINVTOTALAMT"}.Contains(E.Name.LocalName)), Sub(E) Assert.True(Double.TryParse(E.Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing), E.Value))
         Dim V = Vouchers.Single(Function(E) E.@VCHTYPE = "Credit Note")
         Dim Charge = Function(Name As String) V.Elements("LEDGERENTRIES.LIST").First(Function(L) L.Element("LEDGERNAME").Value = Name)
@@ -179,7 +179,7 @@ Public Class FrmImportMastersTests
 
     <Fact>
     Public Sub CmdSaveInvVoucherEndsWithNoPurchasesOrReturnsForADateItCannotRead()
-        Dim DayBook = ExportInvVouchers("01.04.2024", "30-04-2024", Form.CheckPurcInv, Form.CheckSaIeRtnnv, Form.CheckPurcRtnInv)
+        Dim DayBook = ExportInvVouchers("01.04.2024", "30-04-2024", Form.CheckPurcInv, Form.CheckSaleRtnInv, Form.CheckPurcRtnInv)
         Assert.True(Form.IsDisposed)
         Assert.Empty(DayBook.Descendants("VOUCHER"))
     End Sub
