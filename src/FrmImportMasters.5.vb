@@ -6,7 +6,7 @@ Imports Microsoft.Win32
 Partial Public Class FrmImportMasters
     Inherits System.Windows.Forms.Form
 
-    Private Sub CheckBox14_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SkipACAlias.CheckedChanged
+    Private Sub SkipACAlias_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SkipACAlias.CheckedChanged
 
     End Sub
 
