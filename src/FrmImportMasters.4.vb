@@ -505,8 +505,8 @@ EndCompare:
     ''' </summary>
     Private Sub CompareMastersFromBusy(ByVal P_MasterType As Integer, ByVal P_MasterName As String, Optional ByVal SelectedOnly As String = "-1")
         On Error Resume Next
-        Dim RsTemp As ADODB.Recordset
         Dim RsBusy As ADODB.Recordset
+        Dim RsDollar As ADODB.Recordset
 
         Dim iNumber As Integer
         Dim strValue As String
@@ -515,14 +515,14 @@ EndCompare:
 
         Dim FoundMismatch As Boolean
 
-        RsTemp = New ADODB.Recordset
         RsBusy = New ADODB.Recordset
+        RsDollar = New ADODB.Recordset
 
         iNumber = 1
         strValue = ""
 
-        RsTemp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RsBusy.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        RsDollar.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         If SelectedOnly = "" Then SelectedOnly = "-1"
         If SelectedOnly <> "-1" Then strValue = " and Code In (" & SelectedOnly & ")"
@@ -533,34 +533,34 @@ EndCompare:
 
         ' Both sets are ordered by name so the Nth 'Busy' record is paired with the Nth 'Dollar'
         ' record, e.g. Busy2 with Dollar2 when all six exist.
-        RsTemp.Open("Select * From Master1  Where   MasterType=" & P_MasterType & " and Name  IN ('Busy','Busy1','Busy2','Busy3','Busy4','Busy5')   Order By Name ", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-        RsBusy.Open("Select * From Master1  Where   MasterType=" & P_MasterType & " and Name   IN ('Dollar','Dollar1','Dollar2','Dollar3','Dollar4','Dollar5')     Order By Name   ", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        RsBusy.Open("Select * From Master1  Where   MasterType=" & P_MasterType & " and Name  IN ('Busy','Busy1','Busy2','Busy3','Busy4','Busy5')   Order By Name ", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        RsDollar.Open("Select * From Master1  Where   MasterType=" & P_MasterType & " and Name   IN ('Dollar','Dollar1','Dollar2','Dollar3','Dollar4','Dollar5')     Order By Name   ", DollarConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
         ' If either side has no sample master, the type is skipped with a log line saying which
         ' one to import.
-        If RsTemp.RecordCount = 0 Then SaveCompareLogFile(P_MasterName, "'Busy' Master Not Found , Import 'Busy' Master From Busy Company") : Exit Sub
-        If RsBusy.RecordCount = 0 Then SaveCompareLogFile(P_MasterName, "'Dollar' Master Not Found , Import 'Dollar' Master From Busy Company") : Exit Sub
+        If RsBusy.RecordCount = 0 Then SaveCompareLogFile(P_MasterName, "'Busy' Master Not Found , Import 'Busy' Master From Busy Company") : Exit Sub
+        If RsDollar.RecordCount = 0 Then SaveCompareLogFile(P_MasterName, "'Dollar' Master Not Found , Import 'Dollar' Master From Busy Company") : Exit Sub
 
         FoundMismatch = False
-        ' The loop runs over the 'Dollar' records; RsTemp is moved in step with it.
-        Do Until RsBusy.EOF
+        ' The loop runs over the 'Dollar' records; RsBusy is moved in step with it.
+        Do Until RsDollar.EOF
             FoundMismatch = False
-            For iNumber = 1 To RsTemp.Fields.Count - 1
-                If RsTemp.Fields(iNumber).Value <> RsBusy.Fields(iNumber).Value Then
+            For iNumber = 1 To RsBusy.Fields.Count - 1
+                If RsBusy.Fields(iNumber).Value <> RsDollar.Fields(iNumber).Value Then
                     BusyValue = ""
                     DollarValue = ""
-                    BusyValue = RsTemp.Fields(iNumber).Value
-                    DollarValue = RsBusy.Fields(iNumber).Value
+                    BusyValue = RsBusy.Fields(iNumber).Value
+                    DollarValue = RsDollar.Fields(iNumber).Value
                     ' Logged as field name | value from the 'Busy' record | value from the
                     ' 'Dollar' record.
-                    SaveCompareLogFile(P_MasterName, RsTemp.Fields(iNumber).Name & "   |    " & BusyValue & "   |     " & DollarValue)
+                    SaveCompareLogFile(P_MasterName, RsBusy.Fields(iNumber).Name & "   |    " & BusyValue & "   |     " & DollarValue)
                     FoundMismatch = True
                 End If
             Next
             ' A separator follows only records that had at least one difference.
             If FoundMismatch = True Then SaveCompareLogFile("________________________", "_______________________________________")
+            RsDollar.MoveNext()
             RsBusy.MoveNext()
-            RsTemp.MoveNext()
         Loop
     End Sub
 #Region "Define Local Variables"
