@@ -82,10 +82,10 @@ Partial Public Class FrmImportMasters
                 Return
             End If
 
-            Dim G_DIerectTransfer As New DEN21.ConfigurationInfo
+            Dim ConfigInfo As New DEN21.ConfigurationInfo
 
-            UdtActConfig = G_DIerectTransfer.LoadConfigAccount
-            UdtInvConfig = G_DIerectTransfer.LoadConfigInventory
+            UdtActConfig = ConfigInfo.LoadConfigAccount
+            UdtInvConfig = ConfigInfo.LoadConfigInventory
 
 
             Dim useMOdel As Boolean = True
@@ -261,10 +261,10 @@ Partial Public Class FrmImportMasters
             End If
 
 
-            Dim G_DIerectTransfer As New DEN21.ConfigurationInfo
+            Dim ConfigInfo As New DEN21.ConfigurationInfo
 
-            UdtActConfig = G_DIerectTransfer.LoadConfigAccount
-            UdtInvConfig = G_DIerectTransfer.LoadConfigInventory
+            UdtActConfig = ConfigInfo.LoadConfigAccount
+            UdtInvConfig = ConfigInfo.LoadConfigInventory
 
 
             Dim useMOdel As Boolean = True
