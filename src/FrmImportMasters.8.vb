@@ -5,7 +5,7 @@ Partial Public Class FrmImportMasters
 
     ''' <summary>
     ''' Writes one TALLYMESSAGE holding one Debit Note VOUCHER for each purchase-return header row
-    ''' dated inside the range typed on the form. Output goes to FileNumber2 through Print, so that
+    ''' dated inside the range typed on the form. Output goes to fileNumber2 through Print, so that
     ''' file must already be open for output before this is called and stays open afterwards.
     ''' </summary>
     Private Function XML_Inv_Purchase_Return(ByVal V_Path As String)
@@ -125,18 +125,18 @@ Partial Public Class FrmImportMasters
                 ' Each voucher sits in its own TALLYMESSAGE, which is closed only after all ledger
                 ' and inventory entries. Every list opened in between must be closed before that
                 ' point, or the file no longer parses as XML.
-                Print(FileNumber2, "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">")
+                Print(fileNumber2, "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">")
                 ' REMOTEID and GUID (written below) are built the same way: the fixed prefix, then
                 ' "0", then the header date as yyyyMMdd, then VchCode. Re-exporting the same
                 ' voucher therefore gives the same identity, and the two values must stay
                 ' identical.
-                Print(FileNumber2, "<VOUCHER REMOTEID=" & Chr(34) & "de623080-fc75-4b74-905f-88845fe78909-0" & Format(Rst.Fields("Dated").Value, "yyyyMMdd") & Rst.Fields!VchCode.Value & Chr(34) & " VCHKEY=" & Chr(34) & "de623080-fc75-4b74-905f-88845fe78909-0000a301:00000018" & Chr(34) & " VCHTYPE=" & Chr(34) & "Debit Note" & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & " OBJVIEW=" & Chr(34) & "Invoice Voucher View" & Chr(34) & ">")
-                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                Print(fileNumber2, "<VOUCHER REMOTEID=" & Chr(34) & "de623080-fc75-4b74-905f-88845fe78909-0" & Format(Rst.Fields("Dated").Value, "yyyyMMdd") & Rst.Fields!VchCode.Value & Chr(34) & " VCHKEY=" & Chr(34) & "de623080-fc75-4b74-905f-88845fe78909-0000a301:00000018" & Chr(34) & " VCHTYPE=" & Chr(34) & "Debit Note" & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & " OBJVIEW=" & Chr(34) & "Invoice Voucher View" & Chr(34) & ">")
+                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
                 ' DATE uses the Tran2 header date, while EFFECTIVEDATE below uses the Tran1 date.
-                Print(FileNumber2, "<DATE>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & "</DATE>")
-                Print(FileNumber2, "<GUID>" & "de623080-fc75-4b74-905f-88845fe78909-0" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & Rst.Fields!VchCode.Value & "</GUID>")
+                Print(fileNumber2, "<DATE>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & "</DATE>")
+                Print(fileNumber2, "<GUID>" & "de623080-fc75-4b74-905f-88845fe78909-0" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & Rst.Fields!VchCode.Value & "</GUID>")
 
                 If RstMast.State = 1 Then RstMast.Close()
                 RstMast.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -149,7 +149,7 @@ Partial Public Class FrmImportMasters
                 ' A party with no linked state master gets a blank state before it is mapped.
                 If RstMast.RecordCount > 0 Then V_State = RstMast.Fields!Name.Value Else V_State = ""
                 V_State = V_StateName(V_State)
-                Print(FileNumber2, "<STATENAME>" & V_State & "</STATENAME>")
+                Print(fileNumber2, "<STATENAME>" & V_State & "</STATENAME>")
                 CTN_Name = ""
                 ' If the voucher has no Tran1 row, Rst1 is at EOF and reading its fields raises an
                 ' error here and at every later Rst1 read.
@@ -171,82 +171,82 @@ Partial Public Class FrmImportMasters
                     ' The extra narration line is written only when a vchotherinfo row exists, but
                     ' the text itself is read from Tran1.Narration1. The ampersand, < and > are
                     ' replaced in it by spaces.
-                    Print(FileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & vbNewLine & Replace(Replace(Replace(Rst1.Fields!Narration1.Value, "&", " "), "<", " "), ">", " ") & "</NARRATION>")
+                    Print(fileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & vbNewLine & Replace(Replace(Replace(Rst1.Fields!Narration1.Value, "&", " "), "<", " "), ">", " ") & "</NARRATION>")
                 Else
-                    Print(FileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & "</NARRATION>")
+                    Print(fileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(Rst1.Fields!VchNo.Value) & "</NARRATION>")
                 End If
-                Print(FileNumber2, "<PARTYNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</PARTYNAME>")
-                Print(FileNumber2, "<VOUCHERTYPENAME>" & CTN_Series & "</VOUCHERTYPENAME>")
+                Print(fileNumber2, "<PARTYNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</PARTYNAME>")
+                Print(fileNumber2, "<VOUCHERTYPENAME>" & CTN_Series & "</VOUCHERTYPENAME>")
                 ' VOUCHERNUMBER and REFERENCE both use VchNo with its leading spaces removed.
                 ' Trailing spaces are kept.
-                Print(FileNumber2, "<VOUCHERNUMBER>" & LTrim(Rst1.Fields!VchNo.Value) & "</VOUCHERNUMBER>")
-                Print(FileNumber2, "<REFERENCE>" & LTrim(Rst1.Fields!VchNo.Value) & "</REFERENCE>")
+                Print(fileNumber2, "<VOUCHERNUMBER>" & LTrim(Rst1.Fields!VchNo.Value) & "</VOUCHERNUMBER>")
+                Print(fileNumber2, "<REFERENCE>" & LTrim(Rst1.Fields!VchNo.Value) & "</REFERENCE>")
 
-                Print(FileNumber2, "<PARTYLEDGERNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</PARTYLEDGERNAME>")
-                Print(FileNumber2, "<BASICBASEPARTYNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</BASICBASEPARTYNAME>")
-                Print(FileNumber2, "       <CSTFORMISSUETYPE/>")
-                Print(FileNumber2, "<CSTFORMRECVTYPE/>")
-                Print(FileNumber2, "<FBTPAYMENTTYPE>Default</FBTPAYMENTTYPE>")
-                Print(FileNumber2, "<PERSISTEDVIEW>Invoice Voucher View</PERSISTEDVIEW>")
+                Print(fileNumber2, "<PARTYLEDGERNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</PARTYLEDGERNAME>")
+                Print(fileNumber2, "<BASICBASEPARTYNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</BASICBASEPARTYNAME>")
+                Print(fileNumber2, "       <CSTFORMISSUETYPE/>")
+                Print(fileNumber2, "<CSTFORMRECVTYPE/>")
+                Print(fileNumber2, "<FBTPAYMENTTYPE>Default</FBTPAYMENTTYPE>")
+                Print(fileNumber2, "<PERSISTEDVIEW>Invoice Voucher View</PERSISTEDVIEW>")
                 ' PLACEOFSUPPLY repeats the same mapped state written in STATENAME above.
-                Print(FileNumber2, "<PLACEOFSUPPLY>" & V_State & "</PLACEOFSUPPLY>")
-                Print(FileNumber2, "<BASICBUYERNAME>" & Replace(CTN_Name, "&", " ") & "</BASICBUYERNAME>")
-                Print(FileNumber2, "<BASICDATETIMEOFINVOICE>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & " at 11:26</BASICDATETIMEOFINVOICE>")
-                Print(FileNumber2, "<BASICDATETIMEOFREMOVAL>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & " at 11:26</BASICDATETIMEOFREMOVAL>")
+                Print(fileNumber2, "<PLACEOFSUPPLY>" & V_State & "</PLACEOFSUPPLY>")
+                Print(fileNumber2, "<BASICBUYERNAME>" & Replace(CTN_Name, "&", " ") & "</BASICBUYERNAME>")
+                Print(fileNumber2, "<BASICDATETIMEOFINVOICE>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & " at 11:26</BASICDATETIMEOFINVOICE>")
+                Print(fileNumber2, "<BASICDATETIMEOFREMOVAL>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & " at 11:26</BASICDATETIMEOFREMOVAL>")
 
-                Print(FileNumber2, "<VCHGSTCLASS/>")
-                Print(FileNumber2, "<DIFFACTUALQTY>No</DIFFACTUALQTY>")
-                Print(FileNumber2, "<AUDITED>No</AUDITED>")
-                Print(FileNumber2, "<FORJOBCOSTING>No</FORJOBCOSTING>")
-                Print(FileNumber2, "<ISOPTIONAL>No</ISOPTIONAL>")
-                Print(FileNumber2, "<EFFECTIVEDATE>" & Format(Rst1.Fields!Dated.Value, "yyyyMMdd") & "</EFFECTIVEDATE>")
-                Print(FileNumber2, "<ISFORJOBWORKIN>No</ISFORJOBWORKIN>")
-                Print(FileNumber2, "<ALLOWCONSUMPTION>No</ALLOWCONSUMPTION>")
-                Print(FileNumber2, "<USEFORINTEREST>No</USEFORINTEREST>")
-                Print(FileNumber2, "<USEFORGAINLOSS>No</USEFORGAINLOSS>")
-                Print(FileNumber2, "<USEFORGODOWNTRANSFER>No</USEFORGODOWNTRANSFER>")
-                Print(FileNumber2, "<USEFORCOMPOUND>No</USEFORCOMPOUND>")
-                Print(FileNumber2, "<EXCISEOPENING>No</EXCISEOPENING>")
-                Print(FileNumber2, "<USEFORFINALPRODUCTION>No</USEFORFINALPRODUCTION>")
-                Print(FileNumber2, "<ISCANCELLED>No</ISCANCELLED>")
-                Print(FileNumber2, "<HASCASHFLOW>No</HASCASHFLOW>")
-                Print(FileNumber2, "<ISPOSTDATED>No</ISPOSTDATED>")
-                Print(FileNumber2, "<USETRACKINGNUMBER>No</USETRACKINGNUMBER>")
-                Print(FileNumber2, "<ISINVOICE>Yes</ISINVOICE>")
-                Print(FileNumber2, " <MFGJOURNAL>No</MFGJOURNAL>")
-                Print(FileNumber2, "<HASDISCOUNTS>No</HASDISCOUNTS>")
-                Print(FileNumber2, "<ASPAYSLIP>No</ASPAYSLIP>")
-                Print(FileNumber2, "<ISCOSTCENTRE>No</ISCOSTCENTRE>")
-                Print(FileNumber2, "<ISSTXNONREALIZEDVCH>No</ISSTXNONREALIZEDVCH>")
-                Print(FileNumber2, "<ISEXCISEMANUFACTURERON>Yes</ISEXCISEMANUFACTURERON>")
-                Print(FileNumber2, "<ISBLANKCHEQUE>No</ISBLANKCHEQUE>")
-                Print(FileNumber2, "<ISDELETED>No</ISDELETED>")
-                Print(FileNumber2, "<ASORIGINAL>No</ASORIGINAL>")
-                Print(FileNumber2, "<VCHISFROMSYNC>No</VCHISFROMSYNC>")
-                Print(FileNumber2, "<MASTERID> 180159</MASTERID>")
-                Print(FileNumber2, "<VOUCHERKEY>178838143238152</VOUCHERKEY>")
+                Print(fileNumber2, "<VCHGSTCLASS/>")
+                Print(fileNumber2, "<DIFFACTUALQTY>No</DIFFACTUALQTY>")
+                Print(fileNumber2, "<AUDITED>No</AUDITED>")
+                Print(fileNumber2, "<FORJOBCOSTING>No</FORJOBCOSTING>")
+                Print(fileNumber2, "<ISOPTIONAL>No</ISOPTIONAL>")
+                Print(fileNumber2, "<EFFECTIVEDATE>" & Format(Rst1.Fields!Dated.Value, "yyyyMMdd") & "</EFFECTIVEDATE>")
+                Print(fileNumber2, "<ISFORJOBWORKIN>No</ISFORJOBWORKIN>")
+                Print(fileNumber2, "<ALLOWCONSUMPTION>No</ALLOWCONSUMPTION>")
+                Print(fileNumber2, "<USEFORINTEREST>No</USEFORINTEREST>")
+                Print(fileNumber2, "<USEFORGAINLOSS>No</USEFORGAINLOSS>")
+                Print(fileNumber2, "<USEFORGODOWNTRANSFER>No</USEFORGODOWNTRANSFER>")
+                Print(fileNumber2, "<USEFORCOMPOUND>No</USEFORCOMPOUND>")
+                Print(fileNumber2, "<EXCISEOPENING>No</EXCISEOPENING>")
+                Print(fileNumber2, "<USEFORFINALPRODUCTION>No</USEFORFINALPRODUCTION>")
+                Print(fileNumber2, "<ISCANCELLED>No</ISCANCELLED>")
+                Print(fileNumber2, "<HASCASHFLOW>No</HASCASHFLOW>")
+                Print(fileNumber2, "<ISPOSTDATED>No</ISPOSTDATED>")
+                Print(fileNumber2, "<USETRACKINGNUMBER>No</USETRACKINGNUMBER>")
+                Print(fileNumber2, "<ISINVOICE>Yes</ISINVOICE>")
+                Print(fileNumber2, " <MFGJOURNAL>No</MFGJOURNAL>")
+                Print(fileNumber2, "<HASDISCOUNTS>No</HASDISCOUNTS>")
+                Print(fileNumber2, "<ASPAYSLIP>No</ASPAYSLIP>")
+                Print(fileNumber2, "<ISCOSTCENTRE>No</ISCOSTCENTRE>")
+                Print(fileNumber2, "<ISSTXNONREALIZEDVCH>No</ISSTXNONREALIZEDVCH>")
+                Print(fileNumber2, "<ISEXCISEMANUFACTURERON>Yes</ISEXCISEMANUFACTURERON>")
+                Print(fileNumber2, "<ISBLANKCHEQUE>No</ISBLANKCHEQUE>")
+                Print(fileNumber2, "<ISDELETED>No</ISDELETED>")
+                Print(fileNumber2, "<ASORIGINAL>No</ASORIGINAL>")
+                Print(fileNumber2, "<VCHISFROMSYNC>No</VCHISFROMSYNC>")
+                Print(fileNumber2, "<MASTERID> 180159</MASTERID>")
+                Print(fileNumber2, "<VOUCHERKEY>178838143238152</VOUCHERKEY>")
                 ''**********Ledger Entries
-                Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                Print(FileNumber2, "<LEDGERNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</LEDGERNAME>")
-                Print(FileNumber2, "<GSTCLASS/>")
+                Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                Print(fileNumber2, "<LEDGERNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</LEDGERNAME>")
+                Print(fileNumber2, "<GSTCLASS/>")
                 ' The party ledger is flagged deemed positive and its amount is written with a
                 ' leading minus. The tax ledgers below use No with unsigned amounts. The flag and
                 ' the sign are paired, so change them together.
-                Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                Print(FileNumber2, "<ISPARTYLEDGER>Yes</ISPARTYLEDGER>")
-                Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                Print(FileNumber2, "<ISCAPVATTAXALTERED>NO</ISCAPVATTAXALTERED>")
-                Print(FileNumber2, "<ISCAPVATNOTCLAIMED>No</ISCAPVATNOTCLAIMED>")
+                Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                Print(fileNumber2, "<ISPARTYLEDGER>Yes</ISPARTYLEDGER>")
+                Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                Print(fileNumber2, "<ISCAPVATTAXALTERED>NO</ISCAPVATTAXALTERED>")
+                Print(fileNumber2, "<ISCAPVATNOTCLAIMED>No</ISCAPVATNOTCLAIMED>")
                 If VBPCA.State = 1 Then VBPCA.Close()
                 ' FormatNumber rounds to V_TXTDecimal places and groups digits according to the
                 ' machine's regional settings. Example: 12345.5 with 2 decimals is written as
                 ' -12,345.50 on a machine that groups with commas.
-                Print(FileNumber2, "<AMOUNT>-" & FormatNumber(CDbl(Rst1.Fields!Amount.Value) + lstamt, V_TXTDecimal) & "</AMOUNT>")
+                Print(fileNumber2, "<AMOUNT>-" & FormatNumber(CDbl(Rst1.Fields!Amount.Value) + lstamt, V_TXTDecimal) & "</AMOUNT>")
 
                 ' Bill references for the party entry are the MasterOpening rows with mastertype 0
                 ' and ItemSrno 0 for this voucher. Rows whose No is blank after trimming are
@@ -255,33 +255,33 @@ Partial Public Class FrmImportMasters
                 If VBPCA.RecordCount > 0 Then
                     While VBPCA.EOF = False
                         If Len(LTrim(VBPCA.Fields!No.Value)) > 0 Then
-                            Print(FileNumber2, "<SERVICETAXDETAILS.LIST></SERVICETAXDETAILS.LIST>")
-                            Print(FileNumber2, "<BANKALLOCATIONS.LIST></BANKALLOCATIONS.LIST>")
-                            Print(FileNumber2, "<BILLALLOCATIONS.LIST>")
-                            Print(FileNumber2, "<Name>" & Trim(VBPCA.Fields!Refno.Value) & "</Name>")
+                            Print(fileNumber2, "<SERVICETAXDETAILS.LIST></SERVICETAXDETAILS.LIST>")
+                            Print(fileNumber2, "<BANKALLOCATIONS.LIST></BANKALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<BILLALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<Name>" & Trim(VBPCA.Fields!Refno.Value) & "</Name>")
                             ' New Ref. and Advance both map to New Ref, and Adj. Ref. maps to Agst
                             ' Ref. Any other Method value still writes the allocation, just
                             ' without a BILLTYPE element.
                             If VBPCA.Fields!Method.Value = "New Ref." Then
-                                Print(FileNumber2, "<BILLTYPE>New Ref</BILLTYPE>")
+                                Print(fileNumber2, "<BILLTYPE>New Ref</BILLTYPE>")
                             ElseIf VBPCA.Fields!Method.Value = "Adj. Ref." Then
-                                Print(FileNumber2, "<BILLTYPE>Agst Ref</BILLTYPE>")
+                                Print(fileNumber2, "<BILLTYPE>Agst Ref</BILLTYPE>")
                             ElseIf VBPCA.Fields!Method.Value = "Advance" Then
-                                Print(FileNumber2, "<BILLTYPE>New Ref</BILLTYPE>")
+                                Print(fileNumber2, "<BILLTYPE>New Ref</BILLTYPE>")
                             End If
-                            Print(FileNumber2, "<TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>")
+                            Print(fileNumber2, "<TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>")
                             ' The bill amount is negated and converted with default string
                             ' conversion, not FormatNumber, so its decimals are not fixed to
                             ' V_TXTDecimal.
-                            Print(FileNumber2, "<AMOUNT>" & VBPCA.Fields!Amount.Value * -1 & "</AMOUNT>")
-                            Print(FileNumber2, "<INTERESTCOLLECTION.LIST> </INTERESTCOLLECTION.LIST>")
-                            Print(FileNumber2, "<STBILLCATEGORIES.LIST> </STBILLCATEGORIES.LIST>")
-                            Print(FileNumber2, "</BILLALLOCATIONS.LIST>  ")
+                            Print(fileNumber2, "<AMOUNT>" & VBPCA.Fields!Amount.Value * -1 & "</AMOUNT>")
+                            Print(fileNumber2, "<INTERESTCOLLECTION.LIST> </INTERESTCOLLECTION.LIST>")
+                            Print(fileNumber2, "<STBILLCATEGORIES.LIST> </STBILLCATEGORIES.LIST>")
+                            Print(fileNumber2, "</BILLALLOCATIONS.LIST>  ")
                         End If
                         VBPCA.MoveNext()
                     End While
                 End If
-                Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                 Dim V_Shopkeeper_Code, V_Shopkeeper_Name As Object
                 V_Shopkeeper_Name = ""
                 If Rst12.State = 1 Then Rst12.Close()
@@ -343,100 +343,100 @@ Partial Public Class FrmImportMasters
                         ' then cess and surcharge if positive. Both tax entries carry sgstTotal,
                         ' so the two lines always have the same amount.
                         If CDbl(Rst_GST.Fields!sgstTotal.Value) > 0 And CTN_Name2 <> "I/GST-TaxIncl." Then
-                            Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                            Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                            Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                            Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                            Print(FileNumber2, "<LEDGERNAME>CGST</LEDGERNAME>")
-                            Print(FileNumber2, "<GSTCLASS/>")
-                            Print(FileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                            Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                            Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                            Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                            Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                            Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                            Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                            Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                            Print(fileNumber2, "<LEDGERNAME>CGST</LEDGERNAME>")
+                            Print(fileNumber2, "<GSTCLASS/>")
+                            Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                            Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                            Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                            Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                            Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</AMOUNT>")
-                            Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
+                            Print(fileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</AMOUNT>")
+                            Print(fileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
 
-                            Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                            Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             ' For Central-ItemWise the second tax entry is named IGST instead of
                             ' SGST, and it still carries sgstTotal.
                             If CTN_Name2 <> "Central-ItemWise" Then
-                                Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                Print(FileNumber2, "<LEDGERNAME>SGST</LEDGERNAME>")
-                                Print(FileNumber2, "<GSTCLASS/>")
-                                Print(FileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                Print(fileNumber2, "<LEDGERNAME>SGST</LEDGERNAME>")
+                                Print(fileNumber2, "<GSTCLASS/>")
+                                Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                                Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</AMOUNT>")
-                                Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
 
-                                Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             ElseIf CTN_Name2 = "Central-ItemWise" Then
-                                Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                Print(FileNumber2, "<LEDGERNAME>IGST</LEDGERNAME>")
-                                Print(FileNumber2, "<GSTCLASS/>")
-                                Print(FileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                Print(fileNumber2, "<LEDGERNAME>IGST</LEDGERNAME>")
+                                Print(fileNumber2, "<GSTCLASS/>")
+                                Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                                Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</AMOUNT>")
-                                Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
-                                Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!sgstTotal.Value) * 1 & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
                             ' Cess is written only when its total is greater than zero. Unlike the
                             ' CGST and SGST entries, it is flagged deemed positive.
                             If CDbl(Rst_GST.Fields!CessTotal.Value) > 0 Then
-                                Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                Print(FileNumber2, "<LEDGERNAME>Cess</LEDGERNAME>")
-                                Print(FileNumber2, "<GSTCLASS/>")
-                                Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                Print(fileNumber2, "<LEDGERNAME>Cess</LEDGERNAME>")
+                                Print(fileNumber2, "<GSTCLASS/>")
+                                Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                                Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</AMOUNT>")
-                                Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</VATEXPAMOUNT>")
 
-                                Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
                             ' The surcharge goes to the Add. Cess on GST Input ledger, negated and
                             ' formatted to V_TXTDecimal places.
                             If CDbl(Rst_GST.Fields!VSurchamt.Value) > 0 Then
-                                Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                Print(FileNumber2, "<LEDGERNAME>Add. Cess on GST Input</LEDGERNAME>")
-                                Print(FileNumber2, "<GSTCLASS/>")
-                                Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
-                                Print(FileNumber2, "<AMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</AMOUNT>")
-                                Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
-                                Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                Print(fileNumber2, "<LEDGERNAME>Add. Cess on GST Input</LEDGERNAME>")
+                                Print(fileNumber2, "<GSTCLASS/>")
+                                Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<AMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                             End If
                         Else
 
@@ -446,60 +446,60 @@ Partial Public Class FrmImportMasters
                             ' zero IGSTTotal suppresses them as well.
                             If CDbl(Rst_GST.Fields!IGSTTotal.Value) > 0 Then
                                 ''************************************************IGST default
-                                Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                Print(FileNumber2, "<LEDGERNAME>IGST</LEDGERNAME>")
-                                Print(FileNumber2, "<GSTCLASS/>")
-                                Print(FileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                                Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                                Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                Print(fileNumber2, "<LEDGERNAME>IGST</LEDGERNAME>")
+                                Print(fileNumber2, "<GSTCLASS/>")
+                                Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                                Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                                Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!IGSTTotal.Value) * 1 & "</AMOUNT>")
-                                Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!IGSTTotal.Value) * 1 & "</VATEXPAMOUNT>")
+                                Print(fileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!IGSTTotal.Value) * 1 & "</AMOUNT>")
+                                Print(fileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!IGSTTotal.Value) * 1 & "</VATEXPAMOUNT>")
 
-                                Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                Print(fileNumber2, "</LEDGERENTRIES.LIST>")
 
                                 If CDbl(Rst_GST.Fields!CessTotal.Value) > 0 Then
-                                    Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                    Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                    Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                    Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                    Print(FileNumber2, "<LEDGERNAME>Cess</LEDGERNAME>")
-                                    Print(FileNumber2, "<GSTCLASS/>")
-                                    Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                                    Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                    Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                    Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                    Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                    Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                                    Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                    Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                    Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                    Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                    Print(fileNumber2, "<LEDGERNAME>Cess</LEDGERNAME>")
+                                    Print(fileNumber2, "<GSTCLASS/>")
+                                    Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                                    Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                    Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                    Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                    Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                                    Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                                    Print(FileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</AMOUNT>")
-                                    Print(FileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</VATEXPAMOUNT>")
+                                    Print(fileNumber2, "<AMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</AMOUNT>")
+                                    Print(fileNumber2, "<VATEXPAMOUNT>" & CDbl(Rst_GST.Fields!CessTotal.Value) & "</VATEXPAMOUNT>")
 
-                                    Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                    Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                                 End If
 
                                 If CDbl(Rst_GST.Fields!VSurchamt.Value) > 0 Then
-                                    Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                                    Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                                    Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                                    Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                    Print(FileNumber2, "<LEDGERNAME>Add. Cess on GST Input</LEDGERNAME>")
-                                    Print(FileNumber2, "<GSTCLASS/>")
-                                    Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                                    Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                                    Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                                    Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                                    Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                                    Print(FileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
-                                    Print(FileNumber2, "<AMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</AMOUNT>")
-                                    Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
-                                    Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                                    Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                                    Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                                    Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                                    Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                                    Print(fileNumber2, "<LEDGERNAME>Add. Cess on GST Input</LEDGERNAME>")
+                                    Print(fileNumber2, "<GSTCLASS/>")
+                                    Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                                    Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                                    Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                                    Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                                    Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                                    Print(fileNumber2, "<PREVINVTOTALNUM>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</PREVINVTOTALNUM>")
+                                    Print(fileNumber2, "<AMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</AMOUNT>")
+                                    Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(CDbl(Rst_GST.Fields!VSurchamt.Value) * -1, V_TXTDecimal) & "</VATEXPAMOUNT>")
+                                    Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                                 End If
                             End If
                         End If
@@ -520,40 +520,40 @@ Partial Public Class FrmImportMasters
                     ' A negative V3 writes the sundry with ISDEEMEDPOSITIVE No. Zero or positive
                     ' writes Yes. All other elements are the same in both branches.
                     If VBPVchCode.Fields!V3.Value < 0 Then
-                        Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                        Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                        Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                        Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                        Print(FileNumber2, "<LEDGERNAME>" & VBPVchCode.Fields!BsName.Value & "</LEDGERNAME>")
-                        Print(FileNumber2, "<GSTCLASS/>")
-                        Print(FileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                        Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                        Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                        Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                        Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                        Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                        Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                        Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                        Print(fileNumber2, "<LEDGERNAME>" & VBPVchCode.Fields!BsName.Value & "</LEDGERNAME>")
+                        Print(fileNumber2, "<GSTCLASS/>")
+                        Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                        Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                        Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                        Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                        Print(FileNumber2, "<AMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value * -1, 2) & "</AMOUNT>")
-                        Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
+                        Print(fileNumber2, "<AMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value * -1, 2) & "</AMOUNT>")
+                        Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
-                        Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                        Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                     Else
-                        Print(FileNumber2, "<LEDGERENTRIES.LIST>")
-                        Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                        Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                        Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                        Print(FileNumber2, "<LEDGERNAME>" & VBPVchCode.Fields!BsName.Value & "</LEDGERNAME>")
-                        Print(FileNumber2, "<GSTCLASS/>")
-                        Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                        Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                        Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                        Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                        Print(FileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</AMOUNT>")
-                        Print(FileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
+                        Print(fileNumber2, "<LEDGERENTRIES.LIST>")
+                        Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                        Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                        Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                        Print(fileNumber2, "<LEDGERNAME>" & VBPVchCode.Fields!BsName.Value & "</LEDGERNAME>")
+                        Print(fileNumber2, "<GSTCLASS/>")
+                        Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                        Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                        Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                        Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
+                        Print(fileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</AMOUNT>")
+                        Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
-                        Print(FileNumber2, "</LEDGERENTRIES.LIST>")
+                        Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                     End If
                     VBPVchCode.MoveNext()
                 End While
@@ -627,46 +627,46 @@ gkm:
                     ''*******************GST TYPE INVOICE
                     If CTN_Series = "L/GST-TaxIncl." Or CTN_Series = "I/GST-TaxIncl." Or CTN_Series = "I/GST-18%" Or CTN_Series = "L/GST-18%" Then
                         If CTN_Series = "L/GST-TaxIncl." Or CTN_Series = "I/GST-TaxIncl." Then
-                            Print(FileNumber2, "<ALLINVENTORYENTRIES.LIST>")
-                            Print(FileNumber2, "<STOCKITEMNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</STOCKITEMNAME>")
-                            Print(FileNumber2, "<ISDEEMEDPOSITIVE>YES</ISDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>YES</ISLASTDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<ISAUTONEGATE>No</ISAUTONEGATE>")
-                            Print(FileNumber2, "<ISCUSTOMSCLEARANCE>No</ISCUSTOMSCLEARANCE>")
-                            Print(FileNumber2, "<ISTRACKCOMPONENT>No</ISTRACKCOMPONENT>")
-                            Print(FileNumber2, "<ISTRACKPRODUCTION>No</ISTRACKPRODUCTION>")
-                            Print(FileNumber2, "<ISPRIMARYITEM>No</ISPRIMARYITEM>")
-                            Print(FileNumber2, "<ISSCRAP>No</ISSCRAP>")
+                            Print(fileNumber2, "<ALLINVENTORYENTRIES.LIST>")
+                            Print(fileNumber2, "<STOCKITEMNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</STOCKITEMNAME>")
+                            Print(fileNumber2, "<ISDEEMEDPOSITIVE>YES</ISDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>YES</ISLASTDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<ISAUTONEGATE>No</ISAUTONEGATE>")
+                            Print(fileNumber2, "<ISCUSTOMSCLEARANCE>No</ISCUSTOMSCLEARANCE>")
+                            Print(fileNumber2, "<ISTRACKCOMPONENT>No</ISTRACKCOMPONENT>")
+                            Print(fileNumber2, "<ISTRACKPRODUCTION>No</ISTRACKPRODUCTION>")
+                            Print(fileNumber2, "<ISPRIMARYITEM>No</ISPRIMARYITEM>")
+                            Print(fileNumber2, "<ISSCRAP>No</ISSCRAP>")
 
                             ' RATE is written as "rate/unit", and quantities as "qty unit" using
                             ' the cleaned unit name. Example: 100 and Nos give "100/Nos".
-                            Print(FileNumber2, "<RATE>" & V_Rate1 * 1 & "/" & CTN_Name2 & "</RATE>")
-                            Print(FileNumber2, "<AMOUNT>" & V_Amt * -1 & "</AMOUNT>")
+                            Print(fileNumber2, "<RATE>" & V_Rate1 * 1 & "/" & CTN_Name2 & "</RATE>")
+                            Print(fileNumber2, "<AMOUNT>" & V_Amt * -1 & "</AMOUNT>")
                             ' On the TaxIncl path the quantity is negated. The 18% and generic
                             ' paths write V1 as stored, so the same data gives opposite quantity
                             ' signs depending on the series.
-                            Print(FileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</ACTUALQTY>")
-                            Print(FileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</BILLEDQTY>")
-                            Print(FileNumber2, "<INCLVATRATE>" & Rst_GST.Fields!V2.Value & "/" & CTN_Name2 & "</INCLVATRATE>")
+                            Print(fileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</ACTUALQTY>")
+                            Print(fileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</BILLEDQTY>")
+                            Print(fileNumber2, "<INCLVATRATE>" & Rst_GST.Fields!V2.Value & "/" & CTN_Name2 & "</INCLVATRATE>")
 
-                            Print(FileNumber2, "<BATCHALLOCATIONS.LIST>")
-                            Print(FileNumber2, "<GODOWNNAME>Main Location</GODOWNNAME>")
-                            Print(FileNumber2, "<BATCHNAME>Primary Batch</BATCHNAME>")
-                            Print(FileNumber2, "<INDENTNO/>")
-                            Print(FileNumber2, "<ORDERNO/>")
-                            Print(FileNumber2, "<TRACKINGNUMBER/>")
-                            Print(FileNumber2, "<DYNAMICCSTISCLEARED>No</DYNAMICCSTISCLEARED>")
-                            Print(FileNumber2, "<AMOUNT>" & V_Amt * -1 * 1 & "</AMOUNT>")
-                            Print(FileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</ACTUALQTY>")
-                            Print(FileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</BILLEDQTY>")
-                            Print(FileNumber2, "<ADDITIONALDETAILS.LIST>        </ADDITIONALDETAILS.LIST>")
-                            Print(FileNumber2, "<VOUCHERCOMPONENTLIST.LIST>        </VOUCHERCOMPONENTLIST.LIST>")
-                            Print(FileNumber2, "</BATCHALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<BATCHALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<GODOWNNAME>Main Location</GODOWNNAME>")
+                            Print(fileNumber2, "<BATCHNAME>Primary Batch</BATCHNAME>")
+                            Print(fileNumber2, "<INDENTNO/>")
+                            Print(fileNumber2, "<ORDERNO/>")
+                            Print(fileNumber2, "<TRACKINGNUMBER/>")
+                            Print(fileNumber2, "<DYNAMICCSTISCLEARED>No</DYNAMICCSTISCLEARED>")
+                            Print(fileNumber2, "<AMOUNT>" & V_Amt * -1 * 1 & "</AMOUNT>")
+                            Print(fileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</ACTUALQTY>")
+                            Print(fileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * -1 & " " & CTN_Name2 & "</BILLEDQTY>")
+                            Print(fileNumber2, "<ADDITIONALDETAILS.LIST>        </ADDITIONALDETAILS.LIST>")
+                            Print(fileNumber2, "<VOUCHERCOMPONENTLIST.LIST>        </VOUCHERCOMPONENTLIST.LIST>")
+                            Print(fileNumber2, "</BATCHALLOCATIONS.LIST>")
 
-                            Print(FileNumber2, "<ACCOUNTINGALLOCATIONS.LIST>")
-                            Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                            Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                            Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                            Print(fileNumber2, "<ACCOUNTINGALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                            Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                            Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
 
                             If Rst126.State = 1 Then Rst126.Close()
                             If Rst126.State = 1 Then Rst126.Close()
@@ -675,18 +675,18 @@ gkm:
                             Rst126.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
                             If Rst126.Fields!CM6.Value > 0 Then
-                                Print(FileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
+                                Print(fileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
                             Else
-                                Print(FileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
+                                Print(fileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
 
                             End If
-                            Print(FileNumber2, "<GSTCLASS/>")
+                            Print(fileNumber2, "<GSTCLASS/>")
                             ' A tax-type name starting with L is written as Purchase Taxable; any
                             ' other name is written as interstate.
                             If CTN_Series = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Series, 1)) = "L" Then
-                                Print(FileNumber2, "<GSTOVRDNNATURE>Purchase Taxable</GSTOVRDNNATURE>")
+                                Print(fileNumber2, "<GSTOVRDNNATURE>Purchase Taxable</GSTOVRDNNATURE>")
                             Else
-                                Print(FileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
+                                Print(fileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
                             End If
                             Dim V_Total3 As Object
                             V_Total3 = 0
@@ -696,120 +696,120 @@ gkm:
                             ' inventory AMOUNT of -500 and an allocation AMOUNT of 500.
                             V_Total3 = V_Amt * -1
                             If CTN_Series = "L/GST-TaxIncl." Then V_Total3 = V_Amt * -1
-                            Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                            Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                            Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                            Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<AMOUNT>" & V_Total3 * -1 & "</AMOUNT>")
+                            Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                            Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                            Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                            Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<AMOUNT>" & V_Total3 * -1 & "</AMOUNT>")
 
 
                             ' These four blocks name the duty heads only and carry no rates. They
                             ' are identical on all three layouts.
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "</ACCOUNTINGALLOCATIONS.LIST>")
+                            Print(fileNumber2, "</ACCOUNTINGALLOCATIONS.LIST>")
 
-                            Print(FileNumber2, "</ALLINVENTORYENTRIES.LIST>")
+                            Print(fileNumber2, "</ALLINVENTORYENTRIES.LIST>")
                         ElseIf CTN_Series = "I/GST-18%" Or CTN_Series = "L/GST-18%" Then
-                            Print(FileNumber2, "<ALLINVENTORYENTRIES.LIST>")
-                            Print(FileNumber2, "<STOCKITEMNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</STOCKITEMNAME>")
-                            Print(FileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<ISAUTONEGATE>No</ISAUTONEGATE>")
-                            Print(FileNumber2, "<ISCUSTOMSCLEARANCE>No</ISCUSTOMSCLEARANCE>")
-                            Print(FileNumber2, "<ISTRACKCOMPONENT>No</ISTRACKCOMPONENT>")
-                            Print(FileNumber2, "<ISTRACKPRODUCTION>No</ISTRACKPRODUCTION>")
-                            Print(FileNumber2, "<ISPRIMARYITEM>No</ISPRIMARYITEM>")
-                            Print(FileNumber2, "<ISSCRAP>No</ISSCRAP>")
+                            Print(fileNumber2, "<ALLINVENTORYENTRIES.LIST>")
+                            Print(fileNumber2, "<STOCKITEMNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</STOCKITEMNAME>")
+                            Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<ISAUTONEGATE>No</ISAUTONEGATE>")
+                            Print(fileNumber2, "<ISCUSTOMSCLEARANCE>No</ISCUSTOMSCLEARANCE>")
+                            Print(fileNumber2, "<ISTRACKCOMPONENT>No</ISTRACKCOMPONENT>")
+                            Print(fileNumber2, "<ISTRACKPRODUCTION>No</ISTRACKPRODUCTION>")
+                            Print(fileNumber2, "<ISPRIMARYITEM>No</ISPRIMARYITEM>")
+                            Print(fileNumber2, "<ISSCRAP>No</ISSCRAP>")
 
-                            Print(FileNumber2, "<RATE>" & V_Rate1 * 1 & "/" & CTN_Name2 & "</RATE>")
+                            Print(fileNumber2, "<RATE>" & V_Rate1 * 1 & "/" & CTN_Name2 & "</RATE>")
 
                             ' On the 18% path the inventory AMOUNT comes from V5, the batch AMOUNT
                             ' is V3 negated, and the accounting allocation is V3 as stored.
-                            Print(FileNumber2, "<AMOUNT>" & Rst_GST.Fields!V5.Value * 1 & "</AMOUNT>")
-                            Print(FileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
-                            Print(FileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
-                            Print(FileNumber2, "<INCLVATRATE>" & Rst_GST.Fields!V2.Value & "/" & CTN_Name2 & "</INCLVATRATE>")
+                            Print(fileNumber2, "<AMOUNT>" & Rst_GST.Fields!V5.Value * 1 & "</AMOUNT>")
+                            Print(fileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
+                            Print(fileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
+                            Print(fileNumber2, "<INCLVATRATE>" & Rst_GST.Fields!V2.Value & "/" & CTN_Name2 & "</INCLVATRATE>")
 
-                            Print(FileNumber2, "<BATCHALLOCATIONS.LIST>")
-                            Print(FileNumber2, "<GODOWNNAME>Main Location</GODOWNNAME>")
-                            Print(FileNumber2, "<BATCHNAME>Primary Batch</BATCHNAME>")
-                            Print(FileNumber2, "<INDENTNO/>")
-                            Print(FileNumber2, "<ORDERNO/>")
-                            Print(FileNumber2, "<TRACKINGNUMBER/>")
-                            Print(FileNumber2, "<DYNAMICCSTISCLEARED>No</DYNAMICCSTISCLEARED>")
-                            Print(FileNumber2, "<AMOUNT>" & Rst_GST.Fields!V3.Value * -1 & "</AMOUNT>")
-                            Print(FileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
-                            Print(FileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
-                            Print(FileNumber2, "<ADDITIONALDETAILS.LIST>        </ADDITIONALDETAILS.LIST>")
-                            Print(FileNumber2, "<VOUCHERCOMPONENTLIST.LIST>        </VOUCHERCOMPONENTLIST.LIST>")
-                            Print(FileNumber2, "</BATCHALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<BATCHALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<GODOWNNAME>Main Location</GODOWNNAME>")
+                            Print(fileNumber2, "<BATCHNAME>Primary Batch</BATCHNAME>")
+                            Print(fileNumber2, "<INDENTNO/>")
+                            Print(fileNumber2, "<ORDERNO/>")
+                            Print(fileNumber2, "<TRACKINGNUMBER/>")
+                            Print(fileNumber2, "<DYNAMICCSTISCLEARED>No</DYNAMICCSTISCLEARED>")
+                            Print(fileNumber2, "<AMOUNT>" & Rst_GST.Fields!V3.Value * -1 & "</AMOUNT>")
+                            Print(fileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
+                            Print(fileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
+                            Print(fileNumber2, "<ADDITIONALDETAILS.LIST>        </ADDITIONALDETAILS.LIST>")
+                            Print(fileNumber2, "<VOUCHERCOMPONENTLIST.LIST>        </VOUCHERCOMPONENTLIST.LIST>")
+                            Print(fileNumber2, "</BATCHALLOCATIONS.LIST>")
 
-                            Print(FileNumber2, "<ACCOUNTINGALLOCATIONS.LIST>")
-                            Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                            Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                            Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                            Print(fileNumber2, "<ACCOUNTINGALLOCATIONS.LIST>")
+                            Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                            Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                            Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
                             If Rst126.State = 1 Then Rst126.Close()
                             Rst126.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                             If Rst126.State = 1 Then Rst126.Close()
                             Rst126.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
                             CTN_Name99 = ""
                             If Rst126.Fields!CM6.Value > 0 Then
-                                Print(FileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
+                                Print(fileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
                             Else
-                                Print(FileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
+                                Print(fileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
                             End If
-                            Print(FileNumber2, "<GSTCLASS/>")
+                            Print(fileNumber2, "<GSTCLASS/>")
                             If CTN_Series = "L/GST-TaxIncl." Or UCase(Strings.Left(CTN_Series, 1)) = "L" Then
-                                Print(FileNumber2, "<GSTOVRDNNATURE>Purchase Taxable</GSTOVRDNNATURE>")
+                                Print(fileNumber2, "<GSTOVRDNNATURE>Purchase Taxable</GSTOVRDNNATURE>")
                             Else
-                                Print(FileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
+                                Print(fileNumber2, "<GSTOVRDNNATURE>Interstate Sales Taxable</GSTOVRDNNATURE>")
                             End If
-                            Print(FileNumber2, "<ISDEEMEDPOSITIVE>NO</ISDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                            Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                            Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                            Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>NO</ISLASTDEEMEDPOSITIVE>")
-                            Print(FileNumber2, "<ISCAPVATTAXALTERED>NO</ISCAPVATTAXALTERED>")
-                            Print(FileNumber2, "<ISCAPVATNOTCLAIMED>NO</ISCAPVATNOTCLAIMED>")
+                            Print(fileNumber2, "<ISDEEMEDPOSITIVE>NO</ISDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                            Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                            Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                            Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>NO</ISLASTDEEMEDPOSITIVE>")
+                            Print(fileNumber2, "<ISCAPVATTAXALTERED>NO</ISCAPVATTAXALTERED>")
+                            Print(fileNumber2, "<ISCAPVATNOTCLAIMED>NO</ISCAPVATNOTCLAIMED>")
 
-                            Print(FileNumber2, "<AMOUNT>" & Rst_GST.Fields!V3.Value & "</AMOUNT>")
+                            Print(fileNumber2, "<AMOUNT>" & Rst_GST.Fields!V3.Value & "</AMOUNT>")
 
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "<RATEDETAILS.LIST>")
-                            Print(FileNumber2, "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>")
-                            Print(FileNumber2, "</RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<RATEDETAILS.LIST>")
+                            Print(fileNumber2, "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>")
+                            Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                            Print(FileNumber2, "</ACCOUNTINGALLOCATIONS.LIST>")
+                            Print(fileNumber2, "</ACCOUNTINGALLOCATIONS.LIST>")
 
-                            Print(FileNumber2, "</ALLINVENTORYENTRIES.LIST>")
+                            Print(fileNumber2, "</ALLINVENTORYENTRIES.LIST>")
                         End If
                     Else
 
@@ -820,79 +820,79 @@ gkm:
                         If V_Amt = 0 Then
                             V_Amt = Rst_GST.Fields!V1.Value * -1 * Rst_GST.Fields!V2.Value
                         End If
-                        Print(FileNumber2, "<ALLINVENTORYENTRIES.LIST>")
-                        Print(FileNumber2, "<STOCKITEMNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</STOCKITEMNAME>")
-                        Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<ISAUTONEGATE>No</ISAUTONEGATE>")
-                        Print(FileNumber2, "<ISCUSTOMSCLEARANCE>No</ISCUSTOMSCLEARANCE>")
-                        Print(FileNumber2, "<ISTRACKCOMPONENT>No</ISTRACKCOMPONENT>")
-                        Print(FileNumber2, "<ISTRACKPRODUCTION>No</ISTRACKPRODUCTION>")
-                        Print(FileNumber2, "<ISPRIMARYITEM>No</ISPRIMARYITEM>")
-                        Print(FileNumber2, "<ISSCRAP>No</ISSCRAP>")
+                        Print(fileNumber2, "<ALLINVENTORYENTRIES.LIST>")
+                        Print(fileNumber2, "<STOCKITEMNAME>" & Replace(Replace(Replace(Replace(Replace(CTN_Name, "&", " "), "'", " "), Chr(34), " "), "<", " "), ">", " ") + "</STOCKITEMNAME>")
+                        Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<ISAUTONEGATE>No</ISAUTONEGATE>")
+                        Print(fileNumber2, "<ISCUSTOMSCLEARANCE>No</ISCUSTOMSCLEARANCE>")
+                        Print(fileNumber2, "<ISTRACKCOMPONENT>No</ISTRACKCOMPONENT>")
+                        Print(fileNumber2, "<ISTRACKPRODUCTION>No</ISTRACKPRODUCTION>")
+                        Print(fileNumber2, "<ISPRIMARYITEM>No</ISPRIMARYITEM>")
+                        Print(fileNumber2, "<ISSCRAP>No</ISSCRAP>")
 
                         ' The generic path writes V2 as the rate instead of the computed V_Rate1.
-                        Print(FileNumber2, "<RATE>" & Rst_GST.Fields!V2.Value * 1 & "/" & CTN_Name2 & "</RATE>")
+                        Print(fileNumber2, "<RATE>" & Rst_GST.Fields!V2.Value * 1 & "/" & CTN_Name2 & "</RATE>")
 
-                        Print(FileNumber2, "<AMOUNT>" & V_Amt * -1 & "</AMOUNT>")
-                        Print(FileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
-                        Print(FileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
-                        Print(FileNumber2, "<INCLVATRATE>" & Rst_GST.Fields!V2.Value & "/" & CTN_Name2 & "</INCLVATRATE>")
+                        Print(fileNumber2, "<AMOUNT>" & V_Amt * -1 & "</AMOUNT>")
+                        Print(fileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
+                        Print(fileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
+                        Print(fileNumber2, "<INCLVATRATE>" & Rst_GST.Fields!V2.Value & "/" & CTN_Name2 & "</INCLVATRATE>")
 
-                        Print(FileNumber2, "<BATCHALLOCATIONS.LIST>")
-                        Print(FileNumber2, "<GODOWNNAME>Main Location</GODOWNNAME>")
-                        Print(FileNumber2, "<BATCHNAME>Primary Batch</BATCHNAME>")
-                        Print(FileNumber2, "<INDENTNO/>")
-                        Print(FileNumber2, "<ORDERNO/>")
-                        Print(FileNumber2, "<TRACKINGNUMBER/>")
-                        Print(FileNumber2, "<DYNAMICCSTISCLEARED>No</DYNAMICCSTISCLEARED>")
-                        Print(FileNumber2, "<AMOUNT>" & V_Amt * -1 & "</AMOUNT>")
-                        Print(FileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
-                        Print(FileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
-                        Print(FileNumber2, "<ADDITIONALDETAILS.LIST>        </ADDITIONALDETAILS.LIST>")
-                        Print(FileNumber2, "<VOUCHERCOMPONENTLIST.LIST>        </VOUCHERCOMPONENTLIST.LIST>")
-                        Print(FileNumber2, "</BATCHALLOCATIONS.LIST>")
+                        Print(fileNumber2, "<BATCHALLOCATIONS.LIST>")
+                        Print(fileNumber2, "<GODOWNNAME>Main Location</GODOWNNAME>")
+                        Print(fileNumber2, "<BATCHNAME>Primary Batch</BATCHNAME>")
+                        Print(fileNumber2, "<INDENTNO/>")
+                        Print(fileNumber2, "<ORDERNO/>")
+                        Print(fileNumber2, "<TRACKINGNUMBER/>")
+                        Print(fileNumber2, "<DYNAMICCSTISCLEARED>No</DYNAMICCSTISCLEARED>")
+                        Print(fileNumber2, "<AMOUNT>" & V_Amt * -1 & "</AMOUNT>")
+                        Print(fileNumber2, "<ACTUALQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</ACTUALQTY>")
+                        Print(fileNumber2, "<BILLEDQTY> " & Rst_GST.Fields!V1.Value * 1 & " " & CTN_Name2 & "</BILLEDQTY>")
+                        Print(fileNumber2, "<ADDITIONALDETAILS.LIST>        </ADDITIONALDETAILS.LIST>")
+                        Print(fileNumber2, "<VOUCHERCOMPONENTLIST.LIST>        </VOUCHERCOMPONENTLIST.LIST>")
+                        Print(fileNumber2, "</BATCHALLOCATIONS.LIST>")
 
-                        Print(FileNumber2, "<ACCOUNTINGALLOCATIONS.LIST>")
-                        Print(FileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
-                        Print(FileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
-                        Print(FileNumber2, "</OLDAUDITENTRYIDS.LIST>")
+                        Print(fileNumber2, "<ACCOUNTINGALLOCATIONS.LIST>")
+                        Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
+                        Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
+                        Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
                         If Rst126.State = 1 Then Rst126.Close()
                         Rst126.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                         If Rst126.State = 1 Then Rst126.Close()
                         Rst126.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
-                        Print(FileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
-                        Print(FileNumber2, "<GSTCLASS/>")
-                        Print(FileNumber2, "")
-                        Print(FileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
-                        Print(FileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
-                        Print(FileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
-                        Print(FileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
-                        Print(FileNumber2, "<AMOUNT>" & V_Amt * 1 & "</AMOUNT>")
+                        Print(fileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
+                        Print(fileNumber2, "<GSTCLASS/>")
+                        Print(fileNumber2, "")
+                        Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
+                        Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
+                        Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
+                        Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
+                        Print(fileNumber2, "<AMOUNT>" & V_Amt * 1 & "</AMOUNT>")
 
 
-                        Print(FileNumber2, "<RATEDETAILS.LIST>")
-                        Print(FileNumber2, "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>")
-                        Print(FileNumber2, "</RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>")
+                        Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                        Print(FileNumber2, "<RATEDETAILS.LIST>")
-                        Print(FileNumber2, "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>")
-                        Print(FileNumber2, "</RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>")
+                        Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                        Print(FileNumber2, "<RATEDETAILS.LIST>")
-                        Print(FileNumber2, "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>")
-                        Print(FileNumber2, "</RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>")
+                        Print(fileNumber2, "</RATEDETAILS.LIST>")
 
-                        Print(FileNumber2, "<RATEDETAILS.LIST>")
-                        Print(FileNumber2, "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>")
-                        Print(FileNumber2, "</RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<RATEDETAILS.LIST>")
+                        Print(fileNumber2, "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>")
+                        Print(fileNumber2, "</RATEDETAILS.LIST>")
 
 
-                        Print(FileNumber2, "</ACCOUNTINGALLOCATIONS.LIST>")
+                        Print(fileNumber2, "</ACCOUNTINGALLOCATIONS.LIST>")
 
-                        Print(FileNumber2, "</ALLINVENTORYENTRIES.LIST>")
+                        Print(fileNumber2, "</ALLINVENTORYENTRIES.LIST>")
 
                     End If
                     Rst_GST.MoveNext()
@@ -901,8 +901,8 @@ gkm:
                 ' The VOUCHER closes only after the party, tax, sundry and inventory entries.
                 ' Tally reads all of them as one voucher only when they are printed between the
                 ' opening tag and here.
-                Print(FileNumber2, "</VOUCHER>")
-                Print(FileNumber2, "</TALLYMESSAGE>")
+                Print(fileNumber2, "</VOUCHER>")
+                Print(fileNumber2, "</TALLYMESSAGE>")
 
 
                 ' Moving on after the closing tags keeps each voucher's XML complete before the
