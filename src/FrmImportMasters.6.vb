@@ -147,7 +147,7 @@ Partial Public Class FrmImportMasters
         Dim rsMaster As ADODB.Recordset
         rsMaster = New ADODB.Recordset
         rsMaster.CursorLocation = CursorLocationEnum.adUseClient
-        If rsMaster.State = 1 Then rsMaster.Close()
+        If rsMaster.State = ObjectStateEnum.adStateOpen Then rsMaster.Close()
         ' Val turns the code into a number, so a non-numeric code queries code 0 and the value
         ' cannot break the SQL.
         rsMaster.Open("Select Name From Master1  Where Code=" & Val(P_Code), BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, -1)

@@ -60,18 +60,18 @@ Partial Public Class FrmImportMasters
         TDATE = GetDateString(txtStartDateInv.Text)
         TDATE2 = GetDateString(txtEndDateInv.Text)
 
-        If RST3.State = 1 Then RST3.Close()
-        If RST3.State = 1 Then RST3.Close()
-        If RST3.State = 1 Then RST3.Close()
+        If RST3.State = ObjectStateEnum.adStateOpen Then RST3.Close()
+        If RST3.State = ObjectStateEnum.adStateOpen Then RST3.Close()
+        If RST3.State = ObjectStateEnum.adStateOpen Then RST3.Close()
 
         Dim row As Object = 1
         ProgressBar1.Visible = True
-        If RST3.State = 1 Then cRST2.Close()
+        If RST3.State = ObjectStateEnum.adStateOpen Then cRST2.Close()
         ' The cursor is set to client side before opening so that RecordCount holds the real row
         ' count, which the status text and progress bar divide by.
         RST3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         V_BillNo = 0
-        If RST3.State = 1 Then cRST2.Close()
+        If RST3.State = ObjectStateEnum.adStateOpen Then cRST2.Close()
         RST3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If Dollar_Comp_Dets.DbType = 1 Then
             TDATE = GetDateString(txtStartDateInv.Text)
@@ -90,7 +90,7 @@ Partial Public Class FrmImportMasters
 
         ' When the range has no header rows, or the header query failed, nothing is written and
         ' the header recordset is just closed.
-        If RST3.State = 1 AndAlso (Not RST3.EOF And Not RST3.BOF) Then
+        If RST3.State = ObjectStateEnum.adStateOpen AndAlso (Not RST3.EOF And Not RST3.BOF) Then
             Do While Not RST3.EOF
                 lblStatus.Text = "Please Wait Import Purchase Voucher  " & RST3.Fields("Vchno").Value & " Voucher   " & "(" & row & " Out Of " & RST3.RecordCount & ")"
                 ' DoEvents lets the form repaint the label and bar while the loop runs, and it
@@ -109,26 +109,26 @@ Partial Public Class FrmImportMasters
                 ' V_vchcode keys every per-voucher query below, and each of those queries is
                 ' reopened for every voucher.
                 V_vchcode = RST3.Fields("Vchcode").Value
-                If RST9.State = 1 Then RST9.Close()
+                If RST9.State = ObjectStateEnum.adStateOpen Then RST9.Close()
                 RST9.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST9.State = 1 Then RST9.Close()
+                If RST9.State = ObjectStateEnum.adStateOpen Then RST9.Close()
                 RST9.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST9.State = 1 Then RST9.Close()
+                If RST9.State = ObjectStateEnum.adStateOpen Then RST9.Close()
                 RST9.Open("Select * from Tran2 where (trantype = 1) and VchCode = " & V_vchcode & " order by SrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
 
-                If tRST.State = 1 Then tRST.Close()
+                If tRST.State = ObjectStateEnum.adStateOpen Then tRST.Close()
                 tRST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If tRST.State = 1 Then tRST.Close()
+                If tRST.State = ObjectStateEnum.adStateOpen Then tRST.Close()
                 tRST.Open("Select * from Tran2 where (trantype = 1) and VchCode = " & V_vchcode & " order by SrNo", BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
 
-                If RST13.State = 1 Then RST13.Close()
+                If RST13.State = ObjectStateEnum.adStateOpen Then RST13.Close()
                 RST13.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST13.State = 1 Then RST13.Close()
+                If RST13.State = ObjectStateEnum.adStateOpen Then RST13.Close()
                 RST13.Open("Select * from Tran1 where  [VchCode] = " & V_vchcode, BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
-                If cRST2.State = 1 Then cRST2.Close()
+                If cRST2.State = ObjectStateEnum.adStateOpen Then cRST2.Close()
                 cRST2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If cRST2.State = 1 Then cRST2.Close()
+                If cRST2.State = ObjectStateEnum.adStateOpen Then cRST2.Close()
                 cRST2.Open("Select * from VchTransport where VchCode = " & V_vchcode, BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 ' Print adds no line break, so each voucher is written as one continuous run of
                 ' tags. The caller must have opened fileNumber2 and writes whatever wraps the
@@ -147,9 +147,9 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<GUID>de623080-fc75-4b74-905f-88845fe78909-0" & Format(RST3.Fields("Dated").Value, "yyyyMMdd") & RST3.Fields("Vchcode").Value & "</GUID>")
                 Dim State_Name As String
                 State_Name = ""
-                If RST10.State = 1 Then RST10.Close()
+                If RST10.State = ObjectStateEnum.adStateOpen Then RST10.Close()
                 RST10.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 ' The state is the name of the master record referenced by V10 of the party's
                 ' master row, the party being V1 of this voucher's Tran1 row. An empty result
                 ' writes an empty STATENAME.
@@ -175,9 +175,9 @@ Partial Public Class FrmImportMasters
                     Print(fileNumber2, "<NARRATION>" & "Being Bill No." & LTrim(RST13.Fields("VChno").Value) & "</NARRATION>")
                 End If
                 sleCity = "" : sleAdrs = "" : wTDSAdrs = "" : WTDS_PNO = "" : SLE_PNO = "" : slePan = "" : slestino = "" : wTDSPan = "" : V_RefNo = ""
-                If RST8.State = 1 Then RST8.Close()
+                If RST8.State = ObjectStateEnum.adStateOpen Then RST8.Close()
                 RST8.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST8.State = 1 Then RST11.Close()
+                If RST8.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST8.Open("select * from vchotherinfo where  Vchcode = " & RST13.Fields("Vchcode").Value & "", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 If RST8.RecordCount > 0 Then
                     V_RefNo = RST8.Fields("PurchaseBillNo").Value
@@ -187,9 +187,9 @@ Partial Public Class FrmImportMasters
                 If Len(V_RefNo) = 0 Then
                     V_RefNo = LTrim(RST13.Fields("Vchno").Value)
                 End If
-                If RST8.State = 1 Then RST8.Close()
+                If RST8.State = ObjectStateEnum.adStateOpen Then RST8.Close()
                 RST8.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST8.State = 1 Then RST8.Close()
+                If RST8.State = ObjectStateEnum.adStateOpen Then RST8.Close()
                 RST8.Open("select * from master1 where  code = " & RST13.Fields("V1").Value & "", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 If RST8.RecordCount > 0 Then
                     ' Ampersands, double quotes, apostrophes and angle brackets become spaces
@@ -206,9 +206,9 @@ Partial Public Class FrmImportMasters
                     Print(fileNumber2, "<PINCODE>" & RST8.Fields("T71").Value & "</PINCODE>")
                     sleCity = RST8.Fields("T71").Value
                 End If
-                If RST6.State = 1 Then RST6.Close()
+                If RST6.State = ObjectStateEnum.adStateOpen Then RST6.Close()
                 RST6.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST6.State = 1 Then RST6.Close()
+                If RST6.State = ObjectStateEnum.adStateOpen Then RST6.Close()
                 RST6.Open("select * from BillSettlement where  VchCode = " & V_vchcode & " ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 ' The party name, place of supply, GSTIN, mobile and PAN come from the bill
                 ' settlement row. Countryname is set to India only inside this block.
@@ -353,7 +353,7 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>")
                 Print(fileNumber2, "<ISPARTYLEDGER>Yes</ISPARTYLEDGER>")
                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
-                If RST9A.State = 1 Then RST9A.Close()
+                If RST9A.State = ObjectStateEnum.adStateOpen Then RST9A.Close()
                 ' The party line is the only ledger entry written with ISDEEMEDPOSITIVE No and an
                 ' unnegated amount. The tax and stock lines after it carry negated amounts with
                 ' Yes, and expense lines follow the sign of V3. FormatNumber uses the machine's
@@ -396,11 +396,11 @@ Partial Public Class FrmImportMasters
                 CTN_Name = ""
                 CTN_Series = ""
                 CTN_Series = ""
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.Open("select * from tran1 where  VchCode = " & V_vchcode & "  ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 ' nm holds the name of the account in Tran1's V3, and it selects both the
                 ' tax-total source and the tax ledger lines below.
@@ -410,11 +410,11 @@ Partial Public Class FrmImportMasters
                     CTN_Name = V_MSCode_Name((RST11.Fields("V3").Value))
                     nm = CTN_Name
                 End If
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 IGST_PER = 0
                 RST11.Open("select * from master1 where  code = " & Party_Ac & "  ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                 If RST11.RecordCount > 0 Then
@@ -423,11 +423,11 @@ Partial Public Class FrmImportMasters
                         IGST_PER = 1
                     End If
                 End If
-                If RST12.State = 1 Then RST12.Close()
+                If RST12.State = ObjectStateEnum.adStateOpen Then RST12.Close()
                 RST12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST12.State = 1 Then RST12.Close()
+                If RST12.State = ObjectStateEnum.adStateOpen Then RST12.Close()
                 RST12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST12.State = 1 Then RST12.Close()
+                If RST12.State = ObjectStateEnum.adStateOpen Then RST12.Close()
 
                 ' For these six tax-type names the totals come from GSTSummary. Any other name
                 ' sums the per-item columns of Tran2 instead, and there the surcharge total is
@@ -606,7 +606,7 @@ Partial Public Class FrmImportMasters
                 ' dates. Every read of those fields must come before this line, because RST13 is
                 ' replaced here by the expense-line query.
                 RST13 = New ADODB.Recordset
-                If RST13.State = 1 Then RST13.Close()
+                If RST13.State = ObjectStateEnum.adStateOpen Then RST13.Close()
                 RST13.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 ' Expense and charge lines are the Trantype 2 rows with a non-zero V26. The ledger
                 ' name comes from the first Master1 record whose Code equals MasterCode1.
@@ -658,11 +658,11 @@ Partial Public Class FrmImportMasters
                 CTN_Name = ""
                 CTN_Series = ""
                 CTN_Series = ""
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST11.State = 1 Then RST11.Close()
+                If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                 RST11.Open("select * from tran1 where  VchCode = " & V_vchcode & " ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                 If RST11.RecordCount > 0 Then
@@ -670,11 +670,11 @@ Partial Public Class FrmImportMasters
                     CTN_Name = RST11.Fields("V2").Value
                     nm = CTN_Name
                 End If
-                If RST12.State = 1 Then RST12.Close()
+                If RST12.State = ObjectStateEnum.adStateOpen Then RST12.Close()
                 RST12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST12.State = 1 Then RST12.Close()
+                If RST12.State = ObjectStateEnum.adStateOpen Then RST12.Close()
                 RST12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RST12.State = 1 Then RST12.Close()
+                If RST12.State = ObjectStateEnum.adStateOpen Then RST12.Close()
 
                 ' Stock lines are the Trantype 1 rows with a non-zero V3, in SrNo order, so
                 ' zero-value lines are left out of the inventory entries.
@@ -690,11 +690,11 @@ Partial Public Class FrmImportMasters
                     If Not CDbl(RST12.Fields("V1").Value) = 0 Then SpApldRate = (CDbl(RST12.Fields("V3").Value) - CDbl(RST12.Fields("V46").Value)) / CDbl(RST12.Fields("V1").Value) * 1
 
                     V_TXBL_Amount = 0
-                    If RST11.State = 1 Then RST11.Close()
+                    If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                     RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                    If RST11.State = 1 Then RST11.Close()
+                    If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
                     RST11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                    If RST11.State = 1 Then RST11.Close()
+                    If RST11.State = ObjectStateEnum.adStateOpen Then RST11.Close()
 
                     ' The checkbox picks the item-wise summary table: the GST table when
                     ' unchecked, the VAT table when checked. Both are matched on voucher code and
@@ -766,11 +766,11 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
                             Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                             Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                            If RST15.State = 1 Then RST15.Close()
+                            If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                             RST15.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                            If RST15.State = 1 Then RST15.Close()
+                            If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                             RST15.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                            If RST15.State = 1 Then RST15.Close()
+                            If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                             RST15.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_vchcode & "", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                             If RST15.Fields("CM6").Value > 0 Then
@@ -840,11 +840,11 @@ Partial Public Class FrmImportMasters
                                 Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
                                 Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                                 Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                                If RST15.State = 1 Then RST15.Close()
+                                If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                                 RST15.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                                If RST15.State = 1 Then RST15.Close()
+                                If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                                 RST15.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                                If RST15.State = 1 Then RST15.Close()
+                                If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                                 RST15.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_vchcode & "", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                                 If RST15.Fields("CM6").Value > 0 Then
@@ -924,11 +924,11 @@ Partial Public Class FrmImportMasters
                         Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
                         Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                         Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                        If RST15.State = 1 Then RST15.Close()
+                        If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                         RST15.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                        If RST15.State = 1 Then RST15.Close()
+                        If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                         RST15.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                        If RST15.State = 1 Then RST15.Close()
+                        If RST15.State = ObjectStateEnum.adStateOpen Then RST15.Close()
                         RST15.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_vchcode & "", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                         If RST15.Fields("CM6").Value > 0 Then

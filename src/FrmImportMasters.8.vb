@@ -45,11 +45,11 @@ Partial Public Class FrmImportMasters
         ' close-before-set pattern repeated for every recordset below. The client cursor is what
         ' makes RecordCount return the real row count, which the progress text and the RecordCount
         ' > 0 checks rely on.
-        If Rst.State = 1 Then Rst.Close()
+        If Rst.State = ObjectStateEnum.adStateOpen Then Rst.Close()
         Rst.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        If Rst.State = 1 Then Rst.Close()
+        If Rst.State = ObjectStateEnum.adStateOpen Then Rst.Close()
 
-        If Rst.State = 1 Then Rst.Close()
+        If Rst.State = ObjectStateEnum.adStateOpen Then Rst.Close()
 
 
         ' Cnt starts at 1 so the label shows the voucher being written. Example: the first of 40
@@ -77,7 +77,7 @@ Partial Public Class FrmImportMasters
 
         ' With no vouchers in the range, or when the query fails (as for a date it can't read),
         ' nothing is written to the file and the recordset is simply closed.
-        If Rst.State = 1 AndAlso (Not Rst.EOF And Not Rst.BOF) Then
+        If Rst.State = ObjectStateEnum.adStateOpen AndAlso (Not Rst.EOF And Not Rst.BOF) Then
             While Not Rst.EOF
 
                 ' DoEvents lets the label and the bar repaint during the long loop. It also
@@ -99,27 +99,27 @@ Partial Public Class FrmImportMasters
                 Dim lstamt As Double
                 lstamt = 0
                 If lstamt < 0 Then lstamt = 0
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst_GST.State = 1 Then Rst_GST.Close()
-                If Rst125.State = 1 Then Rst125.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
+                If Rst125.State = ObjectStateEnum.adStateOpen Then Rst125.Close()
                 Rst125.Open("Select * from Tran2 where (trantype = 1) and VchCode = " & V_VchCode & " order by SrNo", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
-                If Rst124.State = 1 Then Rst124.Close()
+                If Rst124.State = ObjectStateEnum.adStateOpen Then Rst124.Close()
                 Rst124.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst124.State = 1 Then Rst124.Close()
+                If Rst124.State = ObjectStateEnum.adStateOpen Then Rst124.Close()
 
 
 
-                If Rst1.State = 1 Then Rst1.Close()
+                If Rst1.State = ObjectStateEnum.adStateOpen Then Rst1.Close()
                 Rst1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst1.State = 1 Then Rst1.Close()
+                If Rst1.State = ObjectStateEnum.adStateOpen Then Rst1.Close()
                 ' Rst1 holds this voucher's Tran1 row. The party code, series, VchNo, narration,
                 ' total amount and GST type name are all read from its current row below.
                 Rst1.Open("Select * from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-                If Rst123.State = 1 Then Rst123.Close()
+                If Rst123.State = ObjectStateEnum.adStateOpen Then Rst123.Close()
                 Rst123.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst123.State = 1 Then Rst123.Close()
+                If Rst123.State = ObjectStateEnum.adStateOpen Then Rst123.Close()
                 Rst123.Open("select * from vchotherinfo where  Vchcode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
                 ' Each voucher sits in its own TALLYMESSAGE, which is closed only after all ledger
@@ -138,9 +138,9 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<DATE>" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & "</DATE>")
                 Print(fileNumber2, "<GUID>" & "de623080-fc75-4b74-905f-88845fe78909-0" & Format(Rst.Fields!Dated.Value, "yyyyMMdd") & Rst.Fields!VchCode.Value & "</GUID>")
 
-                If RstMast.State = 1 Then RstMast.Close()
+                If RstMast.State = ObjectStateEnum.adStateOpen Then RstMast.Close()
                 RstMast.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If RstMast.State = 1 Then RstMast.Close()
+                If RstMast.State = ObjectStateEnum.adStateOpen Then RstMast.Close()
                 ' The state comes from a chain of lookups: Tran1.V1 gives the party code, that
                 ' party's master1.V10 gives another code, and that code's master1 name is the
                 ' state. Each nested subquery must return one row. With no match the name is blank
@@ -242,7 +242,7 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>Yes</ISLASTDEEMEDPOSITIVE>")
                 Print(fileNumber2, "<ISCAPVATTAXALTERED>NO</ISCAPVATTAXALTERED>")
                 Print(fileNumber2, "<ISCAPVATNOTCLAIMED>No</ISCAPVATNOTCLAIMED>")
-                If VBPCA.State = 1 Then VBPCA.Close()
+                If VBPCA.State = ObjectStateEnum.adStateOpen Then VBPCA.Close()
                 ' FormatNumber rounds to V_TXTDecimal places and groups digits according to the
                 ' machine's regional settings. Example: 12345.5 with 2 decimals is written as
                 ' -12,345.50 on a machine that groups with commas.
@@ -284,9 +284,9 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                 Dim V_Shopkeeper_Code, V_Shopkeeper_Name As Object
                 V_Shopkeeper_Name = ""
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ObjectStateEnum.adStateOpen Then Rst12.Close()
                 Rst12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ObjectStateEnum.adStateOpen Then Rst12.Close()
                 ' Tran1.V3 resolves to the GST type name stored in V_Shopkeeper_Name. That name
                 ' decides which source the tax totals are summed from.
                 Rst12.Open("select * from tran1 where  VchCode = " & V_VchCode & "  ", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -297,21 +297,21 @@ Partial Public Class FrmImportMasters
                     V_Shopkeeper_Name = CTN_Name
                 End If
 
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ObjectStateEnum.adStateOpen Then Rst12.Close()
                 Rst12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ObjectStateEnum.adStateOpen Then Rst12.Close()
                 Dim V_Supp_Gst_Type, V_GST_Type As Object
                 Rst12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ObjectStateEnum.adStateOpen Then Rst12.Close()
                 V_Supp_Gst_Type = 0
                 V_GST_Type = 0
                 Rst12.Open("select * from master1 where  code = " & V_Shopkeeper_Code & "  ", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
                 If Rst12.RecordCount > 0 Then
                     V_Supp_Gst_Type = ""
                 End If
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 If Val(V_Supp_Gst_Type) = 0 Then
                     ' The GST type name read from Tran1.V3 selects the source of the tax totals.
                     ' The seven listed names sum voucher-level GSTSummary rows; every other name
@@ -508,7 +508,7 @@ Partial Public Class FrmImportMasters
                 End If
                 Dim VBPVchCode As Recordset
                 VBPVchCode = New Recordset
-                If VBPVchCode.State = 1 Then VBPVchCode.Close()
+                If VBPVchCode.State = ObjectStateEnum.adStateOpen Then VBPVchCode.Close()
                 VBPVchCode.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 ' Bill sundries are the Tran2 rows with trantype 2 and V26 not 0. BsName is the
                 ' first master1 name with that code, and TOP 1 keeps the subquery to a single
@@ -558,10 +558,10 @@ Partial Public Class FrmImportMasters
                     VBPVchCode.MoveNext()
                 End While
 gkm:
-                If VBPVchCode.State = 1 Then VBPVchCode.Close()
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If VBPVchCode.State = ObjectStateEnum.adStateOpen Then VBPVchCode.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 If Not SkipDiscount.Checked Then Rst_GST.Open("select *,(select V1 from master1 where master1.code = tran2.mastercode1) as negpos  from Tran2 where Trantype = 2 and mastercode1 in (select code  from master1 where  mastertype = 9 and B6= 0) and VchCode = " & V_VchCode & "   order by srno", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic) Else Rst_GST.Open("select *,(select V1 from master1 where master1.code = tran2.mastercode1) as negpos  from Tran2 where Trantype = 2 and mastercode1 in (select code  from master1 where  mastertype = 9 and B6= 0) and VchCode = " & V_VchCode & " and mastercode1 Not in (select code  from master1 where  mastertype = 9 and Name = 'Discount')  order by srno", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
                 If Not Rst_GST.BOF Then Rst_GST.MoveFirst()
@@ -579,9 +579,9 @@ gkm:
                 End While
                 Rst_GST.Close()
 
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst_GST.State = 1 Then Rst_GST.Close()
+                If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
 
                 ' The item lines are the Tran2 rows with trantype 1 in srno order, which sets the
                 ' order of inventory entries in Tally. VHSNCODE is Null when the line's master is
@@ -610,7 +610,7 @@ gkm:
                     If CDbl(Rst_GST.Fields!V1.Value) <> 0 Then V_Rate1 = (CDbl(Rst_GST.Fields!V3.Value) - CDbl(Rst_GST.Fields!V46.Value)) / CDbl(Rst_GST.Fields!V1.Value) * 1
                     Dim V_Amt As Double
                     V_Amt = 0
-                    If Rst12.State = 1 Then Rst12.Close()
+                    If Rst12.State = ObjectStateEnum.adStateOpen Then Rst12.Close()
                     Rst12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                     ' VatEnable chooses the VAT summary table over the GST one. Either way the row
                     ' is matched on itemsrno = this line's Srno, and only the first row's
@@ -668,10 +668,10 @@ gkm:
                             Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                             Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
 
-                            If Rst126.State = 1 Then Rst126.Close()
-                            If Rst126.State = 1 Then Rst126.Close()
+                            If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
+                            If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
                             Rst126.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                            If Rst126.State = 1 Then Rst126.Close()
+                            If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
                             Rst126.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
                             If Rst126.Fields!CM6.Value > 0 Then
@@ -764,9 +764,9 @@ gkm:
                             Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
                             Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                             Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                            If Rst126.State = 1 Then Rst126.Close()
+                            If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
                             Rst126.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                            If Rst126.State = 1 Then Rst126.Close()
+                            If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
                             Rst126.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
                             CTN_Name99 = ""
                             If Rst126.Fields!CM6.Value > 0 Then
@@ -857,9 +857,9 @@ gkm:
                         Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
                         Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                         Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                        If Rst126.State = 1 Then Rst126.Close()
+                        If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
                         Rst126.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                        If Rst126.State = 1 Then Rst126.Close()
+                        If Rst126.State = ObjectStateEnum.adStateOpen Then Rst126.Close()
                         Rst126.Open("Select cm1,cm6 from Tran1 where  VchCode = " & V_VchCode & "", BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
 
                         Print(fileNumber2, "<LEDGERNAME>Purchase</LEDGERNAME>")
@@ -913,7 +913,7 @@ gkm:
 
         End If
         Rst.Close()
-        If Rst125.State = 1 Then Rst125.Close()
+        If Rst125.State = ObjectStateEnum.adStateOpen Then Rst125.Close()
 Loopend:
     End Function
 

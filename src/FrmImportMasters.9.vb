@@ -32,14 +32,14 @@ Partial Public Class FrmImportMasters
         TDATE = GetDateString(txtStartDateInv.Text)
         TDATE2 = GetDateString(txtEndDateInv.Text)
 
-        If Rst.State = 1 Then Rst.Close()
+        If Rst.State = ADODB.ObjectStateEnum.adStateOpen Then Rst.Close()
         Rst.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        If Rst.State = 1 Then Rst.Close()
-        If Rst.State = 1 Then Rst.Close()
+        If Rst.State = ADODB.ObjectStateEnum.adStateOpen Then Rst.Close()
+        If Rst.State = ADODB.ObjectStateEnum.adStateOpen Then Rst.Close()
 
         I = 1
         ProgressBar1.Visible = True
-        If Rst.State = 1 Then Rst1.Close()
+        If Rst.State = ADODB.ObjectStateEnum.adStateOpen Then Rst1.Close()
         Rst.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' The # delimiters are the Jet/Access date literal syntax. Every other database type gets
         ' the dates as quoted strings. Both forms include the start and end dates.
@@ -59,7 +59,7 @@ Partial Public Class FrmImportMasters
 
         ' With no vouchers in the range, or when the query fails (as for a date it can't read),
         ' nothing is written, and the code goes straight to closing Rst.
-        If Rst.State = 1 AndAlso (Not Rst.EOF And Not Rst.BOF) Then
+        If Rst.State = ADODB.ObjectStateEnum.adStateOpen AndAlso (Not Rst.EOF And Not Rst.BOF) Then
 
             While Not Rst.EOF
 
@@ -84,27 +84,27 @@ Partial Public Class FrmImportMasters
                 ' ADO raises an error when Open is called on a recordset that is already open.
                 ' This State check (1 = open) followed by Close comes before every reopen in the
                 ' loop.
-                If Rst1.State = 1 Then Rst1.Close()
+                If Rst1.State = ADODB.ObjectStateEnum.adStateOpen Then Rst1.Close()
                 Rst1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst1.State = 1 Then Rst1.Close()
+                If Rst1.State = ADODB.ObjectStateEnum.adStateOpen Then Rst1.Close()
                 Rst1.Open("Select * from Tran2 where (Trantype = 1) and VchCode = " & P_ID & " order by SrNo", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
-                If Rst9.State = 1 Then Rst9.Close()
+                If Rst9.State = ADODB.ObjectStateEnum.adStateOpen Then Rst9.Close()
                 Rst9.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst9.State = 1 Then Rst9.Close()
+                If Rst9.State = ADODB.ObjectStateEnum.adStateOpen Then Rst9.Close()
                 Rst9.Open("Select * from Tran2 where  VchCode = " & P_ID & "  and mastercode2 > 0 and srno = 1 order by srno", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
-                If Rst3.State = 1 Then Rst3.Close()
+                If Rst3.State = ADODB.ObjectStateEnum.adStateOpen Then Rst3.Close()
                 Rst3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst3.State = 1 Then Rst3.Close()
+                If Rst3.State = ADODB.ObjectStateEnum.adStateOpen Then Rst3.Close()
                 ' Rst3 holds the voucher's Tran1 row. Its VChno, V1, SeriesCode, Dated, Amount and
                 ' V3 fields feed the header and the party line.
                 Rst3.Open("Select * from Tran1 where  [VchCode] = " & P_ID, BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
 
-                If Rst7.State = 1 Then Rst7.Close()
+                If Rst7.State = ADODB.ObjectStateEnum.adStateOpen Then Rst7.Close()
                 Rst7.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst7.State = 1 Then Rst7.Close()
+                If Rst7.State = ADODB.ObjectStateEnum.adStateOpen Then Rst7.Close()
                 Rst7.Open("Select * from VchTransport where VchCode = " & P_ID, BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
                 Print(fileNumber2, "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">")
@@ -123,9 +123,9 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<GUID>de623080-fc75-4b74-905f-88845fe78909-0" & Format(Rst.Fields("Dated").Value, "yyyyMMdd") & Rst.Fields("Vchcode").Value & "</GUID>")
 
 
-                If Rst5.State = 1 Then Rst5.Close()
+                If Rst5.State = ADODB.ObjectStateEnum.adStateOpen Then Rst5.Close()
                 Rst5.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst5.State = 1 Then Rst5.Close()
+                If Rst5.State = ADODB.ObjectStateEnum.adStateOpen Then Rst5.Close()
                 ' The state is found through the party master's V10 code. When nothing is found it
                 ' is an empty string, which is still passed to V_StateName. The same value is
                 ' written as both STATENAME and PLACEOFSUPPLY.
@@ -224,7 +224,7 @@ Partial Public Class FrmImportMasters
                 Print(fileNumber2, "<AMOUNT>" & FormatNumber((CDbl(Rst3.Fields("Amount").Value) * 1), V_TXTDecimal, , , TriState.False) & "</AMOUNT>")
 
                 Rst6.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst6.State = 1 Then Rst6.Close()
+                If Rst6.State = ADODB.ObjectStateEnum.adStateOpen Then Rst6.Close()
                 ' Bill references for the party come from MasterOpening rows for this voucher with
                 ' mastertype 0 and ItemSrno 0. All of them must be written before the party
                 ' LEDGERENTRIES.LIST is closed.
@@ -266,9 +266,9 @@ Partial Public Class FrmImportMasters
                 Dim V_ItemName
                 V_ItemName = ""
 
-                If Rst8.State = 1 Then Rst8.Close()
+                If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
                 Rst8.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst8.State = 1 Then Rst8.Close()
+                If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
                 ' V3 on the voucher's Tran1 row names the sale type. That name decides whether tax
                 ' totals come from GSTSummary or from the d columns of Tran2 rows with RecType 2
                 ' or 7.
@@ -280,10 +280,10 @@ Partial Public Class FrmImportMasters
                 End If
 
 
-                If Rst2.State = 1 Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
                 Rst2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst2.State = 1 Then Rst2.Close()
-                If Rst2.State = 1 Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
 
                 If V_ItemName = "L/GST-ItemWise" Or V_ItemName = "I/GST-ItemWise" Or V_ItemName = "Central-ItemWise" Or _
                 V_ItemName = "GST SALES" Or V_ItemName = "I/GST-MultiRate EXP" Or V_ItemName = "I/GST-18% EXP" Or _
@@ -309,9 +309,9 @@ Partial Public Class FrmImportMasters
 
                     ' V_ItemName is cleared and reloaded from the same Tran1 row, so it has the
                     ' same value that chose the tax query above.
-                    If Rst8.State = 1 Then Rst8.Close()
+                    If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
                     Rst8.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                    If Rst8.State = 1 Then Rst8.Close()
+                    If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
                     Rst8.Open("select * from tran1 where  VchCode = " & P_ID & " ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                     If Rst8.RecordCount > 0 Then
                         CTN_Name = ""
@@ -526,7 +526,7 @@ Partial Public Class FrmImportMasters
 
                 Dim Rst12 As New ADODB.Recordset
                 Rst12.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ADODB.ObjectStateEnum.adStateOpen Then Rst12.Close()
                 ' Charges are the Tran2 rows with TranType 2 and a non-zero V26 for this voucher,
                 ' and the ledger name is the first Master1 name for MasterCode1. When there are no
                 ' rows, no charge lines are written.
@@ -573,11 +573,11 @@ Partial Public Class FrmImportMasters
 
                     End While
                 End If
-                If Rst12.State = 1 Then Rst12.Close()
+                If Rst12.State = ADODB.ObjectStateEnum.adStateOpen Then Rst12.Close()
 
-                If Rst2.State = 1 Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
                 Rst2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst2.State = 1 Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
 
                 ' When SkipDiscount is ticked, the query also leaves out any mastertype 9 master
                 ' named exactly 'Discount'. Otherwise only mastertype 9 masters with B6 = 0 are
@@ -687,10 +687,10 @@ Partial Public Class FrmImportMasters
                 End While
                 Rst2.Close()
 
-                If Rst2.State = 1 Then Rst2.Close()
-                If Rst2.State = 1 Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
                 Rst2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                If Rst2.State = 1 Then Rst2.Close()
+                If Rst2.State = ADODB.ObjectStateEnum.adStateOpen Then Rst2.Close()
 
                 ' Item lines are the Tran2 rows with TranType 1 for this voucher, in srno order,
                 ' so stock entries follow the bill's line order.
@@ -713,9 +713,9 @@ Partial Public Class FrmImportMasters
                     K = 0
 
 
-                    If Rst8.State = 1 Then Rst8.Close()
-                    If Rst8.State = 1 Then Rst8.Close()
-                    If Rst8.State = 1 Then Rst8.Close()
+                    If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
+                    If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
+                    If Rst8.State = ADODB.ObjectStateEnum.adStateOpen Then Rst8.Close()
 
                     Rst8.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                     ' VatEnable chooses the VAT summary table and its SaleAmt over the GST summary
@@ -809,9 +809,9 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                             Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
 
-                            If Rst11.State = 1 Then Rst11.Close()
+                            If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
                             Rst11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                            If Rst11.State = 1 Then Rst11.Close()
+                            If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
 
                             Rst11.Open("Select MasterCode1,cm1,cm6 from Tran1 where  VchCode = " & P_ID & "   ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                             CTN_Name3 = ""
@@ -889,10 +889,10 @@ Partial Public Class FrmImportMasters
                             Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=""Number"">")
                             Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                             Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                            If Rst11.State = 1 Then Rst11.Close()
-                            If Rst11.State = 1 Then Rst11.Close()
+                            If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
+                            If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
                             Rst11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                            If Rst11.State = 1 Then Rst11.Close()
+                            If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
                             Rst11.Open("Select MasterCode1,cm1,cm6 from Tran1 where  VchCode = " & P_ID & "   ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
                             CTN_Name3 = ""
 
@@ -972,10 +972,10 @@ Partial Public Class FrmImportMasters
                         Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                         Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
 
-                        If Rst11.State = 1 Then Rst11.Close()
+                        If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
 
                         Rst11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                        If Rst11.State = 1 Then Rst11.Close()
+                        If Rst11.State = ADODB.ObjectStateEnum.adStateOpen Then Rst11.Close()
 
                         Rst11.Open("Select MasterCode1,cm1,cm6 from Tran1 where  VchCode = " & P_ID & "   ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
@@ -1027,7 +1027,7 @@ Partial Public Class FrmImportMasters
         ' voucher left open.
         Rst.Close()
         For Each R As ADODB.Recordset In {Rst1, Rst2, Rst3, Rst5, Rst6, Rst7, Rst8, Rst9, Rst11}
-            If R.State = 1 Then R.Close()
+            If R.State = ADODB.ObjectStateEnum.adStateOpen Then R.Close()
         Next
 
     End Function
