@@ -237,8 +237,8 @@ Partial Public Class FrmImportMasters
         ' closes.
         SelectedMasterCodes = Button1.Tag
         FrmSelectedMaster.Mastername = "Account Group Master"
-        FrmSelectedMaster.ParentMasterType = 1 'Account Group Master
-        FrmSelectedMaster.MasterType = 1 'Account Group Master
+        FrmSelectedMaster.ParentMasterType = BusyMasterTypeEnum.AccountGroups 'Account Group Master
+        FrmSelectedMaster.MasterType = BusyMasterTypeEnum.AccountGroups 'Account Group Master
         FrmSelectedMaster.ShowDialog(Me)
         Button1.Tag = SelectedMasterCodes
     End Sub

@@ -114,7 +114,7 @@ Partial Public Class FrmImportMasters
         If SelectedOnly <> "-1" Then strValue = " and Code In (" & String.Join(",", SelectedOnly.Split(","c).Select(Function(s) Val(s))) & ")"
 
         ' Types 13 and 14 are further limited to rows whose I6 equals GSTMasterType.
-        If P_MasterType = 13 Or P_MasterType = 14 Then
+        If P_MasterType = BusyMasterTypeEnum.SaleType Or P_MasterType = BusyMasterTypeEnum.PurchaseType Then
             strValue = strValue & " and I6=" & GSTMasterType
         End If
 
@@ -527,7 +527,7 @@ EndCompare:
         If SelectedOnly = "" Then SelectedOnly = "-1"
         If SelectedOnly <> "-1" Then strValue = " and Code In (" & SelectedOnly & ")"
 
-        If P_MasterType = 13 Or P_MasterType = 14 Then
+        If P_MasterType = BusyMasterTypeEnum.SaleType Or P_MasterType = BusyMasterTypeEnum.PurchaseType Then
             strValue = strValue & " and I6=" & GSTMasterType
         End If
 
