@@ -116,13 +116,11 @@ Partial Public Class FrmImportMasters
         Kill(SourceMasterIST)
         XML_Master2(SourceMasterIST)
 
-        Dim strOpening As String
-        strOpening = ""
         ' If no file was produced, an empty one is created. An existing file is opened for append
         ' and closed unchanged.
         If File.Exists(StrMasterIST) = False Then
             XmlMasterFile = File.CreateText(StrMasterIST)
-            XmlMasterFile.WriteLine(strOpening)
+            XmlMasterFile.WriteLine("")
         Else
             XmlMasterFile = System.IO.File.AppendText(StrMasterIST)
         End If

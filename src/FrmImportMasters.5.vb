@@ -12,12 +12,10 @@ Partial Public Class FrmImportMasters
 
     Private Sub MasterBrows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MasterBrows.Click
         On Error Resume Next
-        Dim State2 As String
 
         If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        State2 = FolderBrowserDialog2.SelectedPath
-        If Len(State2) > 0 Then
+        If Len(FolderBrowserDialog2.SelectedPath) > 0 Then
             txtDataDirectory.Text = FolderBrowserDialog2.SelectedPath & "\"
         End If
     End Sub
@@ -145,7 +143,6 @@ Partial Public Class FrmImportMasters
 
             Dim f_Path As String
             Dim F_PathT As String
-            Dim W2 As String
 
             f_Path = txtDataACCVCH.Text & "DayBook.xml"
 
@@ -158,12 +155,11 @@ Partial Public Class FrmImportMasters
             XML_AccVoucher(F_PathT)
 
 
-            W2 = ""
             ' If the writer produced no file, an empty DayBook.xml holding one blank line is
             ' created; an existing file is opened for append and closed with nothing added.
             If System.IO.File.Exists(f_Path) <> True Then
                 SW = System.IO.File.CreateText(f_Path)
-                SW.WriteLine(W2)
+                SW.WriteLine("")
             Else
                 SW = System.IO.File.AppendText(f_Path)
             End If
@@ -197,14 +193,12 @@ Partial Public Class FrmImportMasters
 
     Private Sub AccVouBrows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AccVouBrows.Click
         On Error Resume Next
-        Dim State2 As String
 
         ' One dialog serves all three browse buttons, so it opens at the folder last chosen by any
         ' of them.
         If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        State2 = FolderBrowserDialog2.SelectedPath
-        If Len(State2) > 0 Then
+        If Len(FolderBrowserDialog2.SelectedPath) > 0 Then
             ' The trailing backslash is needed because the file path is built by appending
             ' "DayBook.xml" directly.
             txtDataACCVCH.Text = FolderBrowserDialog2.SelectedPath & "\"
@@ -347,11 +341,9 @@ Partial Public Class FrmImportMasters
             XML_Inv_End(F_PathT)
 
 
-            Dim W2 As String
-            W2 = ""
             If System.IO.File.Exists(f_Path) <> True Then
                 SW = System.IO.File.CreateText(f_Path)
-                SW.WriteLine(W2)
+                SW.WriteLine("")
             Else
                 SW = System.IO.File.AppendText(f_Path)
             End If
@@ -376,12 +368,10 @@ Partial Public Class FrmImportMasters
 
     Private Sub InvVouBrows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InvVouBrows.Click
         On Error Resume Next
-        Dim State2 As String
 
         If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        State2 = FolderBrowserDialog2.SelectedPath
-        If Len(State2) > 0 Then
+        If Len(FolderBrowserDialog2.SelectedPath) > 0 Then
             txtDataInvVCH.Text = FolderBrowserDialog2.SelectedPath & "\"
         End If
     End Sub
