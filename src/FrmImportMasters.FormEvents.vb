@@ -250,21 +250,21 @@ Partial Public Class FrmImportMasters
     ''' </summary>
     Private Sub SaveCompareLogFile(ByVal P_Master, ByVal P_Text)
         On Error Resume Next
-        Dim objReader As StreamWriter
+        Dim objWriter As StreamWriter
         ' The file is reopened and closed on every call, so each entry is written out before the
         ' next one starts.
-        objReader = My.Computer.FileSystem.OpenTextFileWriter(My.Application.Info.DirectoryPath & "\Compare_Master_Log.txt", True)
-        objReader.WriteLine(P_Master & "             " & P_Text)
-        objReader.Close()
+        objWriter = My.Computer.FileSystem.OpenTextFileWriter(My.Application.Info.DirectoryPath & "\Compare_Master_Log.txt", True)
+        objWriter.WriteLine(P_Master & "             " & P_Text)
+        objWriter.Close()
     End Sub
     Private Sub SaveMasterLogFile(ByVal P_Text)
         On Error Resume Next
-        Dim objReader As StreamWriter
-        objReader = My.Computer.FileSystem.OpenTextFileWriter(My.Application.Info.DirectoryPath & "\MasterSavingLog.txt", True)
+        Dim objWriter As StreamWriter
+        objWriter = My.Computer.FileSystem.OpenTextFileWriter(My.Application.Info.DirectoryPath & "\MasterSavingLog.txt", True)
         ' Now is converted with the current culture's date and time format, so entry timestamps
         ' can differ between machines.
-        objReader.WriteLine(Now & "             " & P_Text)
-        objReader.Close()
+        objWriter.WriteLine(Now & "             " & P_Text)
+        objWriter.Close()
 
     End Sub
 
