@@ -137,10 +137,10 @@ Partial Public Class FrmImportMasters
     ''' A null field exits before assignment, so the caller gets Nothing rather than DBNull. Errors
     ''' such as an unknown field name are swallowed and also give Nothing.
     ''' </summary>
-    Private Function GetfldVal(ByVal rs, ByVal FLdName) As Object
+    Private Function GetfldVal(ByVal rs, ByVal FldName) As Object
         On Error Resume Next
-        If IsDBNull(rs.Fields(FLdName).Value) Then Exit Function
-        GetfldVal = rs.Fields(FLdName).Value
+        If IsDBNull(rs.Fields(FldName).Value) Then Exit Function
+        GetfldVal = rs.Fields(FldName).Value
     End Function
     Private Function GetMasterCode2Name(ByVal P_Code) As Object
         On Error Resume Next
