@@ -506,25 +506,25 @@ Partial Public Class FrmImportMasters
                         Rst_GST.MoveNext()
                     End While
                 End If
-                Dim VBPVchCode As Recordset
-                VBPVchCode = New Recordset
-                If VBPVchCode.State = ObjectStateEnum.adStateOpen Then VBPVchCode.Close()
-                VBPVchCode.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+                Dim VBPSundries As Recordset
+                VBPSundries = New Recordset
+                If VBPSundries.State = ObjectStateEnum.adStateOpen Then VBPSundries.Close()
+                VBPSundries.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 ' Bill sundries are the Tran2 rows with trantype 2 and V26 not 0. BsName is the
                 ' first master1 name with that code, and TOP 1 keeps the subquery to a single
                 ' value. When there are none, the code jumps past the loop.
-                VBPVchCode.Open("Select MasterCode1,(Select Top 1 Name From Master1  Where Code=MasterCode1) as BsName,V3  From Tran2 Where Trantype =2  and V26<>0 and VchCode=" & V_VchCode, BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-                If VBPVchCode.RecordCount = 0 Then GoTo gkm
+                VBPSundries.Open("Select MasterCode1,(Select Top 1 Name From Master1  Where Code=MasterCode1) as BsName,V3  From Tran2 Where Trantype =2  and V26<>0 and VchCode=" & V_VchCode, BusyConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+                If VBPSundries.RecordCount = 0 Then GoTo SundriesDone
 
-                While Not VBPVchCode.EOF
+                While Not VBPSundries.EOF
                     ' A negative V3 writes the sundry with ISDEEMEDPOSITIVE No. Zero or positive
                     ' writes Yes. All other elements are the same in both branches.
-                    If VBPVchCode.Fields!V3.Value < 0 Then
+                    If VBPSundries.Fields!V3.Value < 0 Then
                         Print(fileNumber2, "<LEDGERENTRIES.LIST>")
                         Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
                         Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                         Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                        Print(fileNumber2, "<LEDGERNAME>" & VBPVchCode.Fields!BsName.Value & "</LEDGERNAME>")
+                        Print(fileNumber2, "<LEDGERNAME>" & VBPSundries.Fields!BsName.Value & "</LEDGERNAME>")
                         Print(fileNumber2, "<GSTCLASS/>")
                         Print(fileNumber2, "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>")
                         Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
@@ -533,8 +533,8 @@ Partial Public Class FrmImportMasters
                         Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                         Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
 
-                        Print(fileNumber2, "<AMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value * -1, 2) & "</AMOUNT>")
-                        Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
+                        Print(fileNumber2, "<AMOUNT>" & FormatNumber(VBPSundries.Fields!V3.Value * -1, 2) & "</AMOUNT>")
+                        Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPSundries.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
                         Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                     Else
@@ -542,7 +542,7 @@ Partial Public Class FrmImportMasters
                         Print(fileNumber2, "<OLDAUDITENTRYIDS.LIST TYPE=" & Chr(34) & "Number" & Chr(34) & ">")
                         Print(fileNumber2, "<OLDAUDITENTRYIDS>-1</OLDAUDITENTRYIDS>")
                         Print(fileNumber2, "</OLDAUDITENTRYIDS.LIST>")
-                        Print(fileNumber2, "<LEDGERNAME>" & VBPVchCode.Fields!BsName.Value & "</LEDGERNAME>")
+                        Print(fileNumber2, "<LEDGERNAME>" & VBPSundries.Fields!BsName.Value & "</LEDGERNAME>")
                         Print(fileNumber2, "<GSTCLASS/>")
                         Print(fileNumber2, "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>")
                         Print(fileNumber2, "<LEDGERFROMITEM>No</LEDGERFROMITEM>")
@@ -550,15 +550,15 @@ Partial Public Class FrmImportMasters
                         Print(fileNumber2, "<ISPARTYLEDGER>No</ISPARTYLEDGER>")
                         Print(fileNumber2, "<ISLASTDEEMEDPOSITIVE>No</ISLASTDEEMEDPOSITIVE>")
                         Print(fileNumber2, "<PREVINVTOTALNUM> 10</PREVINVTOTALNUM>")
-                        Print(fileNumber2, "<AMOUNT>-" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</AMOUNT>")
-                        Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPVchCode.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
+                        Print(fileNumber2, "<AMOUNT>-" & FormatNumber(VBPSundries.Fields!V3.Value, 2) & "</AMOUNT>")
+                        Print(fileNumber2, "<VATEXPAMOUNT>" & FormatNumber(VBPSundries.Fields!V3.Value, 2) & "</VATEXPAMOUNT>")
 
                         Print(fileNumber2, "</LEDGERENTRIES.LIST>")
                     End If
-                    VBPVchCode.MoveNext()
+                    VBPSundries.MoveNext()
                 End While
-gkm:
-                If VBPVchCode.State = ObjectStateEnum.adStateOpen Then VBPVchCode.Close()
+SundriesDone:
+                If VBPSundries.State = ObjectStateEnum.adStateOpen Then VBPSundries.Close()
                 If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
                 Rst_GST.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 If Rst_GST.State = ObjectStateEnum.adStateOpen Then Rst_GST.Close()
