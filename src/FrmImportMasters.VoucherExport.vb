@@ -6,18 +6,16 @@ Imports Microsoft.Win32
 Partial Public Class FrmImportMasters
     Inherits System.Windows.Forms.Form
 
-    Private Sub CheckBox14_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SkipACAlias.CheckedChanged
+    Private Sub SkipACAlias_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SkipACAlias.CheckedChanged
 
     End Sub
 
     Private Sub MasterBrows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MasterBrows.Click
         On Error Resume Next
-        Dim State2 As String
 
         If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        State2 = FolderBrowserDialog2.SelectedPath
-        If Len(State2) > 0 Then
+        If Len(FolderBrowserDialog2.SelectedPath) > 0 Then
             txtDataDirectory.Text = FolderBrowserDialog2.SelectedPath & "\"
         End If
     End Sub
@@ -82,10 +80,10 @@ Partial Public Class FrmImportMasters
                 Return
             End If
 
-            Dim G_DIerectTransfer As New DEN21.ConfigurationInfo
+            Dim ConfigInfo As New DEN21.ConfigurationInfo
 
-            UdtActConfig = G_DIerectTransfer.LoadConfigAccount
-            UdtInvConfig = G_DIerectTransfer.LoadConfigInventory
+            UdtActConfig = ConfigInfo.LoadConfigAccount
+            UdtInvConfig = ConfigInfo.LoadConfigInventory
 
 
             Dim useMOdel As Boolean = True
@@ -145,7 +143,6 @@ Partial Public Class FrmImportMasters
 
             Dim f_Path As String
             Dim F_PathT As String
-            Dim W2 As String
 
             f_Path = txtDataACCVCH.Text & "DayBook.xml"
 
@@ -158,12 +155,11 @@ Partial Public Class FrmImportMasters
             XML_AccVoucher(F_PathT)
 
 
-            W2 = ""
             ' If the writer produced no file, an empty DayBook.xml holding one blank line is
             ' created; an existing file is opened for append and closed with nothing added.
             If System.IO.File.Exists(f_Path) <> True Then
                 SW = System.IO.File.CreateText(f_Path)
-                SW.WriteLine(W2)
+                SW.WriteLine("")
             Else
                 SW = System.IO.File.AppendText(f_Path)
             End If
@@ -197,14 +193,12 @@ Partial Public Class FrmImportMasters
 
     Private Sub AccVouBrows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AccVouBrows.Click
         On Error Resume Next
-        Dim State2 As String
 
         ' One dialog serves all three browse buttons, so it opens at the folder last chosen by any
         ' of them.
         If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        State2 = FolderBrowserDialog2.SelectedPath
-        If Len(State2) > 0 Then
+        If Len(FolderBrowserDialog2.SelectedPath) > 0 Then
             ' The trailing backslash is needed because the file path is built by appending
             ' "DayBook.xml" directly.
             txtDataACCVCH.Text = FolderBrowserDialog2.SelectedPath & "\"
@@ -221,7 +215,7 @@ Partial Public Class FrmImportMasters
 
         ' When none of the four inventory boxes is ticked, only the message is shown.
         If Me.CheckSaleInv.Checked = False And Me.CheckPurcInv.Checked = False And _
-           Me.CheckSaIeRtnnv.Checked = False And Me.CheckPurcRtnInv.Checked = False Then
+           Me.CheckSaleRtnInv.Checked = False And Me.CheckPurcRtnInv.Checked = False Then
 
             MsgBox("Please Select Any Master To Import !", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "")
         Else
@@ -261,10 +255,10 @@ Partial Public Class FrmImportMasters
             End If
 
 
-            Dim G_DIerectTransfer As New DEN21.ConfigurationInfo
+            Dim ConfigInfo As New DEN21.ConfigurationInfo
 
-            UdtActConfig = G_DIerectTransfer.LoadConfigAccount
-            UdtInvConfig = G_DIerectTransfer.LoadConfigInventory
+            UdtActConfig = ConfigInfo.LoadConfigAccount
+            UdtInvConfig = ConfigInfo.LoadConfigInventory
 
 
             Dim useMOdel As Boolean = True
@@ -335,7 +329,7 @@ Partial Public Class FrmImportMasters
                 XML_Inv_Purchase(F_PathT)
             End If
 
-            If Me.CheckSaIeRtnnv.Checked = True Then
+            If Me.CheckSaleRtnInv.Checked = True Then
                 XML_Inv_Sale_Return(F_PathT)
             End If
 
@@ -347,11 +341,9 @@ Partial Public Class FrmImportMasters
             XML_Inv_End(F_PathT)
 
 
-            Dim W2 As String
-            W2 = ""
             If System.IO.File.Exists(f_Path) <> True Then
                 SW = System.IO.File.CreateText(f_Path)
-                SW.WriteLine(W2)
+                SW.WriteLine("")
             Else
                 SW = System.IO.File.AppendText(f_Path)
             End If
@@ -376,12 +368,10 @@ Partial Public Class FrmImportMasters
 
     Private Sub InvVouBrows_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InvVouBrows.Click
         On Error Resume Next
-        Dim State2 As String
 
         If FolderBrowserDialog2.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        State2 = FolderBrowserDialog2.SelectedPath
-        If Len(State2) > 0 Then
+        If Len(FolderBrowserDialog2.SelectedPath) > 0 Then
             txtDataInvVCH.Text = FolderBrowserDialog2.SelectedPath & "\"
         End If
     End Sub

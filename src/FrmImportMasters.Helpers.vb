@@ -137,17 +137,17 @@ Partial Public Class FrmImportMasters
     ''' A null field exits before assignment, so the caller gets Nothing rather than DBNull. Errors
     ''' such as an unknown field name are swallowed and also give Nothing.
     ''' </summary>
-    Private Function GetfldVal(ByVal rs, ByVal FLdName) As Object
+    Private Function GetfldVal(ByVal rs, ByVal FldName) As Object
         On Error Resume Next
-        If IsDBNull(rs.Fields(FLdName).Value) Then Exit Function
-        GetfldVal = rs.Fields(FLdName).Value
+        If IsDBNull(rs.Fields(FldName).Value) Then Exit Function
+        GetfldVal = rs.Fields(FldName).Value
     End Function
     Private Function GetMasterCode2Name(ByVal P_Code) As Object
         On Error Resume Next
         Dim rsMaster As ADODB.Recordset
         rsMaster = New ADODB.Recordset
         rsMaster.CursorLocation = CursorLocationEnum.adUseClient
-        If rsMaster.State = 1 Then rsMaster.Close()
+        If rsMaster.State = ObjectStateEnum.adStateOpen Then rsMaster.Close()
         ' Val turns the code into a number, so a non-numeric code queries code 0 and the value
         ' cannot break the SQL.
         rsMaster.Open("Select Name From Master1  Where Code=" & Val(P_Code), BusyConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, -1)
