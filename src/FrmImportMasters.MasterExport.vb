@@ -66,7 +66,7 @@ Partial Public Class FrmImportMasters
         ' but only when IsProperComp is True.
         If C_MC.UDT_COunt > 1 And IsProperComp = True Then
             FrmConfigNotMatch.P_UDTCount = C_MC.UDT_COunt
-            FrmConfigNotMatch.Udt_MistMatch = C_MC.UDT_MismatchConfig
+            FrmConfigNotMatch.Udt_Mismatch = C_MC.UDT_MismatchConfig
             FrmConfigNotMatch.ShowDialog()
             Me.Dispose()
             Exit Sub

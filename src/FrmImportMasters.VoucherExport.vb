@@ -100,7 +100,7 @@ Partial Public Class FrmImportMasters
             ' only while useMOdel is True.
             If C_MC.UDT_COunt > 1 And useMOdel = True Then
                 FrmConfigNotMatch.P_UDTCount = C_MC.UDT_COunt
-                FrmConfigNotMatch.Udt_MistMatch = C_MC.UDT_MismatchConfig
+                FrmConfigNotMatch.Udt_Mismatch = C_MC.UDT_MismatchConfig
                 FrmConfigNotMatch.ShowDialog()
                 ' The form is disposed, and Exit Sub keeps any later step from running on it.
                 Me.Dispose()
@@ -274,7 +274,7 @@ Partial Public Class FrmImportMasters
 
             If C_MC.UDT_COunt > 1 And useMOdel = True Then
                 FrmConfigNotMatch.P_UDTCount = C_MC.UDT_COunt
-                FrmConfigNotMatch.Udt_MistMatch = C_MC.UDT_MismatchConfig
+                FrmConfigNotMatch.Udt_Mismatch = C_MC.UDT_MismatchConfig
                 FrmConfigNotMatch.ShowDialog()
                 Me.Dispose()
                 Exit Sub

@@ -315,7 +315,7 @@ Partial Public Class FrmImportVouchers
 
                 ' Bill references are kept only for parties whose group counts as debtor or
                 ' creditor. For skipped rows L does not advance, so kept rows stay contiguous.
-                If IsDebtorCredtor(C_MS.MasterCode2ParGrpCode(ChkParty)) = False Then
+                If IsDebtorCreditor(C_MS.MasterCode2ParGrpCode(ChkParty)) = False Then
                     'IF NOT DEBTOR- CREDITOR UNDER GROUP THEN SKIP
                 Else
                     ReDim Preserve BusyAccVchDetails.udtMasterOpnDetails(L + 1)

@@ -178,7 +178,7 @@ EndImport:
         End If
 
         ' The date literal is written as the target company's queries take it (#dd-MMM-yyyy#).
-        RsDate = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = " & GetDateQrySTrDollar(RomanDate) & "  ", 1)
+        RsDate = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = " & GetDateQryStrDollar(RomanDate) & "  ", 1)
 
         If RsDate.RecordCount > 0 Then
             SetRomanDate_2_NepaliDate = RsDate.Fields("NepaliDate").Value

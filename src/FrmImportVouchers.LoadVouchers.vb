@@ -97,8 +97,8 @@ Partial Public Class FrmImportVouchers
         BusStartDate = ""
         BusEndDate = ""
         ' Start and end both come from the same Datefilter, so the range covers one day.
-        BusStartDate = GetDateQrySTrDollar(Datefilter)
-        BusEndDate = GetDateQrySTrDollar(Datefilter)
+        BusStartDate = GetDateQryStrDollar(Datefilter)
+        BusEndDate = GetDateQryStrDollar(Datefilter)
 
         If RadioButton2.Checked = True Then
             datequery = ""

@@ -1288,7 +1288,7 @@ EditExistingBS:
         Dim LastMsg As String
         Dim udtTaxCate As New udtMasterTaxCategory
         Dim RS As New ADODB.Recordset
-        RS.Open("Select * From MasterSupport Where I3=1 and   Date<=" & GetDateQrySTrDollar(GetDateString("01-01-2000")) & "  and   MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
+        RS.Open("Select * From MasterSupport Where I3=1 and   Date<=" & GetDateQryStrDollar(GetDateString("01-01-2000")) & "  and   MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
         If ModifyExistingMaster Then
 
@@ -1352,7 +1352,7 @@ EditExistingBS:
         If RS.State = ObjectStateEnum.adStateOpen Then RS.Close()
 
         RS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        RS.Open("Select * From MasterSupport Where   Date>=" & GetDateQrySTrDollar(GetDateString("01-01-2000")) & "  and   MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
+        RS.Open("Select * From MasterSupport Where   Date>=" & GetDateQryStrDollar(GetDateString("01-01-2000")) & "  and   MasterCode=" & P_RS.Fields("Code").Value, BusyConn, adOpenDynamic, adLockBatchOptimistic)
 
         ReDim udtTaxCate.Info(0 To RS.RecordCount)
         If RS.RecordCount > 0 Then
@@ -1785,7 +1785,7 @@ IgnoreMultiCurr:
         RSRef.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RSRef.Open("Select * From Tran3 Where RecType=1 and Vchtype=1 and MasterCode1=" & P_RS.Fields("Code").Value & " Order by SrNo ", BusyConn, adOpenDynamic, adLockBatchOptimistic)
         If RSRef.RecordCount = 0 Then GoTo SaveMaster
-        If IsDebtorCredtor(udtMasterAcc.UnderGrp) = False Then GoTo SaveMaster
+        If IsDebtorCreditor(udtMasterAcc.UnderGrp) = False Then GoTo SaveMaster
         Dim i9 As Integer = 0
         Do While RSRef.EOF = False
 
@@ -1856,27 +1856,27 @@ SaveLogParty:
         SaveLog("Account", udtMasterAcc.Name, LastMsg)
     End Sub
 
-    Public Function IsDebtorCredtor(ByVal P_GrpCode As Long) As Boolean
+    Public Function IsDebtorCreditor(ByVal P_GrpCode As Long) As Boolean
         On Error Resume Next
         Dim i As Integer
         Dim RSConfig As New ADODB.Recordset
 
 
         If UdtActConfig.udtAccountBillByBillConfigDet.MaintainNonPartyAccBillByBill Then
-            IsDebtorCredtor = True
+            IsDebtorCreditor = True
             Exit Function
         End If
 
         For i = 1 To 999
             If P_GrpCode = 116 Or P_GrpCode = 117 Or P_GrpCode = 121 Then
-                IsDebtorCredtor = True
+                IsDebtorCreditor = True
                 Exit Function
             End If
             If RSConfig.State = ObjectStateEnum.adStateOpen Then RSConfig.Close()
             RSConfig.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             RSConfig.Open("Select ParentGrp From Master1  Where Code=" & P_GrpCode & "", DollarConn, adOpenDynamic, adLockBatchOptimistic)
             If RSConfig.RecordCount = 0 Then
-                IsDebtorCredtor = False
+                IsDebtorCreditor = False
                 Exit Function
             End If
             P_GrpCode = RSConfig.Fields("ParentGrp").Value.ToString

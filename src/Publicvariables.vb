@@ -37,24 +37,24 @@ Module Publicvariables
     Public YesNoID As Integer
     Public SelectedMasterCodes As String
     Public GSTMasterType As Integer
-    Public Function GetDateQrySTr(P_Date) As String
+    Public Function GetDateQryStr(P_Date) As String
         On Error Resume Next
         ' Jet SQL marks dates with #, other providers with quotes. Using the month name keeps day
         ' and month unambiguous, e.g. 5 March 2024 gives #05-Mar-2024#.
         If g_Provider = DB_JET Then
-            GetDateQrySTr = "#" & Format(P_Date, "dd-MMM-yyyy") & "#"
+            GetDateQryStr = "#" & Format(P_Date, "dd-MMM-yyyy") & "#"
         Else
-            GetDateQrySTr = "'" & Format(P_Date, "dd-MMM-yyyy") & "'"
+            GetDateQryStr = "'" & Format(P_Date, "dd-MMM-yyyy") & "'"
         End If
 
     End Function
-    Public Function GetDateQrySTrDollar(P_Date) As String
+    Public Function GetDateQryStrDollar(P_Date) As String
         On Error Resume Next
         If g_Provider = DB_JET Then
             ' CDate parses a date held as text before it is formatted.
-            GetDateQrySTrDollar = "#" & Format(CDate(P_Date), "dd-MMM-yyyy") & "#"
+            GetDateQryStrDollar = "#" & Format(CDate(P_Date), "dd-MMM-yyyy") & "#"
         Else
-            GetDateQrySTrDollar = "'" & Format(CDate(P_Date), "dd-MMM-yyyy") & "'"
+            GetDateQryStrDollar = "'" & Format(CDate(P_Date), "dd-MMM-yyyy") & "'"
         End If
 
     End Function

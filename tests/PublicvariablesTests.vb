@@ -17,7 +17,7 @@ Public Class PublicvariablesTests
     End Sub
 
     <Fact>
-    Public Sub GetDateQrySTrDollarMarksJetDates()
-        Assert.Equal("#05-Mar-2024#", GetDateQrySTrDollar("05-03-2024"))
+    Public Sub GetDateQryStrDollarMarksJetDates()
+        Assert.Equal("#05-Mar-2024#", GetDateQryStrDollar("05-03-2024"))
     End Sub
 End Class
